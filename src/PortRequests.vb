@@ -1,0 +1,58 @@
+Partial Public Class PortRequests : Inherits ChoiceOverlay
+    '依頼
+    Private WithEvents cList As GraphicalGrid
+
+    Private Sub SetImage()
+
+        Me.cList.Visible = False
+
+        'スクロール処理
+        Dim ar As ArrayList = Painter.WorldState.GetRequestList()
+        If 0 < ar.Count Then
+            Me.cList.LoadGrid(Painter.LocalText.GetHeaders("依頼リスト"), ar, True)
+            Me.cList.Visible = True
+        End If
+    End Sub
+
+    Public Sub ShowRequests()
+        Call ShowBackdrop(True)
+        Call SetImage()
+    End Sub
+
+    Public Sub New(ByVal area As PictureBox)
+        Call MyBase.New(area, "埠頭", False, "", False)
+        Me.cList = New GraphicalGrid(New Point(20, 55), Me.DisplayBox.Image, False)
+        With Me.cList
+            .IsLocked = False
+            .LiveUpdate = False
+            .RowHeight = 21
+            .VisibleRows = 21
+            .SetScrollBackImage(Painter.ImageStore.GetImage("スクロール"))
+            .Visible = False
+        End With
+        Me.DisplayBox.Controls.Add(Me.cList)
+        AddHandler Me.cList.RowLeave, AddressOf OnRowLeave
+    End Sub
+
+    ''' <summary>
+    ''' スクロール  選択が変わった時
+    ''' </summary>
+    Private Sub OnMouseRowChanged(ByVal item As Integer, ByVal index As Integer) Handles cList.MouseRowChanged
+        Dim id As Integer = CInt(Me.cList.GetCellTextByHeader(item, "ID"))
+        Dim desireMaterial As Integer = 0
+        Dim margin As Integer = 0
+        If CInt(Me.cList.GetCellTextByHeader(item, "IsFix")) = 1 Then
+            Dim fa As EventRecord = Painter.IslandCatalog.GetEvent(id)
+            Dim f2 As ExtendedCounters = Painter.WorldState.GetFacility(fa.StartDay)
+            desireMaterial = f2.Value2
+        Else
+            desireMaterial = Painter.WorldState.GetDesireMaterial(id)
+            margin = Painter.WorldState.GetDesireMargin(id)
+        End If
+        Using g As Graphics = Graphics.FromImage(Me.DisplayBox.Image)
+            Call Painter.DrawMiniMap(g, Painter.LocalText.GetHeaderWidth("依頼リスト") + 60, 55, Painter.CompanyState.HomeArea, desireMaterial, "埠頭", margin)
+        End Using
+        Call Me.DisplayBox.Refresh()
+    End Sub
+
+End Class
