@@ -1137,6 +1137,7 @@ Public Class GameLabels
         AlarmSwitch
         Summon
         Curse
+        None = 0
     End Enum
 
     ''' <summary>
@@ -1376,6 +1377,7 @@ Public Class GameLabels
         Evasion
         Speed
         Accuracy
+        None = 0
     End Enum
 
     Public Enum FleetStat
