@@ -250,7 +250,7 @@ Public Class AntiqueShopPanel
             .LiveUpdate = False
             .RowHeight = 21
             .VisibleRows = 21
-            .SetScrollBackImage(Painter.ImageStore.GetImage("スクロール"))
+            .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
             .Visible = False
         End With
         Me.DisplayBox.Controls.Add(Me.cList)
@@ -416,7 +416,7 @@ Public Class AntiqueShopPanel
                     End If
                 Next
 
-                If earned > 0 Then Painter.Config.PlayEffect("お金")
+                If earned > 0 Then Painter.Config.PlaySound("お金")
                 message = earned & "Jで売却しました"
         End Select
         Me.PromptYesNo(message, False)

@@ -24,8 +24,8 @@ Partial Public Class ArenaPanel
     Private mResultSize As Size
     Private Const ArenaName As String = "闘技場"
 
-    <DllImport("USER32.DLL", EntryPoint:="mouse_event")>
     Private Shared Sub mouse_event(dwFlags As Integer, dx As Integer, dy As Integer, cButtons As Integer, dwExtraInfo As Integer)
+        GraphicsHelpers.ReleaseMouseAtCursor(dwFlags)
     End Sub
 
     Private Sub DrawUnits(ByRef g As Graphics)
@@ -41,7 +41,7 @@ Partial Public Class ArenaPanel
 
             ' Level forms the image key, so 7 becomes "kg007".
             Dim imgKey As String = "kg" & unit.Level.ToString("000")
-            g.DrawImage(Painter.ImageStore.GetImage(imgKey), New Rectangle(x + 2, y + 2, 50, 50), New Rectangle(0, 0, 192, 192), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap(imgKey), New Rectangle(x + 2, y + 2, 50, 50), New Rectangle(0, 0, 192, 192), GraphicsUnit.Pixel)
 
             'ゲージ
             Dim hp As New GraphicsHelpers.TextLine("HP value / " & unit(0), unit.Experience, x + 52, y, 148, 16)
@@ -65,7 +65,7 @@ Partial Public Class ArenaPanel
             ' flags take space.
             For i As Integer = 0 To 6
                 If unit.IsFlagSet(i) = True Then
-                    g.DrawImage(Painter.ImageStore.GetImage("sick" & i), x + 52 + fin * 20, y + 32, New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
+                    g.DrawImage(Painter.ImageStore.GetBitmap("sick" & i), x + 52 + fin * 20, y + 32, New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
                     fin += 1
                 End If
             Next

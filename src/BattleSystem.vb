@@ -478,7 +478,7 @@ Partial Public Class BattleSystem
             If CommonUtils.NextRandom(1, 100) <= 25 Then
                 AddMessage(Painter.Finance.GetName(attacker.Level) & "は麻痺で動けない")
                 DrawBackground(g)
-                Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Battle, attacker.Level, GameLabels.TrapKind.None, 0, action)
+                Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Attack, attacker.Level, GameLabels.TrapKind.None, 0, action)
                 Painter.DrawAttackLog(g, enemies, characterStats, 0, Nothing, 0)
                 OnStepProgressed(waitTime, g)
 
@@ -487,7 +487,7 @@ Partial Public Class BattleSystem
         End If
 
         DrawBackground(g)
-        Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Battle, attacker.Level, GameLabels.TrapKind.None, 0, action)
+        Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Attack, attacker.Level, GameLabels.TrapKind.None, 0, action)
         Painter.DrawAttackLog(g, enemies, characterStats, 0, Nothing, 0)
         OnStepProgressed(waitTime, g)
         For index As Integer = 0 To 2
@@ -686,7 +686,7 @@ Partial Public Class BattleSystem
                 End With
             Next
             DrawBackground(g)
-            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Battle, attacker.Level, GameLabels.TrapKind.None, 0, action)
+            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Attack, attacker.Level, GameLabels.TrapKind.None, 0, action)
 
             Painter.DrawAttackLog(g, enemies, characterStats, 0, Nothing, 0)
             OnStepProgressed(waitTime, g)
@@ -738,7 +738,7 @@ Partial Public Class BattleSystem
                 power = 1
             End If
             DrawBackground(g)
-            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Battle, 0, GameLabels.TrapKind.None, 0, action)
+            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Attack, 0, GameLabels.TrapKind.None, 0, action)
             Painter.DrawAttackLog(g, enemies, characterStats, attacker.Level, action, 0)
             OnStepProgressed(waitTime, g)
             Painter.Config.PlaySound("モンスター攻撃")
@@ -926,7 +926,7 @@ Partial Public Class BattleSystem
                 End With
             Next
             DrawBackground(g)
-            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Battle, 0, GameLabels.TrapKind.None, 0, Nothing)
+            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Attack, 0, GameLabels.TrapKind.None, 0, Nothing)
             Painter.DrawAttackLog(g, enemies, characterStats, attacker.Level, action, 0)
             OnStepProgressed(waitTime, g)
             For targetIndex As Integer = 1 To targets.Count
@@ -994,7 +994,7 @@ Partial Public Class BattleSystem
         Next
         If anyBurned = True Then
             DrawBackground(g)
-            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Battle, 0, GameLabels.TrapKind.None, 0, Nothing)
+            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Attack, 0, GameLabels.TrapKind.None, 0, Nothing)
             Painter.DrawAttackLog(g, enemies, characterStats, 0, Nothing, 0)
             OnStepProgressed(waitTime, g)
         End If
@@ -1053,7 +1053,7 @@ Partial Public Class BattleSystem
                         .IsRecruited = True
                         .Title = "逃走"
                         DrawBackground(g)
-                        Painter.DrawSkillEffects(g, allies, characterStats, 4, 0, Painter.DrawMode.Battle, 0, GameLabels.TrapKind.None, 0, Nothing)
+                        Painter.DrawSkillEffects(g, allies, characterStats, 4, 0, Painter.DrawMode.Attack, 0, GameLabels.TrapKind.None, 0, Nothing)
                         Painter.DrawAttackLog(g, enemies, characterStats, 0, Nothing, .Level)
                         OnStepProgressed(waitTime, g)
                         ClearLabels(enemies)
@@ -1067,7 +1067,7 @@ Partial Public Class BattleSystem
     Private Sub DrawBackground(ByRef g As Graphics)
 
         ' Copies a 1120 by 630 pixel area from the top-left of the background image.
-        g.DrawImage(Painter.ImageStore.GetImage(backgroundName), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
+        g.DrawImage(Painter.ImageStore.GetBitmap(backgroundName), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
     End Sub
     Private Sub OnStepProgressed(ByVal value As Integer, ByRef g As Graphics)
 
@@ -1130,7 +1130,7 @@ Partial Public Class BattleSystem
             enemyActions.Clear()
             order.Clear()
             DrawBackground(g)
-            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Battle, 0, GameLabels.TrapKind.None, 0, Nothing)
+            Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Attack, 0, GameLabels.TrapKind.None, 0, Nothing)
             Painter.DrawAttackLog(g, enemies, characterStats, 0, Nothing, 0)
             OnStepProgressed(waitTime, g)
             ' Enemies are inserted before allies, so when unit(11) is equal an enemy always acts

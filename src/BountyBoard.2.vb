@@ -6,10 +6,10 @@ Partial Public Class BountyBoard
 
         Dim 出力変数 As New PlayerStats2("王国見聞録Ⅲ")
 
-        Call ext(Painter.CompanyState.fcz)
-        Call exu()
+        Call DetermineQuality(Painter.CompanyState.fcz)
+        Call UpdateLevelGaps()
         If Painter.CompanyState.fdb = 1 Then
-            Call exv()
+            Call ResetLoot()
         End If
 
 
@@ -30,7 +30,7 @@ Partial Public Class BountyBoard
                 ' Lines with Flag1 False have no input chain. They produce in this single pass,
                 ' before the chained loop below.
                 If .Flag1 = False AndAlso .Value5 > 0 AndAlso .Value8 > 0 Then
-                    .Value14 = exf(.Value2, .Value8, .Value7)
+                    .Value14 = CalculateProductionEfficiency(.Value2, .Value8, .Value7)
                     Call RecordResult(.Value1, .Value14)
                 End If
             End With
@@ -64,7 +64,7 @@ Partial Public Class BountyBoard
                     Next
 
                     If 一旦保留 Then
-                        Dim 生産量 As Integer = exf(現在ライン.Value2, 現在ライン.Value8, 現在ライン.Value7)
+                        Dim 生産量 As Integer = CalculateProductionEfficiency(現在ライン.Value2, 現在ライン.Value8, 現在ライン.Value7)
                         '工夫補正
                         Dim 工夫補正 As Double = 1
                         ' The ingenuity bonus is 1 + Value13/100, capped at 2. Value13 = 40 gives
@@ -228,7 +228,7 @@ Partial Public Class BountyBoard
                 出力変数.Gold = 発生個所
             End If
 
-            Call exv()
+            Call ResetLoot()
         End If
 
         If Me.Stamina > 0 AndAlso HasBuildingOfCategory(Painter.CompanyState.igu, GameLabels.FacilityType.出港中) = True Then
@@ -300,7 +300,7 @@ Partial Public Class BountyBoard
                     Me.Health = 0
                     Me.Morale = 0
                 Else
-                    Call etf(1)
+                    Call ChangeMorale(1)
                 End If
             Else
                 Dim 当選結果 As Integer() = CommonUtils.CreateRandomSample(2, 1, 100000, Painter.CompanyState.igy)
@@ -653,7 +653,7 @@ Partial Public Class BountyBoard
                     Case GameLabels.FacilityAction.修復
                         出力.NextText = 関連対象.Value12
                 End Select
-                出力.NextText = exq(関連対象.Value2)
+                出力.NextText = GetUnitName(関連対象.Value2)
                 出力.NextText = "なし"
                 出力.NextText = Me.DescribeRewardAmount(.Radius, .RewardMin, .RewardMax)
                 出力.NextText = .EventId
@@ -672,7 +672,7 @@ Partial Public Class BountyBoard
                     Case Else
                         出力.NextText = ""
                 End Select
-                出力.NextText = exq(.Attribute05)
+                出力.NextText = GetUnitName(.Attribute05)
                 出力.NextText = .Attribute04
                 出力.NextText = Me.DescribeRewardAmount(.Attribute07, .Attribute08, .Attribute09)
                 出力.NextText = .Attribute01
@@ -691,7 +691,7 @@ Partial Public Class BountyBoard
             With A
                 Dim 出力 As New Row(10)
                 出力.SetText(0, Me.DescribeRequest(.Attribute03, .Attribute06, .Attribute10))
-                出力.SetText(1, exq(.Attribute05))
+                出力.SetText(1, GetUnitName(.Attribute05))
                 出力.SetText(2, .Attribute04)
                 出力値.Add(出力)
             End With

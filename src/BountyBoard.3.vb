@@ -116,7 +116,7 @@ Partial Public Class BountyBoard
                     End If
 
                     ' lnExisting is read only by the Approval case.
-                    Dim lnExisting As Integer = exs(Painter.CompanyState.igu, .Attribute05)
+                    Dim lnExisting As Integer = GetDistance(Painter.CompanyState.igu, .Attribute05)
 
                     'タイプごとのイニシャライズ
                     Select Case CType(.Attribute03, GameLabels.RewardItem)

@@ -758,7 +758,7 @@ EndProcedure:
             Dim t1 As IntStringRecord = Painter.IslandCatalog.bvb(キャラ.Value6)
             戻り値 = t1.Label
         Else
-            戻り値 = exq(キャラ.Value2) + "の"
+            戻り値 = GetUnitName(キャラ.Value2) + "の"
         End If
         If キャラ.Value5 > 0 Then
             'と（状態)
@@ -776,7 +776,7 @@ EndProcedure:
                 Case GameLabels.FacilityType.メンバー加入
                     戻り値 = 仕事.Label
                 Case GameLabels.FacilityType.クエストの受注
-                    戻り値 = exq(キャラ.Value2) + "の" + 仕事.Label
+                    戻り値 = GetUnitName(キャラ.Value2) + "の" + 仕事.Label
                 Case Else
                     戻り値 += 仕事.Label
             End Select

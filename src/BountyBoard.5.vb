@@ -40,7 +40,7 @@ Partial Public Class BountyBoard
                         Painter.AddTextItem(col1, .Label & " 価格" & .Vitality & "J", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     End With
 
-                    Painter.AddTextItem(col1, "所在地 " & GetPlaceName(.Value2), -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
+                    Painter.AddTextItem(col1, "所在地 " & GetUnitName(.Value2), -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     If .Value15 > 0 Then
                         Painter.AddTextItem(col1, "輸送先 " & GetSlotDisplayName(.Value15), -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     Else
@@ -460,13 +460,13 @@ Partial Public Class BountyBoard
                                 With obj
                                     .SetText(0, CStr(0))
                                     .SetText(1, GetSlotDisplayName(itm.Value1))
-                                    .SetText(2, GetPlaceName(itm.Value2))
+                                    .SetText(2, GetUnitName(itm.Value2))
                                     If currentPlace = itm.Value2 Then
                                         .SetAltText(2, "")
                                     End If
                                     .SetText(3, CStr(itm.Value7))
                                     .SetText(4, CStr(GetTransportCost(placeId, itm.Value2)))
-                                    .SetText(5, CStr(GetExpectedOutput(itm.Value2, itm.Value8, itm.Value7)))
+                                    .SetText(5, CStr(CalculateProductionEfficiency(itm.Value2, itm.Value8, itm.Value7)))
                                     .SetText(6, CStr(itm.Value1))
                                 End With
                                 col1.Add(obj)
@@ -704,7 +704,7 @@ Partial Public Class BountyBoard
                         obj.NextText = "0"
                     End If
                     obj.NextText = GetSlotDisplayName(.Value1)
-                    obj.NextText = GetPlaceName(.Value2)
+                    obj.NextText = GetUnitName(.Value2)
                     obj.NextText = .Value7
                     If .Value8 > 0 Then
                         obj.NextText = GetItemName(.Value8)
@@ -926,7 +926,7 @@ Partial Public Class BountyBoard
 
     Sub SetFacilityLevel(ByVal facilityId As Integer, ByVal amount As Integer)
 
-        Dim h As ProfileCounters = GetFacilityCounters(facilityId)
+        Dim h As ProfileCounters = GetCounters(facilityId)
         h.SubtractFromValue4(amount)
 
     End Sub

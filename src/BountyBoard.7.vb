@@ -105,7 +105,7 @@ Partial Public Class BountyBoard
 
             cells.NextText = unit.UnitName
 
-            With FindResourceEntry(unit.UnitId)
+            With GetCounters(unit.UnitId)
                 cells.NextText = .Value8
                 cells.NextText = unit.Perception
                 cells.NextText = .Value3
@@ -180,7 +180,7 @@ Partial Public Class BountyBoard
                         Dim cells As New Row(14)
 
                         cells.SetText(0, GetSlotDisplayName(.Value1))
-                        cells.SetText(1, GetIslandName(.Value2))
+                        cells.SetText(1, GetUnitName(.Value2))
                         cells.SetText(2, .Value7)
                         cells.SetText(3, .Value10)
                         cells.SetText(4, .Value11)
@@ -222,13 +222,13 @@ Partial Public Class BountyBoard
                         Dim character As CharacterRecord2 = Painter.IslandCatalog.GetCharacter(.Value5)
                         Dim facility As GameLabels.FacilityType = character.Level
 
-                        If IsRestrictedFacility(.Value5, False) = False _
+                        If CanPlace(.Value5, False) = False _
                             AndAlso facility <> GameLabels.FacilityType.未来研究所 Then
 
                             Dim cells As New Row(12)
 
                             cells.SetText(0, GetSlotDisplayName(.Value1))
-                            cells.SetText(1, GetIslandName(.Value2))
+                            cells.SetText(1, GetUnitName(.Value2))
                             cells.SetText(2, .Value7)
                             cells.SetText(3, .Value10)
                             cells.SetText(4, .Value11)
@@ -434,7 +434,7 @@ Partial Public Class BountyBoard
 
                         If facility = GameLabels.FacilityType.闘技場 AndAlso .Value7 = arenaLevel Then
 
-                            arenaName = GetIslandName(.Value2) & "の闘技場"
+                            arenaName = GetUnitName(.Value2) & "の闘技場"
                             Exit For
                         End If
                     End If
@@ -557,7 +557,7 @@ Partial Public Class BountyBoard
                     '統治立地
                     slot.Value5 = .Value5
 
-                    If IsRestrictedFacility(.Value5, False) Then
+                    If CanPlace(.Value5, False) Then
                         slot.Value7 = 0
                     Else
                         slot.Value7 = 1
@@ -575,7 +575,7 @@ Partial Public Class BountyBoard
                     End With
 
                     If slot.Value8 > 0 Then
-                        slot.Value14 = ComputeRewardValue(.Value2, slot.Value8, slot.Value7)
+                        slot.Value14 = CalculateProductionEfficiency(.Value2, slot.Value8, slot.Value7)
                         Call RecordResult(.Value1, slot.Value14)
                     End If
 
@@ -583,9 +583,9 @@ Partial Public Class BountyBoard
             End With
         Next
 
-        Call Me.InitializeSlots(1)
-        Call Me.InitializeStock()
-        Call Me.InitializeItems()
+        Call Me.DetermineQuality(1)
+        Call Me.UpdateLevelGaps()
+        Call Me.ResetLoot()
 
         Dim fixedSlots As Collection = Painter.IslandCatalog.GetFixedSlots()
 
@@ -656,7 +656,7 @@ Partial Public Class BountyBoard
             With slot
 
                 If .Value5 > 0 Then
-                    If IsRestrictedFacility(.Value5, True) = False AndAlso .Value5 <> 30 Then
+                    If CanPlace(.Value5, True) = False AndAlso .Value5 <> 30 Then
                         siteCounts(.Value2) += 1
                     End If
                 Else

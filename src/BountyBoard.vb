@@ -297,7 +297,7 @@ Partial Public Class BountyBoard
                 If .Flag1 = True Then
                     If .Value5 > 0 AndAlso .Value7 > 0 Then
                         Dim character As CharacterRecord2 = Painter.IslandCatalog.GetCharacter(.Value5)
-                        Dim uaVari As ProfileCounters = FindProfile(.Value2)
+                        Dim uaVari As ProfileCounters = GetCounters(.Value2)
                         Dim unit As UnitRecord2 = Painter.IslandCatalog.GetUnit(.Value2)
                         ' Only characters whose Level is this facility type earn experience. Every
                         ' other case records nothing for the plot.

@@ -129,7 +129,7 @@ Public Class CaptainRoom2 : Inherits ChoiceOverlay
     Private Sub OnBgmChanging(ByRef item As Integer, ByRef bg As Boolean) Handles cBGM.ValueChanging
         Me.lbBGM.Text = CStr(item)
         Painter.Session("bgm") = CStr(item)
-        Painter.Config.BgmVolume = item
+        Painter.Config.SoundBgmGauge = item
     End Sub
 
     ''' <summary>
@@ -138,7 +138,7 @@ Public Class CaptainRoom2 : Inherits ChoiceOverlay
     Private Sub OnSeChanging(ByRef item As Integer, ByRef bg As Boolean) Handles cSE.ValueChanging
         Me.lbSE.Text = CStr(item)
         Painter.Session("se") = CStr(item)
-        Painter.Config.SeVolume = item
+        Painter.Config.SoundSeGauge = item
     End Sub
 
     ''' <summary>

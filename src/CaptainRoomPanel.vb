@@ -58,7 +58,7 @@ Partial Public Class CaptainRoomPanel
     Private Sub createCountPreview()
         Dim np As New Drawing.Rectangle(700, 50, 300, 300)
         Using gr As Graphics = Graphics.FromImage(DisplayBox.Image)
-            gr.DrawImage(Painter.ImageStore.pz(_backgroundKey), np.Left, np.Top, np, GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap(_backgroundKey), np.Left, np.Top, np, GraphicsUnit.Pixel)
 
             Dim intSell As Integer
             Dim hajime As Integer
@@ -69,8 +69,8 @@ Partial Public Class CaptainRoomPanel
             If intTrade > 0 Then
                 hajimeTrade = Painter.IslandCatalog.buv(intTrade)
                 intSell = Painter.WorldState.GetStockCount(intTrade)
-                gr.DrawImage(Painter.ImageStore.pz("枠特産品"), np.Left, np.Top, New Drawing.Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                gr.DrawImage(Painter.ImageStore.pz(Painter.WorldState.FormatTurnCode(intTrade)), np.Left + 3, np.Top + 3, New Drawing.Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                gr.DrawImage(Painter.ImageStore.GetBitmap("枠特産品"), np.Left, np.Top, New Drawing.Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+                gr.DrawImage(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(intTrade)), np.Left + 3, np.Top + 3, New Drawing.Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                 CommonUtils.DrawText(gr, "売却数 " & intSell & "C", Painter.MediumFont, New Drawing.Rectangle(np.Left + 60, np.Top, np.Width - 60, 20), Color.White, Drawing.StringAlignment.Near, Drawing.StringAlignment.Center, False)
                 If intSell > 0 Then
                     CommonUtils.DrawText(gr, "売却効果 " & Painter.WorldState.GetLevelUpLabel(intTrade), Painter.MediumFont, New Drawing.Rectangle(np.Left + 60, np.Top + 20, np.Width - 60, 20), Color.White, Drawing.StringAlignment.Near, Drawing.StringAlignment.Center, False)
@@ -84,8 +84,8 @@ Partial Public Class CaptainRoomPanel
                         topicTrade = Painter.IslandCatalog.buv(ftSlot.Value8)
                         hajime = Painter.WorldState.GetStockCount(ftSlot.Value8)
 
-                        gr.DrawImage(Painter.ImageStore.pz("枠特産品"), np.Left, np.Top + 80, New Drawing.Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                        gr.DrawImage(Painter.ImageStore.pz(Painter.WorldState.FormatTurnCode(ftSlot.Value8)), np.Left + 3, np.Top + 3 + 80, New Drawing.Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                        gr.DrawImage(Painter.ImageStore.GetBitmap("枠特産品"), np.Left, np.Top + 80, New Drawing.Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+                        gr.DrawImage(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(ftSlot.Value8)), np.Left + 3, np.Top + 3 + 80, New Drawing.Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                         CommonUtils.DrawText(gr, "売却数 " & hajime & "C", Painter.MediumFont, New Drawing.Rectangle(np.Left + 60, np.Top + 80, np.Width - 60, 20), Color.White, Drawing.StringAlignment.Near, Drawing.StringAlignment.Center, False)
                         If hajime > 0 Then
                             CommonUtils.DrawText(gr, "売却効果 " & Painter.WorldState.GetLevelUpLabel(ftSlot.Value8), Painter.MediumFont, New Drawing.Rectangle(np.Left + 60, np.Top + 20 + 80, np.Width - 60, 20), Color.White, Drawing.StringAlignment.Near, Drawing.StringAlignment.Center, False)

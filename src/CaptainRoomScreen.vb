@@ -64,7 +64,7 @@ Public Class CaptainRoomScreen
                     End If
                     Labels.Add(lbTextMercenary)
 
-                    sP = New GraphicsHelpers.TextLine("建設コスト " & _counters.Value11 & " / " & Painter.WorldState.evf(_structureId, 1), sX, sY + 120, SrcPos.Width, 20)
+                    sP = New GraphicsHelpers.TextLine("建設コスト " & _counters.Value11 & " / " & Painter.WorldState.GetBuildCost(_structureId, 1), sX, sY + 120, SrcPos.Width, 20)
                     Labels.Add(sP)
                 End If
             End If
@@ -76,7 +76,7 @@ Public Class CaptainRoomScreen
             Labels.Add(sP)
 
 
-            lbText_Use = New GraphicsHelpers.TextLine("建設コスト " & _counters.Value11 & " / " & Painter.WorldState.evf(_counters.Value5, 1), sX, sY + 100, SrcPos.Width, 20)
+            lbText_Use = New GraphicsHelpers.TextLine("建設コスト " & _counters.Value11 & " / " & Painter.WorldState.GetBuildCost(_counters.Value5, 1), sX, sY + 100, SrcPos.Width, 20)
             Labels.Add(lbText_Use)
             '改修計画
         ElseIf _projectKind = GameLabels.ProjectKind._改修 AndAlso _counters.Value11 = 0 Then
@@ -93,7 +93,7 @@ Public Class CaptainRoomScreen
             End If
             Labels.Add(lbTextMercenary)
 
-            lbText_Use = New GraphicsHelpers.TextLine("改修コスト " & _counters.Value11 & " / " & Painter.WorldState.evf(_counters.Value5, _counters.Value7 + 1), sX, sY + 120, SrcPos.Width, 20)
+            lbText_Use = New GraphicsHelpers.TextLine("改修コスト " & _counters.Value11 & " / " & Painter.WorldState.GetBuildCost(_counters.Value5, _counters.Value7 + 1), sX, sY + 120, SrcPos.Width, 20)
             Labels.Add(lbText_Use)
             '改修継続中
         ElseIf _projectKind = GameLabels.ProjectKind._改修 Then
@@ -103,7 +103,7 @@ Public Class CaptainRoomScreen
             sP = New GraphicsHelpers.TextLine("改修建物 " & BD.Label, sX, sY + 80, SrcPos.Width, 20)
             Labels.Add(sP)
 
-            lbText_Use = New GraphicsHelpers.TextLine("改修コスト " & _counters.Value11 & " / " & Painter.WorldState.evf(_counters.Value5, _counters.Value7 + 1), sX, sY + 100, SrcPos.Width, 20)
+            lbText_Use = New GraphicsHelpers.TextLine("改修コスト " & _counters.Value11 & " / " & Painter.WorldState.GetBuildCost(_counters.Value5, _counters.Value7 + 1), sX, sY + 100, SrcPos.Width, 20)
             Labels.Add(lbText_Use)
         ElseIf _projectKind = GameLabels.ProjectKind._修理 Then
             Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_counters.Value5)
@@ -125,7 +125,7 @@ Public Class CaptainRoomScreen
                 lbNameChange.ForeColor = Color.White
                 lbName.Visible = True
             End If
-            lbName.Text = Painter.WorldState.evs(nameIndex) & Painter.WorldState.evq(structureId)
+            lbName.Text = Painter.WorldState.GetSlotLabel(nameIndex) & Painter.WorldState.GetBuildingName(structureId)
         End If
     End Sub
     Public Sub Open(portCode As Integer, action As GameLabels.ActionKind)
@@ -133,7 +133,7 @@ Public Class CaptainRoomScreen
         _nameIndex = 0
         _portCode = portCode
         ResetView()
-        _counters = Painter.WorldState.euy(Painter.WorldState.euw(Painter.CompanyState.igu, _portCode))
+        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.igu, _portCode))
         Me.lbStructure.Visible = False
         lbNameChange.Visible = False
         lbName.Visible = False
@@ -144,19 +144,19 @@ Public Class CaptainRoomScreen
                     lbStructure.Visible = True
                     lbStructure.Text = "建設する建物"
                     If _counters.Value11 > 0 Then
-                        _nameIndex = Painter.WorldState.evs()
+                        _nameIndex = Painter.WorldState.PickRandomSlotId()
                         UpdateShipName(_nameIndex, _structureId)
                     End If
                 Else
                     _structureId = _counters.Value5
-                    lbName.Text = Painter.WorldState.evt(_counters.Value1)
+                    lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
                 End If
             Case GameLabels.ActionKind._改修
                 _projectKind = GameLabels.ProjectKind._改修
-                lbName.Text = Painter.WorldState.evt(_counters.Value1)
+                lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
             Case GameLabels.ActionKind._修理
                 _projectKind = GameLabels.ProjectKind._修理
-                lbName.Text = Painter.WorldState.evt(_counters.Value1)
+                lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
         End Select
         UpdateInfo()
     End Sub
@@ -208,25 +208,25 @@ Public Class CaptainRoomScreen
             NS = NS + Fix(NS / 100 * (Hedges * 6))
         End If
 
-        Painter.Config.th("建設")
+        Painter.Config.PlaySound("建設")
         Select Case _projectKind
             Case GameLabels.ProjectKind._建設
                 If _counters.Value5 = 0 Then
                     Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_structureId)
                     Painter.CompanyState.fbe(_counters.Value7, BD.Rank)
-                    Painter.WorldState.evw(_counters.Value1, _structureId, _nameIndex)
+                    Painter.WorldState.SetSlotBuilding(_counters.Value1, _structureId, _nameIndex)
                 End If
-                Dim Suc As Boolean = Painter.WorldState.eve(_counters.Value1, NS, TextList)
+                Dim Suc As Boolean = Painter.WorldState.TryCompleteLevelUp(_counters.Value1, NS, TextList)
 
             Case GameLabels.ProjectKind._改修
                 If _counters.Value11 = 0 Then
                     Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_counters.Value5)
                     Painter.CompanyState.fbe(_counters.Value7, BD.Rank)
                 End If
-                Dim Suc As Boolean = Painter.WorldState.eve(_counters.Value1, NS, TextList)
+                Dim Suc As Boolean = Painter.WorldState.TryCompleteLevelUp(_counters.Value1, NS, TextList)
 
             Case GameLabels.ProjectKind._修理
-                Painter.WorldState.evu(_counters.Value1, NS, TextList)
+                Painter.WorldState.ApplyRepair(_counters.Value1, NS, TextList)
         End Select
 
         Dim SkillTextList As New Collection
@@ -253,18 +253,18 @@ Public Class CaptainRoomScreen
     Private Sub lbStructure_MouseClick(sender As Object, e As MouseEventArgs) Handles lbStructure.MouseClick
         Dim StructureNum As Integer = 0
         Dim sText As String = "どの建物を建設しますか?"
-        Dim SelectList As ArrayList = Painter.WorldState.evk(_counters.Value1)
+        Dim SelectList As ArrayList = Painter.WorldState.GetAvailableRecipes(_counters.Value1)
         Dim ListTitle As String = "建設可能リスト"
         If PromptChoiceList(sText, SelectList, ListTitle, StructureNum, Nothing, "") Then
             _structureId = StructureNum
-            _nameIndex = Painter.WorldState.evs()
+            _nameIndex = Painter.WorldState.PickRandomSlotId()
             Me.UpdateInfo()
             UpdateShipName(_nameIndex, _structureId)
             Me.DrawPortInfo(_structureId)
         End If
     End Sub
     Private Sub lbNameChange_MouseClick(sender As Object, e As MouseEventArgs) Handles lbNameChange.MouseClick
-        _nameIndex = Painter.WorldState.evs()
+        _nameIndex = Painter.WorldState.PickRandomSlotId()
         Me.UpdateShipName(_nameIndex, _structureId)
     End Sub
 End Class

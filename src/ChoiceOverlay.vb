@@ -345,7 +345,7 @@ Partial Public Class ChoiceOverlay
                     bg.Dispose()
                 End With
             Else
-                Gra.DrawImage(Painter.ImageStore.pz(_backgroundKey), area.Left, area.Top, area, GraphicsUnit.Pixel)
+                Gra.DrawImage(Painter.ImageStore.GetBitmap(_backgroundKey), area.Left, area.Top, area, GraphicsUnit.Pixel)
             End If
 
 
@@ -408,7 +408,7 @@ Partial Public Class ChoiceOverlay
                     str.Dispose()
                 End With
             Else
-                Gra.DrawImage(Painter.ImageStore.pz(_backgroundKey), 0, 0, New Rectangle(0, 0, DisplayBox.Width, DisplayBox.Height), GraphicsUnit.Pixel)
+                Gra.DrawImage(Painter.ImageStore.GetBitmap(_backgroundKey), 0, 0, New Rectangle(0, 0, DisplayBox.Width, DisplayBox.Height), GraphicsUnit.Pixel)
             End If
 
             If drawHeader = True Then

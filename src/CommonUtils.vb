@@ -5,7 +5,18 @@ Imports System.Runtime.InteropServices
 Module CommonUtils
     Private sharedRandom As New System.Random
 
-    Public Declare Ansi Sub MoveMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef p0 As Byte, ByRef p1 As Byte, ByVal p2 As Integer)
+    ' kernel32のRtlMoveMemoryの代わり(Monoには無い): 同じ呼び出し形のまま、p1からp0へp2バイトを写す(cpblk)
+    Public Delegate Sub MoveMemoryHandler(ByRef p0 As Byte, ByRef p1 As Byte, ByVal p2 As Integer)
+    Public ReadOnly MoveMemory As MoveMemoryHandler = CreateMoveMemory()
+    Private Function CreateMoveMemory() As MoveMemoryHandler
+        Dim byteRef As Type = GetType(Byte).MakeByRefType()
+        Dim dm As New System.Reflection.Emit.DynamicMethod("MoveMemory", Nothing, {byteRef, byteRef, GetType(Integer)}, GetType(CommonUtils).Module)
+        Dim il As System.Reflection.Emit.ILGenerator = dm.GetILGenerator()
+        For Each op As System.Reflection.Emit.OpCode In {System.Reflection.Emit.OpCodes.Ldarg_0, System.Reflection.Emit.OpCodes.Ldarg_1, System.Reflection.Emit.OpCodes.Ldarg_2, System.Reflection.Emit.OpCodes.Cpblk, System.Reflection.Emit.OpCodes.Ret}
+            il.Emit(op)
+        Next
+        Return CType(dm.CreateDelegate(GetType(MoveMemoryHandler)), MoveMemoryHandler)
+    End Function
 
     Public Function CreateBitmap(width As Integer, height As Integer) As Bitmap
         Dim bmp As New Bitmap(width, height)

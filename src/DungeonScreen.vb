@@ -1,7 +1,9 @@
 Partial Public Class DungeonScreen
 
     Private WithEvents Disp As PictureBox
-    Private Declare Sub mouse_event Lib "USER32.DLL" Alias "mouse_event" (ByVal dwFlags As Integer, ByVal dx As Integer, ByVal dy As Integer, ByVal cButtons As Integer, ByVal dwExtraInfo As Integer)
+    Private Shared Sub mouse_event(ByVal dwFlags As Integer, ByVal dx As Integer, ByVal dy As Integer, ByVal cButtons As Integer, ByVal dwExtraInfo As Integer)
+        GraphicsHelpers.ReleaseMouseAtCursor(dwFlags)
+    End Sub
     '左ボタンを放す
     Private Const MOUSEEVENTF_LEFTUP As Integer = &H4
     '左ボタンを押す
@@ -55,7 +57,7 @@ Partial Public Class DungeonScreen
 
             With member
                 Dim faceKey As String = "kg" & .Level.ToString("000")
-                grp.DrawImage(Painter.ImageStore.GetImage(faceKey), New Rectangle(baseX + 2, baseY + 2, 50, 50), New Rectangle(0, 0, 192, 192), GraphicsUnit.Pixel)
+                grp.DrawImage(Painter.ImageStore.GetBitmap(faceKey), New Rectangle(baseX + 2, baseY + 2, 50, 50), New Rectangle(0, 0, 192, 192), GraphicsUnit.Pixel)
 
                 Dim hp As New GraphicsHelpers.TextLine("HP value / " & member(0), .Experience, baseX + 52, baseY, 148, 16)
                 ' This is the percentage of .Experience against member(0), computed as a Double.
@@ -77,7 +79,7 @@ Partial Public Class DungeonScreen
                 ' exploration. The icons are spaced 20 px apart.
                 For i As Integer = 0 To 6
                     If .IsFlagSet(i) = True Then
-                        grp.DrawImage(Painter.ImageStore.GetImage("sick" & i), baseX + 52 + sickCount * 20 + 0, baseY + 32, New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
+                        grp.DrawImage(Painter.ImageStore.GetBitmap("sick" & i), baseX + 52 + sickCount * 20 + 0, baseY + 32, New Rectangle(0, 0, 20, 20), GraphicsUnit.Pixel)
                         sickCount += 1
                     End If
                 Next
@@ -96,7 +98,7 @@ Partial Public Class DungeonScreen
     End Sub
 
     Private Sub DrawScreen(ByRef grp As Graphics)
-        grp.DrawImage(Painter.ImageStore.GetImage(DungeonImageName), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
+        grp.DrawImage(Painter.ImageStore.GetBitmap(DungeonImageName), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
 
         Call Me.DrawStatus(grp)
 
@@ -210,7 +212,7 @@ Partial Public Class DungeonScreen
         Dim testChara As UnitRecord = CType(Me.members(CommonUtils.NextRandom(1, Me.members.Count)), UnitRecord)
         Dim enemyList As Collection = Painter.IslandCatalog.GetEnemyList()
         Call Me.DrawScreen(grp)
-        Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Trap, testChara.Level, baseEvent, restCount, Nothing)
+        Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Skill, testChara.Level, baseEvent, restCount, Nothing)
         Me.Disp.Refresh()
         System.Threading.Thread.Sleep(310)
         Application.DoEvents()
@@ -276,7 +278,7 @@ Partial Public Class DungeonScreen
             If anime > 0 Then
                 For xx As Integer = 1 To anime
                     Call Me.DrawScreen(grp)
-                    Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Trap, testChara.Level, baseEvent, xx, Nothing)
+                    Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Skill, testChara.Level, baseEvent, xx, Nothing)
                     Me.Disp.Refresh()
                     System.Threading.Thread.Sleep(waittime)
                     Application.DoEvents()
@@ -286,7 +288,7 @@ Partial Public Class DungeonScreen
                 Select Case baseEvent
                     Case GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.BowShot2, GameLabels.TrapKind.BowShot3
                         Call Me.DrawScreen(grp)
-                        Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Trap, testChara.Level, baseEvent, 10, Nothing)
+                        Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Skill, testChara.Level, baseEvent, 10, Nothing)
                         Me.Disp.Refresh()
                         System.Threading.Thread.Sleep(100)
                         Application.DoEvents()
@@ -329,7 +331,7 @@ Partial Public Class DungeonScreen
                     anime = 9
                     For xx As Integer = 1 To anime
                         Call Me.DrawScreen(grp)
-                        Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Trap, testChara.Level, baseEvent, xx, Nothing)
+                        Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Skill, testChara.Level, baseEvent, xx, Nothing)
                         Me.Disp.Refresh()
                         System.Threading.Thread.Sleep(10)
                         Application.DoEvents()
@@ -522,7 +524,7 @@ Partial Public Class DungeonScreen
                 For xx As Integer = 0 To 6
                     Call Me.DrawScreen(gx)
 
-                    Call Painter.DrawSkillEffects(gx, Me.members, Me.stats, xx, (xx + 1) Mod 2, Painter.DrawMode.Walk, 0, GameLabels.TrapKind.None, 0, Nothing)
+                    Call Painter.DrawSkillEffects(gx, Me.members, Me.stats, xx, (xx + 1) Mod 2, Painter.DrawMode.Default, 0, GameLabels.TrapKind.None, 0, Nothing)
                     Me.Disp.Refresh()
                     System.Threading.Thread.Sleep(Wari)
                     Application.DoEvents()
@@ -548,7 +550,7 @@ Partial Public Class DungeonScreen
                         ' start at 1.
                         Dim w As UnitRecord = CType(Me.members(1), UnitRecord)
                         Call Me.DrawScreen(gx)
-                        Call Painter.DrawSkillEffects(gx, Me.members, Me.stats, 6, 0, Painter.DrawMode.Discovery, w.Level, GameLabels.TrapKind.None, 0, Nothing)
+                        Call Painter.DrawSkillEffects(gx, Me.members, Me.stats, 6, 0, Painter.DrawMode.Defense, w.Level, GameLabels.TrapKind.None, 0, Nothing)
 
                         Me.Disp.Refresh()
                         System.Threading.Thread.Sleep(300)
@@ -631,7 +633,7 @@ Partial Public Class DungeonScreen
                     For xx As Integer = 7 To 14
                         Call Me.DrawScreen(gx)
 
-                        Call Painter.DrawSkillEffects(gx, Me.members, Me.stats, xx, (xx + 1) Mod 2, Painter.DrawMode.Walk, 0, GameLabels.TrapKind.None, 0, Nothing)
+                        Call Painter.DrawSkillEffects(gx, Me.members, Me.stats, xx, (xx + 1) Mod 2, Painter.DrawMode.Default, 0, GameLabels.TrapKind.None, 0, Nothing)
                         Me.Disp.Refresh()
                         System.Threading.Thread.Sleep(Wari)
                         Application.DoEvents()

@@ -158,12 +158,12 @@ Partial Public Class EconomyState
     End Property
 
     Public Sub AddGold(value As Integer, Optional log As Boolean = True)
-        If log = True Then Painter.Config.PlayEffect("お金")
+        If log = True Then Painter.Config.PlaySound("お金")
         mGold.Increase(value)
     End Sub
 
     Public Sub RemoveGold(value As Integer, Optional log As Boolean = True)
-        If log = True Then Painter.Config.PlayEffect("お金")
+        If log = True Then Painter.Config.PlaySound("お金")
         mGold.Decrease(value)
     End Sub
 

@@ -4,25 +4,25 @@ Option Strict On
 ''' Effects are numbered 1 to 21. The value 0 is not a named member.
 ''' </summary>
 Public Enum EffectType
-    Effect01 = 1
-    Effect02 = 2
-    Effect03 = 3
-    Effect04 = 4
-    Effect05 = 5
-    Effect06 = 6
-    Effect07 = 7
-    Effect08 = 8
-    Effect09 = 9
-    Effect10 = 10
-    Effect11 = 11
-    Effect12 = 12
-    Effect13 = 13
-    Effect14 = 14
-    Effect15 = 15
-    Effect16 = 16
-    Effect17 = 17
-    Effect18 = 18
-    Effect19 = 19
-    Effect20 = 20
-    Effect21 = 21
+    Normal = 1
+    Critical = 2
+    SureHit = 3
+    DoubleHit = 4
+    TripleHit = 5
+    QuadHit = 6
+    AllTargets = 7
+    Preemptive = 8
+    BurnAttack = 9
+    StaggerAttack = 10
+    ParalyzeAttack = 11
+    DeathAttack = 12
+    BlindAttack = 13
+    WeakenAttack = 14
+    FragileAttack = 15
+    SleepAttack = 16
+    Drain = 17
+    MinimumDamage = 18
+    Growth = 19
+    RowAttack = 20
+    ColumnAttack = 21
 End Enum

@@ -319,7 +319,7 @@ Partial Public Class FleetPanel
         ' image is copied back over R, wiping earlier text before the 50-alpha black tint.
         Using G As Graphics = Graphics.FromImage(Me.Display.Image)
             '背景
-            G.DrawImage(Painter.ImageStore.pz(_imageKey), R.Left, R.Top, R, GraphicsUnit.Pixel)
+            G.DrawImage(Painter.ImageStore.GetBitmap(_imageKey), R.Left, R.Top, R, GraphicsUnit.Pixel)
 
             Dim e As GraphicsHelpers.TextLine
             '情報
@@ -355,7 +355,7 @@ Partial Public Class FleetPanel
         ' Fixed box at (20, 205), 200x200.
         Using G As Graphics = Drawing.Graphics.FromImage(Me.Display.Image)
             '背景
-            G.DrawImage(Painter.ImageStore.pz(_imageKey), PPX, PPY, New Rectangle(PPX, PPY, PWidth, PHeight), GraphicsUnit.Pixel)
+            G.DrawImage(Painter.ImageStore.GetBitmap(_imageKey), PPX, PPY, New Rectangle(PPX, PPY, PWidth, PHeight), GraphicsUnit.Pixel)
             CommonUtils.OverlayColorOnGraphics(G, New Point(PPX, PPY), New Size(PWidth, PHeight), Color.Black, 50)
 
             'テキスト
@@ -399,7 +399,7 @@ Partial Public Class FleetPanel
         Using g As Graphics = Graphics.FromImage(Me.Display.Image)
             ' Copies the background at matching coordinates over the whole display, removing
             ' all earlier drawing.
-            g.DrawImage(Painter.ImageStore.pz(Me._imageKey), 0, 0, New Rectangle(0, 0, Me.Display.Width, Me.Display.Height), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap(Me._imageKey), 0, 0, New Rectangle(0, 0, Me.Display.Width, Me.Display.Height), GraphicsUnit.Pixel)
             Painter.DrawStatusBar(g, "")
         End Using
 
@@ -540,8 +540,8 @@ Partial Public Class FleetPanel
                 .Location = New Point(PX, 560 + i * 20)
                 .CanvasSize = New Size(60, 15)
                 .Offset = New Point(0, i * 15)
-                .SetMainImage(Painter.ImageStore.pz("メンバーリストbase"))
-                .SetHoverImage(Painter.ImageStore.pz("メンバーリストover"))
+                .SetMainImage(Painter.ImageStore.GetBitmap("メンバーリストbase"))
+                .SetHoverImage(Painter.ImageStore.GetBitmap("メンバーリストover"))
                 .Visible = VisibleObserver
                 .Tag = i
                 AddHandler .MouseClick, AddressOf MemberListLeft_MouseClick
@@ -555,8 +555,8 @@ Partial Public Class FleetPanel
                 .CanvasSize = New Size(60, 15)
                 ' Continues the left list's offsets: three rows of 15 px end at 45.
                 .Offset = New Point(0, i * 15 + 45)
-                .SetMainImage(Painter.ImageStore.pz("メンバーリストbase"))
-                .SetHoverImage(Painter.ImageStore.pz("メンバーリストover"))
+                .SetMainImage(Painter.ImageStore.GetBitmap("メンバーリストbase"))
+                .SetHoverImage(Painter.ImageStore.GetBitmap("メンバーリストover"))
                 .Visible = VisibleObserver
                 .Tag = i
                 AddHandler .MouseClick, AddressOf MemberListRight_MouseClick

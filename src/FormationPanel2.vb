@@ -54,11 +54,11 @@ Public Class FormationPanel2
         Using g As Graphics = Graphics.FromImage(Dispose.Image)
             ' Repaints the background over the grid so the previous formation is erased before
             ' the new one is drawn.
-            g.DrawImage(Painter.ImageStore.GetImage("編成"), X, Y, New Rectangle(X - 1, Y - 1, ((minusX + marginX) * 5) + 2 - marginX, ((minusY + marginY) * 5) + 2 - marginY), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap("編成"), X, Y, New Rectangle(X - 1, Y - 1, ((minusX + marginX) * 5) + 2 - marginX, ((minusY + marginY) * 5) + 2 - marginY), GraphicsUnit.Pixel)
             CommonUtils.DrawBorder(g, New Rectangle(X - 1, Y - 1, ((minusX + marginX) * 5) + 2 - marginX, ((minusY + marginY) * 5) + 2 - marginY), 1, Color.White)
 
             ' Clears the 400 by 60 area that holds up to three 20 px label rows.
-            g.DrawImage(Painter.ImageStore.GetImage("編成"), X1, Y1, New Rectangle(X1, Y1, X2, H), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap("編成"), X1, Y1, New Rectangle(X1, Y1, X2, H), GraphicsUnit.Pixel)
 
             ' PartyID 0 leaves only the empty grid and a blank label area.
             If PartyID > 0 Then 'パーティデータ
@@ -154,7 +154,7 @@ Public Class FormationPanel2
         Using g As Graphics = Graphics.FromImage(Dispose.Image)
             ' Repaints the whole 1120 by 630 background, wiping the previous list area and
             ' grid.
-            g.DrawImage(Painter.ImageStore.GetImage("編成"), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap("編成"), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
         End Using
 
 
@@ -213,7 +213,7 @@ Public Class FormationPanel2
 
 
         Using g As Graphics = Graphics.FromImage(img)
-            g.DrawImage(Painter.ImageStore.GetImage("編成"), 0, 0, New Rectangle(0, 0, img.Width, img.Height), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap("編成"), 0, 0, New Rectangle(0, 0, img.Width, img.Height), GraphicsUnit.Pixel)
         End Using
 
 
@@ -237,7 +237,7 @@ Public Class FormationPanel2
             ' 21 visible rows of 21 px take 441 px.
             .VisibleRows = 21
 
-            .SetScrollBackImage(Painter.ImageStore.GetImage("スクロール"))
+            .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
 
             .Visible = False
         End With

@@ -1,5 +1,19 @@
 Public Class EmptyBase
 
+    ''' <summary>
+    ''' サウンドデータ読込み: starts the sound library and registers the BGM (looping) and SE by
+    ''' the names the screens play. The sound files are not shipped, so the sounds are silent.
+    ''' </summary>
+    Public Function FmodSoundInstall() As Boolean
+        Fmod.Init()
+        For Each name As String In {"島", "航海", "戦闘", "探索"}
+            Fmod.CreateSound(name, True)
+        Next
+        For Each name As String In {"お金", "剣攻撃", "槍攻撃", "弓攻撃", "モンスター攻撃", "罠地雷", "罠警報", "罠混乱", "罠眠りガス", "罠呪い", "罠落石", "罠召還", "罠トラバサミ", "作成", "建設"}
+            Fmod.CreateSound(name, False)
+        Next
+        Return Fmod.Initialized
+    End Function
 End Class
 Module DataSeeder
     ''' <summary>

@@ -1464,8 +1464,8 @@ TMP_NEXT:
                 tData01.NextText = tData02.Capacity & "%"
                 tData01.NextText = tData02.Cooldown
                 tData01.NextText = tData02.Reserve
-                tData05 = Painter.WorldState.euy(.Value5)
-                tData01.NextText = Painter.WorldState.exq(tData05.Value2)
+                tData05 = Painter.WorldState.FindSlot(.Value5)
+                tData01.NextText = Painter.WorldState.GetUnitName(tData05.Value2)
                 If tData02.IsLocked Then
                     tData01.NextText = GetTreasureName(.Value4)
                 Else
@@ -1502,8 +1502,8 @@ TMP_NEXT:
                                 tData01.NextText = tData02.Label
                                 tData01.NextText = tData02.Value2 & "J"
                                 tData01.NextText = tData04.Label
-                                tData05 = Painter.WorldState.euy(tData04.Value5)
-                                tData01.NextText = Painter.WorldState.exq(tData05.Value2)
+                                tData05 = Painter.WorldState.FindSlot(tData04.Value5)
+                                tData01.NextText = Painter.WorldState.GetUnitName(tData05.Value2)
                                 tData01.NextText = tData02.Value1
                                 GoTo TMP_SETOK
                             End If
@@ -1640,7 +1640,7 @@ TMP_SETOK:
                 tData02.NextText = .Third
                 tData02.NextText = .Fourth
                 tData02.NextText = .Fifth
-                tData02.NextText = Painter.WorldState.eyf(.Second)
+                tData02.NextText = Painter.WorldState.GetArenaName(.Second)
                 tData02.NextText = "各季節" & 5 - .Third + 4 & "Turn目"
                 tData02.NextText = DescribeReward(.Second, .Third)
                 tResult.Add(tData02)

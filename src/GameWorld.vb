@@ -296,7 +296,7 @@ Public Class GameWorld
         ElseIf cb >= 6 Then
         Else
 
-            Dim yu As ExtendedCounters = Painter.WorldState.euy(Painter.WorldState.euw(gu, lv))
+            Dim yu As ExtendedCounters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(gu, lv))
             Select Case t
                 Case GameLabels.ProjectKind.狩猟
                     Dim wp As TenFieldRecord = Painter.IslandCatalog.buq(Painter.Expedition.cjq(yu.Value1))
@@ -835,15 +835,15 @@ Public Class GameWorld
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.WorldState.eyg & "か、さすがだな"
+                            ret &= vbCrLf & Painter.WorldState.GetTotalQuantity & "か、さすがだな"
                         Else
-                            ret &= vbCrLf & Painter.WorldState.eyg & "か、さすがね"
+                            ret &= vbCrLf & Painter.WorldState.GetTotalQuantity & "か、さすがね"
                         End If
                     Else
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.WorldState.eyg & "か、まだまだだな"
+                            ret &= vbCrLf & Painter.WorldState.GetTotalQuantity & "か、まだまだだな"
                         Else
-                            ret &= vbCrLf & Painter.WorldState.eyg & "か、まだまだね"
+                            ret &= vbCrLf & Painter.WorldState.GetTotalQuantity & "か、まだまだね"
                         End If
                     End If
 
@@ -864,15 +864,15 @@ Public Class GameWorld
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.WorldState.eum & "か、さすがだな"
+                            ret &= vbCrLf & Painter.WorldState.CountActive & "か、さすがだな"
                         Else
-                            ret &= vbCrLf & Painter.WorldState.eum & "か、さすがね"
+                            ret &= vbCrLf & Painter.WorldState.CountActive & "か、さすがね"
                         End If
                     Else
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.WorldState.eum & "か、まだまだだな"
+                            ret &= vbCrLf & Painter.WorldState.CountActive & "か、まだまだだな"
                         Else
-                            ret &= vbCrLf & Painter.WorldState.eum & "か、まだまだね"
+                            ret &= vbCrLf & Painter.WorldState.CountActive & "か、まだまだね"
                         End If
                     End If
 
@@ -884,15 +884,15 @@ Public Class GameWorld
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & "合計Lv" & Painter.WorldState.evx & "か、さすがだな"
+                            ret &= vbCrLf & "合計Lv" & Painter.WorldState.SumCompletedLevels & "か、さすがだな"
                         Else
-                            ret &= vbCrLf & "合計Lv" & Painter.WorldState.evx & "か、さすがね"
+                            ret &= vbCrLf & "合計Lv" & Painter.WorldState.SumCompletedLevels & "か、さすがね"
                         End If
                     Else
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & "合計Lv" & Painter.WorldState.evx & "か、まだまだだな"
+                            ret &= vbCrLf & "合計Lv" & Painter.WorldState.SumCompletedLevels & "か、まだまだだな"
                         Else
-                            ret &= vbCrLf & "合計Lv" & Painter.WorldState.evx & "か、まだまだね"
+                            ret &= vbCrLf & "合計Lv" & Painter.WorldState.SumCompletedLevels & "か、まだまだね"
                         End If
                     End If
 
@@ -910,15 +910,15 @@ Public Class GameWorld
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.WorldState.exp & "島か、さすがだな"
+                            ret &= vbCrLf & Painter.WorldState.CountEarning & "島か、さすがだな"
                         Else
-                            ret &= vbCrLf & Painter.WorldState.exp & "島か、さすがね"
+                            ret &= vbCrLf & Painter.WorldState.CountEarning & "島か、さすがね"
                         End If
                     Else
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.WorldState.exp & "島か、まだまだだな"
+                            ret &= vbCrLf & Painter.WorldState.CountEarning & "島か、まだまだだな"
                         Else
-                            ret &= vbCrLf & Painter.WorldState.exp & "島か、まだまだだね"
+                            ret &= vbCrLf & Painter.WorldState.CountEarning & "島か、まだまだだね"
                         End If
                     End If
 
@@ -1254,7 +1254,7 @@ Public Class GameWorld
                 End If
 
             Case GameLabels.AchievementStat.狩猟
-                If Painter.WorldState.eyg >= c_value Then
+                If Painter.WorldState.GetTotalQuantity >= c_value Then
                     ret = True
                 End If
 
@@ -1272,12 +1272,12 @@ Public Class GameWorld
                 End If
 
             Case GameLabels.AchievementStat.建設
-                If Painter.WorldState.eum >= c_value Then
+                If Painter.WorldState.CountActive >= c_value Then
                     ret = True
                 End If
 
             Case GameLabels.AchievementStat.強行
-                If Painter.WorldState.evx >= c_value Then
+                If Painter.WorldState.SumCompletedLevels >= c_value Then
                     ret = True
                 End If
 
@@ -1292,7 +1292,7 @@ Public Class GameWorld
                 End If
 
             Case GameLabels.AchievementStat.探索
-                If Painter.WorldState.exp >= c_value Then
+                If Painter.WorldState.CountEarning >= c_value Then
                     ret = True
                 End If
 
@@ -1323,20 +1323,20 @@ Public Class GameWorld
                     End If
                     If check = True Then
                         Select Case sk_id
-                            Case EffectType.遠隔, EffectType.範囲, EffectType.暗闇
+                            Case EffectType.RowAttack, EffectType.ColumnAttack, EffectType.BlindAttack
                                 check = False
                         End Select
                         Select Case pro.Stat17
                             Case GameLabels.EquipmentKind.木工, GameLabels.EquipmentKind.剥製
-                                If sk_id = EffectType.遠隔 Then
+                                If sk_id = EffectType.RowAttack Then
                                     check = True
                                 End If
                             Case GameLabels.EquipmentKind.採取, GameLabels.EquipmentKind.漁業
-                                If sk_id = EffectType.範囲 Then
+                                If sk_id = EffectType.ColumnAttack Then
                                     check = True
                                 End If
                             Case GameLabels.EquipmentKind.製作, GameLabels.EquipmentKind.調理
-                                If sk_id = EffectType.暗闇 Then
+                                If sk_id = EffectType.BlindAttack Then
                                     check = True
                                 End If
                         End Select
@@ -1388,29 +1388,29 @@ Public Class GameWorld
     Private Function GetEffectDescription(ByVal sk As EffectType) As String
         Dim ret As String = ""
         Select Case sk
-            Case EffectType.火傷
+            Case EffectType.BurnAttack
                 ret = "モンスターが14％の確率で火傷になる"
-            Case EffectType.吸収
+            Case EffectType.Drain
                 ret = "与えたダメージの25%を回復"
-            Case EffectType.暗闇
+            Case EffectType.BlindAttack
                 ret = "モンスターが16％の確率で暗闇になる"
-            Case EffectType.強打
+            Case EffectType.MinimumDamage
                 ret = "命中したら1+Lv*2のダメージを保障"
-            Case EffectType.密殺
+            Case EffectType.DeathAttack
                 ret = "モンスターが4％の確率で即死する"
-            Case EffectType.氷
+            Case EffectType.StaggerAttack
                 ret = "モンスターが8％の確率で氷になる"
-            Case EffectType.麻痺
+            Case EffectType.ParalyzeAttack
                 ret = "モンスターが12％の確率で麻痺になる"
-            Case EffectType.遠隔
+            Case EffectType.RowAttack
                 ret = "最前列のモンスターにダメージ"
-            Case EffectType.範囲
+            Case EffectType.ColumnAttack
                 ret = "後方のモンスターにもダメージ"
-            Case EffectType.会心
+            Case EffectType.Critical
                 ret = "モンスターに12%の確率で会心攻撃"
-            Case EffectType.即死
+            Case EffectType.DeathAttack
                 ret = ""
-            Case EffectType.乱れ
+            Case EffectType.Growth
                 ret = "(Lv*3)%アップ"
         End Select
         Return ret
@@ -1441,7 +1441,7 @@ Public Class GameWorld
                         '通常
                         Dim en As EffectType = .Iron
                         Select Case en
-                            Case EffectType.乱れ
+                            Case EffectType.Growth
                                 Dim add As New Row(6)
                                 add.SetText(0, 0)
                                 add.SetText(1, sk.Name & " Lv" & (.Food + 1))
@@ -1451,7 +1451,7 @@ Public Class GameWorld
                                 add.SetText(5, GetEffectDescription(en))
                                 add.SetText(6, sk.Id)
                                 ret.Add(add)
-                            Case EffectType.強打
+                            Case EffectType.MinimumDamage
                                 Dim add As New Row(6)
                                 add.SetText(0, 0)
                                 add.SetText(1, sk.Name & " Lv" & (.Food + 1))
@@ -1637,7 +1637,7 @@ Public Class GameWorld
             If mn.GetBonus(i) > 0 Then
                 add.SetText(0, add.GetText(0) & GetSkillName(mn.GetBonus(i)) & " Lv" & GetSkillLevel(id, mn.GetBonus(i)))
                 Dim sk As ItemData = Painter.IslandCatalog.bvh(mn.GetBonus(i))
-                If sk.Id = EffectType.乱れ Then
+                If sk.Id = EffectType.Growth Then
                     add.SetText(1, "攻撃力 " & sk.Durability & " WP " & (sk.Rarity + (sk.ItemLevel * GetSkillLevel(id, mn.GetBonus(i)))))
                 Else
                     add.SetText(1, "攻撃力 " & (sk.Durability + (sk.Price * GetSkillLevel(id, mn.GetBonus(i)))) & " WP " & (sk.Rarity + (sk.ItemLevel * GetSkillLevel(id, mn.GetBonus(i)))))
@@ -1670,21 +1670,21 @@ Public Class GameWorld
                             '追加で条件チェック
                             '戦闘補正スキル（モンスター、特定部位）
                             Select Case .Id
-                                Case EffectType.遠隔, EffectType.範囲, EffectType.暗闇
+                                Case EffectType.RowAttack, EffectType.ColumnAttack, EffectType.BlindAttack
                                     check = False
                             End Select
 
                             Select Case pro.Stat17
                                 Case GameLabels.EquipmentKind.木工, GameLabels.EquipmentKind.剥製
-                                    If .Id = EffectType.遠隔 Then
+                                    If .Id = EffectType.RowAttack Then
                                         check = True
                                     End If
                                 Case GameLabels.EquipmentKind.採取, GameLabels.EquipmentKind.漁業
-                                    If .Id = EffectType.範囲 Then
+                                    If .Id = EffectType.ColumnAttack Then
                                         check = True
                                     End If
                                 Case GameLabels.EquipmentKind.製作, GameLabels.EquipmentKind.調理
-                                    If .Id = EffectType.暗闇 Then
+                                    If .Id = EffectType.BlindAttack Then
                                         check = True
                                     End If
                             End Select
@@ -1769,7 +1769,7 @@ Public Class GameWorld
                     If check = False Then
                         Dim skl As ItemData = Painter.IslandCatalog.bvh(.Iron)     '１件のスキル
                         Dim se As EffectType = .Iron       '発動効果
-                        If se = EffectType.乱れ Then
+                        If se = EffectType.Growth Then
                             Dim add As New Row(5)
                             add.SetText(0, 0)
                             add.SetText(1, skl.Name & " Lv" & .Food)
@@ -1778,7 +1778,7 @@ Public Class GameWorld
                             add.SetText(4, GetEffectDescription(se))
                             add.SetText(5, skl.Id)
                             ret.Add(add)
-                        ElseIf se = EffectType.強打 Then
+                        ElseIf se = EffectType.MinimumDamage Then
                             Dim add As New Row(5)
                             add.SetText(0, 0)
                             add.SetText(1, skl.Name & " Lv" & .Food)
@@ -2039,7 +2039,7 @@ Public Class GameWorld
     Public Function GetBuildMenu(ByVal s_id As Integer) As ArrayList
         Dim ret As New ArrayList
 
-        Dim yut As ExtendedCounters = Painter.WorldState.euy(s_id)
+        Dim yut As ExtendedCounters = Painter.WorldState.FindSlot(s_id)
 
         For Each lta As VitalStats In itemList
             With lta
@@ -2116,7 +2116,7 @@ Public Class GameWorld
     Public Function GetUpgradeMenu(ByVal s_id As Integer) As ArrayList
         Dim ret As New ArrayList
 
-        Dim yut As ExtendedCounters = Painter.WorldState.euy(s_id)
+        Dim yut As ExtendedCounters = Painter.WorldState.FindSlot(s_id)
 
         For Each lta As VitalStats In itemList
             With lta
@@ -3238,7 +3238,7 @@ Public Class GameWorld
                 If .IsUnlocked OrElse .IsHardcore Then
                     add.SetText(0, pro.Label)
                     If .IsUnlocked = False Then
-                        add.SetText(1, Painter.WorldState.exq(pro.Stat20))
+                        add.SetText(1, Painter.WorldState.GetUnitName(pro.Stat20))
                     End If
                     add.SetText(2, .Health)
                     ret.Add(add)

@@ -1,5 +1,19 @@
 Partial Public Module GraphicsHelpers
-    Declare Function DestroyIcon Lib "User32" Alias "DestroyIcon" (ByVal hicon As IntPtr) As Boolean
+    ' User32 の DestroyIcon は Mono にないので、アイコンのハンドルはガベージコレクタに任せる
+    Public Function DestroyIcon(ByVal hicon As IntPtr) As Boolean
+        Return True
+    End Function
+
+    ' User32 の mouse_event (カーソル位置での左ボタンの押下と解放) の代わり。Mono にはないので、
+    ' 解放の分として、カーソルの下のコントロールが握っているマウスのキャプチャを放させる。
+    Public Sub ReleaseMouseAtCursor(ByVal dwFlags As Integer)
+        If (dwFlags And &H4) = 0 OrElse Form.ActiveForm Is Nothing Then Exit Sub
+        Dim c As Control = Form.ActiveForm
+        Do While c IsNot Nothing
+            c.Capture = False
+            c = c.GetChildAtPoint(c.PointToClient(Cursor.Position))
+        Loop
+    End Sub
 
     ''' <summary>
     ''' Each Row holds a key in column 0 and a count in column 1, both read back with CInt. Only the

@@ -110,7 +110,7 @@ Public Class MainForm
 
             'ゲームデータ読込み
             cTitle.SetProgress("ゲームデータ読み込み")
-            Painter.IslandCatalog.Open("体験版　王国見聞録Ⅲ")
+            Painter.IslandCatalog.LoadGameData("体験版　王国見聞録Ⅲ")
 
         End If
 

@@ -138,7 +138,7 @@ Partial Public Class MapView
             ' Same background copy as in mA港画面_アイテム描画, but with the "tcmove" image for the
             ' pointer-over look.
             cg.DrawImage(Me.Disp.Image, 0, 0, New Rectangle(cb.Left, cb.Top, 40, 40), GraphicsUnit.Pixel)
-            cg.DrawImage(Painter.ImageStore.GetImage("tcmove" & bHavItem(bNO).ToString("00")), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+            cg.DrawImage(Painter.ImageStore.GetBitmap("tcmove" & bHavItem(bNO).ToString("00")), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
         Finally
             If Not cg Is Nothing Then CType(cg, IDisposable).Dispose()
         End Try
@@ -156,7 +156,7 @@ Partial Public Class MapView
         Try
             ' Puts back the normal "tc" image over the map background.
             cg.DrawImage(Me.Disp.Image, 0, 0, New Rectangle(cb.Left, cb.Top, 40, 40), GraphicsUnit.Pixel)
-            cg.DrawImage(Painter.ImageStore.GetImage("tc" & bHavItem(bNO).ToString("00")), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+            cg.DrawImage(Painter.ImageStore.GetBitmap("tc" & bHavItem(bNO).ToString("00")), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
         Finally
             If Not cg Is Nothing Then CType(cg, IDisposable).Dispose()
         End Try
@@ -173,7 +173,7 @@ Partial Public Class MapView
         cPRO = CType(bHavItem(bNO), GameLabels.ActionKind)
         ' This is the tile under the pointer, taken from bSelectedShip as set by the hover
         ' handler. It is not the ship slot held in cSelectedFacility.
-        cPORT = Painter.WorldState.GetTileCounters(Painter.WorldState.GetTileId(Painter.CompanyState.CurrentIsland, bSelectedShip))
+        cPORT = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, bSelectedShip))
 
         '後始末
         Dim iP As Boolean = False
@@ -191,10 +191,10 @@ Partial Public Class MapView
                 ' Departing needs no duplicate product on the island and a product set for every
                 ' building. Duplicates block departure outright; unset products only ask for
                 ' confirmation.
-                If Painter.WorldState.HasDuplicateProduct(Painter.CompanyState.CurrentIsland) = False AndAlso Painter.WorldState.AllProductsSet(Painter.CompanyState.CurrentIsland) = True Then
+                If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.CurrentIsland) = False AndAlso Painter.WorldState.HasNoBlockingShipment(Painter.CompanyState.CurrentIsland) = True Then
                     fStarting.Redraw()
                 Else
-                    If Painter.WorldState.HasDuplicateProduct(Painter.CompanyState.CurrentIsland) = True Then
+                    If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.CurrentIsland) = True Then
                         ShowConfirm("島で同じ交易品が生産されています" & ControlChars.CrLf & _
                                             "どちらかを変更してください", False)
                     Else
@@ -214,13 +214,13 @@ Partial Public Class MapView
                 ' Otherwise the facility type decides which screen opens.
                 If cPORT.Value5 = 0 Then
                     Dim io As Integer
-                    io = Painter.WorldState.GetTilePrice(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType))
+                    io = Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType))
                     ' Buying needs gold at least equal to the price; exactly the price is enough.
                     If io <= Painter.CompanyState.Gold Then
                         If ShowConfirm("このタイルを購入しますか？" & ControlChars.CrLf & _
                                         "購入金額" & io & "J", True) Then
-                            Painter.CompanyState.SubtractGold(Painter.WorldState.GetTilePrice(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType)), True)
-                            Painter.WorldState.BuyTile(cPORT.Value1)
+                            Painter.CompanyState.SubtractGold(Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType)), True)
+                            Painter.WorldState.Activate(cPORT.Value1)
                             Me.Redraw(False)
                         Else
                             iP = True
@@ -247,12 +247,12 @@ Partial Public Class MapView
                     ElseIf Not cPORT.Flag1 Then
                         Dim io As Integer
                         Dim cMSG As String
-                        io = Painter.WorldState.GetUpgradeCost(cPORT.Value1)
+                        io = Painter.WorldState.GetSlotTotalCost(cPORT.Value1)
                         cMSG = "購入には" & io & "Jかかります"
                         If Painter.CompanyState.Gold >= io Then
                             If ShowConfirm(cMSG & ControlChars.CrLf _
                                             & "購入しますか?", True) Then
-                                Painter.WorldState.Upgrade(cPORT.Value1)
+                                Painter.WorldState.TryFinishSlotBuild(cPORT.Value1)
                                 Me.Redraw(False)
                             Else
                                 iP = True
@@ -269,11 +269,11 @@ Partial Public Class MapView
                 ' this island and terrain.
                 If cPORT.Value5 = 0 Then
                     Dim s As Integer
-                    s = Painter.WorldState.GetTilePrice(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType))
+                    s = Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType))
                     If ShowConfirm("このタイルを売却しますか？" & ControlChars.CrLf & _
                                         "売却金額" & s & "J", True) Then
-                        Painter.CompanyState.AddGold(Painter.WorldState.GetTilePrice(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType)), True)
-                        Painter.WorldState.SellTile(cPORT.Value1)
+                        Painter.CompanyState.AddGold(Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType)), True)
+                        Painter.WorldState.Deactivate(cPORT.Value1)
                         Me.Redraw(False)
                     Else
                         iP = True
@@ -311,7 +311,7 @@ Partial Public Class MapView
             Case GameLabels.ActionKind.Demolish
                 Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
                 If ShowConfirm(cREC.Label & "を解体しますか？", True) Then
-                    Painter.WorldState.Demolish(cPORT.Value1)
+                    Painter.WorldState.ResetSlot(cPORT.Value1)
                     Me.Redraw(False)
                 Else
                     iP = True
@@ -531,13 +531,13 @@ Partial Public Class MapView
             ' The second argument picks the cursor image variant: 0 for Copy, 1 for Move, and 2
             ' for None or any other effect.
             If e.Effect = DragDropEffects.Copy Then
-                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(.RecordName), 0, 50, False, False)
+                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(.RecordName), 0, 50, False, False)
             ElseIf e.Effect = DragDropEffects.Move Then
-                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(.RecordName), 1, 50, False, False)
+                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(.RecordName), 1, 50, False, False)
             ElseIf e.Effect = DragDropEffects.None Then
-                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(.RecordName), 2, 50, False, False)
+                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(.RecordName), 2, 50, False, False)
             Else
-                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(.RecordName), 2, 50, False, False)
+                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(.RecordName), 2, 50, False, False)
             End If
 
             cPICB = New Cursor(cPICo.Handle)
@@ -559,7 +559,7 @@ Partial Public Class MapView
             cPRO = Painter.FleetState.GetShip(Painter.FleetState.GetShipId(cSelectedFacility))
             Dim cPICo As Icon
             With Painter.IslandCatalog.GetShipType(cPRO.Attack)
-                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(.RecordName), 2, 50, False, False)
+                cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(.RecordName), 2, 50, False, False)
                 cPICB = New Cursor(cPICo.Handle)
                 Cursor.Current = cPICB
                 GraphicsHelpers.DestroyIcon(cPICo.Handle)
@@ -607,7 +607,7 @@ Partial Public Class MapView
                     cGRA.DrawImage(Me.Disp.Image, 0, 0, New Rectangle(.Left, .Top, 40, 40), GraphicsUnit.Pixel)
                     ' The image key is "tc" plus the two-digit action code, so code 7 gives
                     ' "tc07". The hover variant for that code is "tcmove07".
-                    cGRA.DrawImage(Painter.ImageStore.GetImage("tc" & bHavItem(bLOOP).ToString("00")), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+                    cGRA.DrawImage(Painter.ImageStore.GetBitmap("tc" & bHavItem(bLOOP).ToString("00")), 0, 0, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
                 Finally
                     If Not cGRA Is Nothing Then CType(cGRA, IDisposable).Dispose()
                 End Try
@@ -626,7 +626,7 @@ Partial Public Class MapView
         ' All state is initialized before the first Redraw, which reads it. The opening scene then
         ' plays over the port.
         Painter.CompanyState.Initialize()
-        Painter.WorldState.Initialize()
+        Painter.WorldState.LoadWorldState()
         Painter.Expedition.Initialize()
         Painter.FleetState.Initialize()
         Painter.Finance.Initialize()
@@ -641,7 +641,7 @@ Partial Public Class MapView
         ' panel on top of it.
         Using cGRA As Graphics = Graphics.FromImage(Me.Disp.Image)
             With cGRA
-                .DrawImage(Painter.ImageStore.GetImage("埠頭"), 0, 0, New Rectangle(0, 0, Me.Disp.Width, Me.Disp.Height), GraphicsUnit.Pixel)
+                .DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(0, 0, Me.Disp.Width, Me.Disp.Height), GraphicsUnit.Pixel)
                 Painter.DrawStatusBar(cGRA, "")
                 Me.mB港画面_描画_区画(cGRA)
                 Painter.DrawIslandPanel(cGRA, Painter.CompanyState.CurrentIsland, bZEROPT, bZEROPY, "")
@@ -671,7 +671,7 @@ Partial Public Class MapView
         Dim bLOOP As Integer
         For bLOOP = 0 To Me.cpFleet.Count - 1
             ' Tile indices are 1-based. Squares with no tile are left showing the background.
-            If Painter.WorldState.HasTile(Painter.CompanyState.CurrentIsland, bLOOP + 1) Then
+            If Painter.WorldState.HasSlot(Painter.CompanyState.CurrentIsland, bLOOP + 1) Then
                 Painter.DrawTile(cg, Painter.CompanyState.CurrentIsland, bLOOP + 1, Me.cpFleet(bLOOP), "埠頭", 0)
             End If
         Next
@@ -710,11 +710,11 @@ Partial Public Class MapView
             ' Redraws only when the pointer moves to a different tile, so moving within one square
             ' does no work.
             If bSelectedShip <> i Then
-                If Painter.WorldState.HasTile(Painter.CompanyState.CurrentIsland, i) = True Then
+                If Painter.WorldState.HasSlot(Painter.CompanyState.CurrentIsland, i) = True Then
                     '//消去して
                     Me.mA港画面_霧解除()
                     '//借りて
-                    cbi = Painter.WorldState.GetTileActions(Painter.CompanyState.CurrentIsland, i)
+                    cbi = Painter.WorldState.BuildAvailableActions(Painter.CompanyState.CurrentIsland, i)
                     '//描画
                     If cbi.Count > 0 Then
                         mA港画面_アイテム描画(cbi, i)
@@ -733,7 +733,7 @@ Partial Public Class MapView
                             '//出力元
                             cGRA.DrawImage(cACT, 0, 0, New Rectangle(.Left, .Top, .Width, .Height), GraphicsUnit.Pixel)
                             cACT.Dispose()
-                            Painter.DrawTileInfo(cGRA, Painter.WorldState.GetTileId(Painter.CompanyState.CurrentIsland, bSelectedShip), 0, 0)
+                            Painter.DrawTileInfo(cGRA, Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, bSelectedShip), 0, 0)
                         End Using
                         .Refresh()
                         .Visible = True
@@ -1025,7 +1025,7 @@ Partial Public Class MapView
 
     Private Sub fArena_Finished() Handles fArena.Finished
         Me.Redraw(False)
-        Painter.Config.PlayBgm("島")
+        Painter.Config.FmodSoundBgmStart("島")
     End Sub
     Private Sub fArena_ResultShowing() Handles fArena.ResultShowing
         RaiseEvent Refreshed()

@@ -163,7 +163,7 @@ Public Class MarketForm
                     Money = Money + .Quantity * fd1.Value5
                     ' The current port is stored with the loaded cargo.
                     Painter.FleetState.LoadCargo(.ShipId, .SlotNo, .ItemCode, .Quantity, Painter.CompanyState.CurrentPort, 0)
-                    Painter.WorldState.RecordPurchase(.GoodsId, .Quantity)
+                    Painter.WorldState.SubtractSlotValue(.GoodsId, .Quantity)
                 End If
             End With
         Next
@@ -208,7 +208,7 @@ Public Class MarketForm
 
         ' The panel is repainted from the background before darkening. Drawing over the old
         ' text would otherwise stack overlays and text.
-        gr.DrawImage(Painter.ImageStore.GetImage("商店街"), 20, 55, New Rectangle(20, 55, 200, 60), GraphicsUnit.Pixel)
+        gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 20, 55, New Rectangle(20, 55, 200, 60), GraphicsUnit.Pixel)
         Call CommonUtils.OverlayColorOnGraphics(gr, New Point(20, 55), New Size(200, 60), Color.Black, 50)
 
         CommonUtils.DrawText(gr, "合計金額　" & CType(Money, String) & "J", Painter.MediumFont, New Rectangle(21, 56, 198, 20), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -258,7 +258,7 @@ Public Class MarketForm
                     ' PersonListSelect with level gains and PersonListCantSell with entries
                     ' for the report.
                     Painter.FleetState.UnloadCargo(.ShipId, .SlotNo, .SellCount)
-                    Painter.WorldState.RecordSale(.ItemCode, .SellCount, PersonListSelect, PersonListCantSell)
+                    Painter.WorldState.ApplyRankRewards(.ItemCode, .SellCount, PersonListSelect, PersonListCantSell)
 
                 End If
             End With
@@ -267,7 +267,7 @@ Public Class MarketForm
         Settle = New Collection
         ' The bonus is tried only while SaleBonusUsed is clear, the ailment is absent, and the
         ' seeded roll from 1 to 100 is 15 or less.
-        If Not Painter.WorldState.SaleBonusUsed AndAlso Not Painter.Finance.HasAilment(1, GameLabels.StatusAilment.交渉術) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeed()) <= 15 Then
+        If Not Painter.WorldState.IsActive AndAlso Not Painter.Finance.HasAilment(1, GameLabels.StatusAilment.交渉術) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeed()) <= 15 Then
             ' For example, a 1000J sale becomes 1200J. CInt rounds half to even, so 1003J
             ' times 1.2, which is 1203.6, becomes 1204J.
             Money = CInt(Money * 1.2)
@@ -280,7 +280,7 @@ Public Class MarketForm
         Settle.Add(fg1, , 1)
         ' The flag is set whether or not the roll succeeded, so the roll happens only once
         ' while the flag stays set.
-        Painter.WorldState.SaleBonusUsed = True
+        Painter.WorldState.IsActive = True
 
         If PersonListSelect.Count > 0 Then
             For Each fg3 In PersonListSelect
@@ -305,7 +305,7 @@ Public Class MarketForm
         ' The credited amount already includes any bonus, and the lifetime and report totals
         ' use that same amount.
         Painter.CompanyState.AddMoney(Money, True)
-        Painter.WorldState.AddSoldWeight(Painter.CompanyState.CurrentPort, WeightSum)
+        Painter.WorldState.SetFacilityLevel(Painter.CompanyState.CurrentPort, WeightSum)
         Painter.CompanyState.AddLifetimeStat(GameLabels.LifetimeStat.売却額, Money)
         Painter.CompanyState.AddReportMetric(GameLabels.ReportMetric.売却額, Money)
         Painter.CompanyState.AddReportMetric(GameLabels.ReportMetric.売却重量, WeightSum)
@@ -315,7 +315,7 @@ Public Class MarketForm
         Honin = New Collection
         ' The right-hand column of the popup comes from the entries RecordSale could not
         ' apply.
-        Painter.WorldState.BuildSaleReport(PersonListCantSell, Honin)
+        Painter.WorldState.AddUnlockMessages(PersonListCantSell, Honin)
 
         ShowResults(Settle, Honin)
 
@@ -338,7 +338,7 @@ Public Class MarketForm
 
         MoneySum = 0
         '今回のアイテム売却重量
-        fg2 = Painter.WorldState.GetSellWeightLimit(Painter.CompanyState.CurrentPort)
+        fg2 = Painter.WorldState.GetCounters(Painter.CompanyState.CurrentPort)
 
         Dim pc As StockEntry
         Dim pers As ProfileRecord
@@ -370,7 +370,7 @@ Public Class MarketForm
             End If
         End If
 
-        gr.DrawImage(Painter.ImageStore.GetImage("商店街"), 20, 55, New Rectangle(20, 55, 200, 60), GraphicsUnit.Pixel)
+        gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 20, 55, New Rectangle(20, 55, 200, 60), GraphicsUnit.Pixel)
         Call CommonUtils.OverlayColorOnGraphics(gr, New Point(20, 55), New Size(200, 60), Color.Black, 50)
         fg1 = New TextLine("売却重量　value/" & CType(fg2.Value4, String) & "kg", WeightSum, 21, 56, 198, 20)
 
@@ -402,14 +402,14 @@ Public Class MarketForm
             ' before anything is bought.
             Call Painter.AddMenuEntry(Ward, CType(fg1.Value4 - fg1.Value6, String) & "C", "")
             Call Painter.AddMenuEntry(Ward, CType(fg1.Value7, String) & "kg", "")
-            Call Painter.AddMenuEntry(Ward, CType(Painter.WorldState.GetShopStock(fg1.Value3), String) & "S", "")
+            Call Painter.AddMenuEntry(Ward, CType(Painter.WorldState.GetStockCount(fg1.Value3), String) & "S", "")
 
             ' cnt stays 1, so row n is drawn at Y + 2 + 15 × n.
             Dim cnt As Integer = 1 : Dim ypos As Integer = 0
-            gr.DrawImage(Painter.ImageStore.GetImage("商店街"), GoodsPoint(No).X, GoodsPoint(No).Y, New Rectangle(GoodsPoint(No).X, GoodsPoint(No).Y, 100, 100), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), GoodsPoint(No).X, GoodsPoint(No).Y, New Rectangle(GoodsPoint(No).X, GoodsPoint(No).Y, 100, 100), GraphicsUnit.Pixel)
             Call CommonUtils.OverlayColorOnGraphics(gr, New Point(GoodsPoint(No).X, GoodsPoint(No).Y), New Size(100, 100), Color.Black, 50)
-            gr.DrawImage(Painter.ImageStore.GetImage("枠特産品"), GoodsPoint(No).X, GoodsPoint(No).Y, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-            gr.DrawImage(Painter.ImageStore.GetImage(Painter.WorldState.GetImageKey(pers.RecordId)), GoodsPoint(No).X + 3, GoodsPoint(No).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap("枠特産品"), GoodsPoint(No).X, GoodsPoint(No).Y, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(pers.RecordId)), GoodsPoint(No).X + 3, GoodsPoint(No).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
             Dim fg As LabelHolder
 
             For Each fg In Ward
@@ -449,12 +449,12 @@ Public Class MarketForm
             pers = Painter.IslandCatalog.GetItem(fg1.ItemCode)
 
 
-            gr.DrawImage(Painter.ImageStore.GetImage("商店街"), MemberImg(NUM).X, MemberImg(NUM).Y, New Rectangle(MemberImg(NUM).X, MemberImg(NUM).Y, 100, 100), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), MemberImg(NUM).X, MemberImg(NUM).Y, New Rectangle(MemberImg(NUM).X, MemberImg(NUM).Y, 100, 100), GraphicsUnit.Pixel)
 
             Call CommonUtils.OverlayColorOnGraphics(gr, New Point(MemberImg(NUM).X, MemberImg(NUM).Y), New Size(100, 100), Color.Black, 50)
 
-            gr.DrawImage(Painter.ImageStore.GetImage("枠特産品"), MemberImg(NUM).X, MemberImg(NUM).Y, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-            gr.DrawImage(Painter.ImageStore.GetImage(Painter.WorldState.GetImageKey(pers.RecordId)), MemberImg(NUM).X + 3, MemberImg(NUM).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap("枠特産品"), MemberImg(NUM).X, MemberImg(NUM).Y, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(pers.RecordId)), MemberImg(NUM).X + 3, MemberImg(NUM).Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
 
 
             CommonUtils.DrawText(gr, CType(fg1.SellPrice, String) & "J", Painter.BodyFont, New RectangleF(MemberImg(NUM).X + 3, MemberImg(NUM).Y + 1, 96, 15), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -497,7 +497,7 @@ Public Class MarketForm
 
         Dim Top As Integer = 20
 
-        gr.DrawImage(Painter.ImageStore.GetImage("商店街"), 20 - Top, 150, New Rectangle(20 - Top, 150, 200 + Top, 150), GraphicsUnit.Pixel)
+        gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 20 - Top, 150, New Rectangle(20 - Top, 150, 200 + Top, 150), GraphicsUnit.Pixel)
 
         If NUM >= 0 Then
 
@@ -532,7 +532,7 @@ Public Class MarketForm
         ' = 40 + 420 = 460.
         Dim Xpos As Integer = 40 + (210 * (TopPosition - 1))
 
-        gr.DrawImage(Painter.ImageStore.GetImage("商店街"), Xpos, 430, New Rectangle(Xpos, 430, 200, 150), GraphicsUnit.Pixel)
+        gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), Xpos, 430, New Rectangle(Xpos, 430, 200, 150), GraphicsUnit.Pixel)
 
         Painter.DrawShipCard(gr, NUM, Xpos, 430, 0, "", GoodsPopImg, 0, Nothing)
 
@@ -590,7 +590,7 @@ Public Class MarketForm
             ' The slot row y of 430 matches the y at which CallDispCargoSlots redraws the
             ' cards.
             GoodsPopImg = Painter.FleetState.GetCargoSlots(430)
-            shopGoods = Painter.WorldState.GetShopGoods()
+            shopGoods = Painter.WorldState.BuildCurrentOffers()
             Me.lbAllSell.Visible = False
         Else
             persons = Painter.FleetState.GetSellableStock()
@@ -601,7 +601,7 @@ Public Class MarketForm
 
         Using gr As Graphics = Graphics.FromImage(Me.Display.Image)
 
-            gr.DrawImage(Painter.ImageStore.GetImage("商店街"), 0, 0, New Rectangle(0, 0, Me.Display.Width, Me.Display.Height), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 0, 0, New Rectangle(0, 0, Me.Display.Width, Me.Display.Height), GraphicsUnit.Pixel)
 
 
             Call Painter.DrawStatusBar(gr, "")
@@ -904,7 +904,7 @@ Public Class MarketForm
                     ShopPictureClick = True
                     Me.selectPos = -1
 
-                    ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(Painter.WorldState.GetImageKey(selectGoods)), 2, 48, False, False)
+                    ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(selectGoods)), 2, 48, False, False)
 
                     gc = New Cursor(ic.Handle)
 
@@ -989,7 +989,7 @@ Public Class MarketForm
                     End With
                 Next
 
-                Dim txt As String = Painter.WorldState.GetImageKey(selectGoods)
+                Dim txt As String = Painter.WorldState.FormatTurnCode(selectGoods)
                 Dim fg2 As CounterGroup = CType(shopGoods("ID" & CType(Me.selectBox, String)), CounterGroup)
                 Dim pers As ProfileRecord = Painter.IslandCatalog.GetItem(fg2.Value3)
 
@@ -1006,18 +1006,18 @@ Public Class MarketForm
                     Dim fg5 As GameLabels.RoomType = CType(gb2.Kind, GameLabels.RoomType)
                     If fg5 = GameLabels.RoomType.商品 Then
                         If pers.Morale < 100 Then
-                            ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(txt), 1, 48, False, False)
+                            ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(txt), 1, 48, False, False)
 
                         Else
-                            ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(txt), 2, 48, False, False)
+                            ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(txt), 2, 48, False, False)
 
                         End If
                     Else
-                        ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(txt), 1, 48, False, False)
+                        ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(txt), 1, 48, False, False)
 
                     End If
                 Else
-                    ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetImage(txt), 2, 48, False, False)
+                    ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(txt), 2, 48, False, False)
                 End If
 
                 cr = New Cursor(ic.Handle)
@@ -1174,7 +1174,7 @@ Public Class MarketForm
     Private Sub ExitClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles InitLabel.MouseClick
         Using gr As Graphics = Graphics.FromImage(Me.Display.Image)
 
-            gr.DrawImage(Painter.ImageStore.GetImage("商店街"), 0, 0, New Rectangle(0, 0, Me.Display.Width, Me.Display.Height), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 0, 0, New Rectangle(0, 0, Me.Display.Width, Me.Display.Height), GraphicsUnit.Pixel)
 
             Call Painter.DrawStatusBar(gr, "")
 
@@ -1233,7 +1233,7 @@ Public Class MarketForm
     Private Sub lbALLSELL_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles lbAllSell.MouseClick
         Using gr As Graphics = Graphics.FromImage(Me.Display.Image)
 
-            gr.DrawImage(Painter.ImageStore.GetImage("商店街"), 0, 0, New Rectangle(0, 0, Me.Display.Width, Me.Display.Height), GraphicsUnit.Pixel)
+            gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 0, 0, New Rectangle(0, 0, Me.Display.Width, Me.Display.Height), GraphicsUnit.Pixel)
 
             Call Painter.DrawStatusBar(gr, "")
 

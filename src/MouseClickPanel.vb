@@ -12,8 +12,8 @@ Public Class MouseClickPanel
     Private Const MOUSEEVENTF_RIGHTUP As Integer = 16
     Private Const MOUSEEVENTF_RIGHTDOWN As Integer = 8
 
-    <DllImport("USER32.DLL", EntryPoint:="mouse_event")>
     Private Shared Sub mouse_event(dwFlags As Integer, dx As Integer, dy As Integer, cButtons As Integer, dwExtraInfo As Integer)
+        GraphicsHelpers.ReleaseMouseAtCursor(dwFlags)
     End Sub
 
     Public Sub New(display As PictureBox)

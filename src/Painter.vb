@@ -38,6 +38,7 @@ Module Painter
     Public Const AutoRefresh As Boolean = True
 
     Public Items As FileHelper = New FileHelper
+    Public DataFile As FileHelper = New FileHelper
     Public ImageStore As ImageCache = New ImageCache
     Public Config As ConfigData = New ConfigData
     Public LocalText As ReportBuilder = New ReportBuilder
@@ -191,7 +192,7 @@ Module Painter
 
             ' counters.Value2 selects a 40-pixel row of the 天気 strip, counting from 1: 3 reads
             ' from y 80.
-            Dim counters As ProfileCounters = WorldState.exr(islandId)
+            Dim counters As ProfileCounters = WorldState.GetCounters(islandId)
 
             Dim island As UnitRecord2 = IslandCatalog.FindWeapon(islandId)
             Dim guilds As Collection = IslandCatalog.GuildList
@@ -266,8 +267,8 @@ Module Painter
                 End If
             End If
 
-            CommonUtils.DrawText(g, WorldState.exh(islandId), BoldHeadingFont, New RectangleF(x + 320, y + 210, 25, 25), Color.White, StringAlignment.Near, StringAlignment.Center, False)
-            CommonUtils.DrawText(g, WorldState.exi(islandId), BoldHeadingFont, New RectangleF(x + 320, y + 235, 25, 25), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            CommonUtils.DrawText(g, WorldState.CountMerchants(islandId), BoldHeadingFont, New RectangleF(x + 320, y + 210, 25, 25), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+            CommonUtils.DrawText(g, WorldState.CountSales(islandId), BoldHeadingFont, New RectangleF(x + 320, y + 235, 25, 25), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
         End If
 
@@ -443,7 +444,7 @@ Module Painter
                     Case Else
                         ' When exk returns False, the slot is shown as a buyout target. Its
                         ' buy price appears only when IsClaimed returns True for its site.
-                        If WorldState.exk(current.Value5, False) = True Then
+                        If WorldState.CanPlace(current.Value5, False) = True Then
                             If kind = GameLabels.FacilityType.Arena Then
                                 If Expedition.IsRankUnlocked = True Then
                                     ' During a tournament turn, entries are listed for the
@@ -741,7 +742,7 @@ Module Painter
                         End If
 
                         '単価
-                        CommonUtils.DrawText(g, WorldState.ewz(.ito, rank, .itt) & "J", MediumFont, New RectangleF(slotX, slotY + 32, 50, 16), GetStatusColor(.ito), StringAlignment.Far, StringAlignment.Center, False)
+                        CommonUtils.DrawText(g, WorldState.CalculateSalePrice(.ito, rank, .itt) & "J", MediumFont, New RectangleF(slotX, slotY + 32, 50, 16), GetStatusColor(.ito), StringAlignment.Far, StringAlignment.Center, False)
 
                     Else
 
@@ -1305,9 +1306,9 @@ Module Painter
                 Dim title As String = WorldState.DescribeRequest(.Attribute03, .Attribute06, .Attribute10)
                 CommonUtils.DrawText(g, title, MediumFont, New RectangleF(0, 0, 250, 18), Color.White, StringAlignment.Near, StringAlignment.Center, False)
                 If hideFee = False Then
-                    detail = "配達先 " & WorldState.exq(.Attribute05) & vbCrLf & "期限" & .Attribute04 & "turn　手数料" & .Attribute11 & "J"
+                    detail = "配達先 " & WorldState.GetUnitName(.Attribute05) & vbCrLf & "期限" & .Attribute04 & "turn　手数料" & .Attribute11 & "J"
                 Else
-                    detail = "配達先 " & WorldState.exq(.Attribute05) & vbCrLf & "期限" & .Attribute04 & "turn"
+                    detail = "配達先 " & WorldState.GetUnitName(.Attribute05) & vbCrLf & "期限" & .Attribute04 & "turn"
                 End If
                 CommonUtils.DrawText(g, detail, BodyFont, New RectangleF(0, 0 + 20, 250, 36), Color.White, StringAlignment.Near, StringAlignment.Center, False)
             Else
@@ -1343,7 +1344,7 @@ Module Painter
 
                 CommonUtils.DrawText(g, text, MediumFont, New RectangleF(0, 0, 250, 18), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
-                detail = "依頼先 " & WorldState.exq(.Attribute05) & vbCrLf & "期限なし　手数料なし"
+                detail = "依頼先 " & WorldState.GetUnitName(.Attribute05) & vbCrLf & "期限なし　手数料なし"
                 CommonUtils.DrawText(g, detail, BodyFont, New RectangleF(0, 0 + 20, 250, 36), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
             End If

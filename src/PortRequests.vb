@@ -27,7 +27,7 @@ Partial Public Class PortRequests : Inherits ChoiceOverlay
             .LiveUpdate = False
             .RowHeight = 21
             .VisibleRows = 21
-            .SetScrollBackImage(Painter.ImageStore.GetImage("スクロール"))
+            .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
             .Visible = False
         End With
         Me.DisplayBox.Controls.Add(Me.cList)

@@ -33,7 +33,7 @@ Partial Public Class ProxyGatherPanel
             ' 21 rows of 21 px make the visible list 441 px tall.
             .VisibleRows = 21
 
-            .SetScrollBackImage(Painter.ImageStore.GetImage("スクロール"))
+            .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
             .Visible = False
         End With
         DisplayBox.Controls.Add(cList)

@@ -380,7 +380,7 @@ Public Class SaveLoadMenu
 
         myBitmap.SetResolution(96.012!, 96.012!)
         Using myGraphics As Graphics = Graphics.FromImage(myBitmap)
-            myGraphics.DrawImage(Painter.ImageStore.GetImage("埠頭"), 0, 0, New Rectangle(0, 0, myBitmap.Width, myBitmap.Height), GraphicsUnit.Pixel)
+            myGraphics.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(0, 0, myBitmap.Width, myBitmap.Height), GraphicsUnit.Pixel)
 
         End Using
 
@@ -431,7 +431,7 @@ Public Class SaveLoadMenu
                 .IsLocked = False
                 .AllowSorting = False
                 .VisibleRows = 24
-                .SetScrollBackImage(Painter.ImageStore.GetImage("スクロール"))
+                .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
             End With
 
             Call cBaseGraphic.Controls.Add(cList)

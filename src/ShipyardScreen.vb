@@ -244,7 +244,7 @@ Partial Public Class ShipyardScreen
             .LiveUpdate = False
             .RowHeight = 21
             .VisibleRows = 21
-            .SetScrollBackImage(Painter.ImageStore.pz("スクロール"))
+            .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
             .Visible = False
         End With
         DisplayBox.Controls.Add(cList)
@@ -349,9 +349,9 @@ Partial Public Class ShipyardScreen
         Using newCanvas As Graphics = Graphics.FromImage(DisplayBox.Image)
             Select Case currentAction
                 Case GameLabels.ActionKind.購入
-                    newCanvas.DrawImage(Painter.ImageStore.pz("造船所"), 400, 380, New Rectangle(400, 380, 200, 150), GraphicsUnit.Pixel)
+                    newCanvas.DrawImage(Painter.ImageStore.GetBitmap("造船所"), 400, 380, New Rectangle(400, 380, 200, 150), GraphicsUnit.Pixel)
                 Case GameLabels.ActionKind.売却
-                    newCanvas.DrawImage(Painter.ImageStore.pz("造船所"), 210, 55, New Rectangle(210, 55, 200, 150), GraphicsUnit.Pixel)
+                    newCanvas.DrawImage(Painter.ImageStore.GetBitmap("造船所"), 210, 55, New Rectangle(210, 55, 200, 150), GraphicsUnit.Pixel)
             End Select
         End Using
         DisplayBox.Refresh()

@@ -82,7 +82,7 @@ Partial Public Class ShopPanel
         End If
         ' 総重量を取得
         Dim sumKg% = 0, sumPrice% = 0
-        Dim counters As ProfileCounters = Painter.WorldState.exr(Painter.CompanyState.igu)
+        Dim counters As ProfileCounters = Painter.WorldState.GetCounters(Painter.CompanyState.igu)
         For Each tem As StockEntry In Me.entries
             With tem
                 ' Only entries with a discard count above zero add weight and price.
@@ -105,7 +105,7 @@ Partial Public Class ShopPanel
         End If
 
         ' 表示
-        g.DrawImage(Painter.ImageStore.pz("商店街"), 20, 55, New Rectangle(20, 55, 200, 60), GraphicsUnit.Pixel)
+        g.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 20, 55, New Rectangle(20, 55, 200, 60), GraphicsUnit.Pixel)
         ' 枠表示
         CommonUtils.OverlayColorOnGraphics(g, New Point(20, 55), New Size(200, 60), Color.Black, 50)
 
@@ -153,11 +153,11 @@ Partial Public Class ShopPanel
             With Me.positions(key)
                 ' Repaint the shop background under the cell first, so old text and the hover
                 ' border are overwritten rather than stacked.
-                e.DrawImage(Painter.ImageStore.pz("商店街"), .X, .Y, New Rectangle(.X, .Y, 100, 100), GraphicsUnit.Pixel)
+                e.DrawImage(Painter.ImageStore.GetBitmap("商店街"), .X, .Y, New Rectangle(.X, .Y, 100, 100), GraphicsUnit.Pixel)
                 CommonUtils.OverlayColorOnGraphics(e, New Point(.X, .Y), New Size(100, 100), Color.Black, 50)
-                e.DrawImage(Painter.ImageStore.pz("枠特産品"), .X, .Y, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+                e.DrawImage(Painter.ImageStore.GetBitmap("枠特産品"), .X, .Y, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
                 ' 特産品画像
-                e.DrawImage(Painter.ImageStore.pz(Painter.WorldState.ewx(que.RecordId)), .X + 3, .Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                e.DrawImage(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(que.RecordId)), .X + 3, .Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                 ' 基礎情報記入
                 ' 価格
                 CommonUtils.DrawText(e, view.ivp & "J", Painter.BodyFont, New RectangleF(.X + 3, .Y + 1, 100 - 4, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
@@ -187,7 +187,7 @@ Partial Public Class ShopPanel
     ''' <param name="key">ピクチャ参照キー</param>
     Private Sub DrawDetail(ByRef e As Graphics, Optional ByVal key% = -1)
         ' The detail area is always cleared, so key -1 just blanks it.
-        e.DrawImage(Painter.ImageStore.pz("商店街"), 20, 300, New Rectangle(20, 300, 200, 150), GraphicsUnit.Pixel)
+        e.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 20, 300, New Rectangle(20, 300, 200, 150), GraphicsUnit.Pixel)
         ' ホバー中の場合のみ
         If key >= 0 Then
             Try
@@ -212,7 +212,7 @@ Partial Public Class ShopPanel
         Me.lbAllSell.Visible = True
 
         Using g = Graphics.FromImage(Me.DisplayBox.Image)
-            g.DrawImage(Painter.ImageStore.pz("商店街"), 0, 0, New Rectangle(0, 0, Me.DisplayBox.Width, Me.DisplayBox.Height), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 0, 0, New Rectangle(0, 0, Me.DisplayBox.Width, Me.DisplayBox.Height), GraphicsUnit.Pixel)
 
             Painter.DrawStatusBar(g, "")
 
@@ -319,7 +319,7 @@ Partial Public Class ShopPanel
         ' コレクション内全て
         Using g = Graphics.FromImage(Me.DisplayBox.Image)
             ' This is a full repaint because every cell's count changes.
-            g.DrawImage(Painter.ImageStore.pz("商店街"), 0, 0, New Rectangle(0, 0, Me.DisplayBox.Width, Me.DisplayBox.Height), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap("商店街"), 0, 0, New Rectangle(0, 0, Me.DisplayBox.Width, Me.DisplayBox.Height), GraphicsUnit.Pixel)
 
             Painter.DrawStatusBar(g, "")
 

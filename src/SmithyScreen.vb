@@ -76,7 +76,7 @@ Partial Public Class SmithyScreen
             .LiveUpdate = False
             .RowHeight = 21
             .VisibleRows = 21
-            .SetScrollBackImage(Painter.ImageStore.pz("スクロール"))
+            .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
             .Visible = False
         End With
         DisplayBox.Controls.Add(cList)
@@ -91,7 +91,7 @@ Partial Public Class SmithyScreen
     ''' <summary>選択処理</summary>
     Private Sub OnChoiceSelected() Handles MyBase.ChoiceSelected
         Dim message As String = ""
-        Painter.Config.th("作成")
+        Painter.Config.PlaySound("作成")
         Select Case currentAction
             Case GameLabels.ActionKind.修理
                 Dim i As Integer = cList.GetCellTextByHeader(cList.CheckedRowIndex, "ID")

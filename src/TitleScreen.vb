@@ -72,8 +72,8 @@ Public Class TitleScreen
         'ファイルを開く
         Dim Filepath As String = Application.StartupPath & "\Data\title.yrt"
         Dim fc As Boolean
-        If Painter.DataFile.pl(Filepath) = True Then
-            Dim i As Byte() = Painter.DataFile.pq(Filepath)
+        If Painter.DataFile.FileExists(Filepath) = True Then
+            Dim i As Byte() = Painter.DataFile.ReadAllBytes(Filepath)
             Dim o() As Byte = CommonUtils.ExtractAdjustedBytes(i, 0, i.Length - 1)
             Dim Image As Bitmap = CommonUtils.BitmapFromBytes(o)
             ' The form is sized to the image, and every control below uses fixed pixel positions
@@ -303,7 +303,7 @@ Public Class TitleScreen
     End Sub
     Private Sub btsTest_Stop() Handles cPlay.LeftClicked
         ' This is the sound test: each left click plays one fixed effect.
-        Painter.Effects.th("お金")
+        Painter.Config.PlaySound("お金")
     End Sub
     Private Sub btsTest_Play(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cPlay.MouseClick
     End Sub

@@ -32,10 +32,10 @@ Public Class VoyageMapView
         ' Source and destination rectangles coincide, so this erases the top row: 300 px, room for
         ' 5 icons. The lower strip erases 780 px, room for 13 cards.
         rct = New Rectangle(x, w, y * 5, 50)
-        g.DrawImage(Painter.ImageStore.pz("埠頭"), x, w, rct, GraphicsUnit.Pixel)
+        g.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), x, w, rct, GraphicsUnit.Pixel)
 
         rct = New Rectangle(x, w + 60, y * 13, 56)
-        g.DrawImage(Painter.ImageStore.pz("埠頭"), x, w + 60, rct, GraphicsUnit.Pixel)
+        g.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), x, w + 60, rct, GraphicsUnit.Pixel)
 
         If isid > 0 Then
             Dim clm As Collection
@@ -44,14 +44,14 @@ Public Class VoyageMapView
             Dim atr As CounterGroup
             Dim tx As Integer, ty As Integer
 
-            clm = Painter.WorldState.exj(isid)
+            clm = Painter.WorldState.GetRankedTargets(isid)
             i = 0
             For Each sc As PairStats In clm
-                g.DrawImage(Painter.ImageStore.pz("h" & sc.LeftValue), x + y * i, w, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                g.DrawImage(Painter.ImageStore.GetBitmap("h" & sc.LeftValue), x + y * i, w, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                 i += 1
             Next
 
-            sccl = Painter.WorldState.euq(isid, True)
+            sccl = Painter.WorldState.BuildActiveOffers(isid, True)
             '船表示
             If sccl.Count > 0 Then
                 For i = 1 To sccl.Count
@@ -59,8 +59,8 @@ Public Class VoyageMapView
 
                     tx = x + (i - 1) * y
                     ty = w + 60
-                    g.DrawImage(Painter.ImageStore.pz("枠特産品"), tx, ty, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                    g.DrawImage(Painter.ImageStore.pz(Painter.WorldState.ewx(atr.Value3)), tx + 3, ty + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                    g.DrawImage(Painter.ImageStore.GetBitmap("枠特産品"), tx, ty, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
+                    g.DrawImage(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(atr.Value3)), tx + 3, ty + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                 Next i
             End If
         End If
@@ -70,8 +70,8 @@ Public Class VoyageMapView
     Private Sub DrawMap()
 
         Using pg As Graphics = Graphics.FromImage(pbMap.Image)
-            pg.DrawImage(Painter.ImageStore.pz("埠頭"), 0, 0, New Rectangle(pbMap.Left, pbMap.Top, 500, 300), GraphicsUnit.Pixel)
-            pg.DrawImage(Painter.ImageStore.pz("海図"), 0, 0, New Rectangle(0, 0, 500, 300), GraphicsUnit.Pixel)
+            pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(pbMap.Left, pbMap.Top, 500, 300), GraphicsUnit.Pixel)
+            pg.DrawImage(Painter.ImageStore.GetBitmap("海図"), 0, 0, New Rectangle(0, 0, 500, 300), GraphicsUnit.Pixel)
         End Using
     End Sub
 
@@ -115,7 +115,7 @@ Public Class VoyageMapView
         Dim w As Integer = 1120 - x - 20
         h = 24
 
-        lst = Painter.WorldState.ety()
+        lst = Painter.WorldState.BuildRequestSummaries()
         ' At most 7 notices are shown, 30 px apart, each as two 12 px lines.
         If lst.Count > 0 Then
             Dim cnt As Integer = lst.Count
@@ -148,7 +148,7 @@ Public Class VoyageMapView
         ' A full repaint. Disp is re-enabled here because the constructor and a departure click
         ' leave it disabled.
         Using pg As Graphics = Graphics.FromImage(Disp.Image)
-            pg.DrawImage(Painter.ImageStore.pz("埠頭"), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
+            pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
             Painter.DrawStatusBar(pg, "")
             Painter.DrawIslandPanel(pg, Painter.CompanyState.igu, 20, 55, "")
             Me.DrawFleetCards(pg, Painter.CompanyState.igu)
@@ -174,7 +174,7 @@ Public Class VoyageMapView
         Dim bmp As Bitmap
         bmp = CommonUtils.CreateBitmap(mainPic.Width, mainPic.Height)
         Using pg As Graphics = Graphics.FromImage(bmp)
-            pg.DrawImage(Painter.ImageStore.pz("編成"), 0, 0, New Rectangle(0, 0, bmp.Width, bmp.Height), GraphicsUnit.Pixel)
+            pg.DrawImage(Painter.ImageStore.GetBitmap("編成"), 0, 0, New Rectangle(0, 0, bmp.Width, bmp.Height), GraphicsUnit.Pixel)
 
         End Using
 
@@ -232,7 +232,7 @@ Public Class VoyageMapView
 
         mapi = New Bitmap(500, 300)
         Using g As Graphics = Graphics.FromImage(mapi)
-            g.DrawImage(Painter.ImageStore.pz("海図判定用"), 0, 0, New Rectangle(0, 0, 500, 300), GraphicsUnit.Pixel)
+            g.DrawImage(Painter.ImageStore.GetBitmap("海図判定用"), 0, 0, New Rectangle(0, 0, 500, 300), GraphicsUnit.Pixel)
         End Using
 
     End Sub
@@ -327,8 +327,8 @@ Public Class VoyageMapView
                 ' The background is repainted first so the previous route line is erased. Its
                 ' source rectangle is offset by pbMap's position, so the piece matches what lies
                 ' behind the control.
-                pg.DrawImage(Painter.ImageStore.pz("埠頭"), 0, 0, New Rectangle(pbMap.Left, pbMap.Top, 500, 300), GraphicsUnit.Pixel)
-                pg.DrawImage(Painter.ImageStore.pz("海図"), 0, 0, New Rectangle(0, 0, 500, 300), GraphicsUnit.Pixel)
+                pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(pbMap.Left, pbMap.Top, 500, 300), GraphicsUnit.Pixel)
+                pg.DrawImage(Painter.ImageStore.GetBitmap("海図"), 0, 0, New Rectangle(0, 0, 500, 300), GraphicsUnit.Pixel)
                 For Each sbp As FiveFieldRecord In 航路一覧
                     If sbp.First = tempsltedi AndAlso sbp.Second = nowislnd Then
                         ' The first matching point only sets the start. Each later point adds the
@@ -353,20 +353,20 @@ Public Class VoyageMapView
                         End If
                     End If
                 Next
-                If Painter.WorldState.igi > 0 Then '情報マークの描画
+                If Painter.WorldState.Gold > 0 Then '情報マークの描画
                     Dim buf As EventRecord
                     Dim bufsat As ExtendedCounters
                     Dim bufpoi As UnitRecord2
                     Dim x As Integer, y As Integer
-                    buf = Painter.IslandCatalog.bvn(Painter.WorldState.igi)
-                    bufsat = Painter.WorldState.euy(buf.StartDay)
+                    buf = Painter.IslandCatalog.bvn(Painter.WorldState.Gold)
+                    bufsat = Painter.WorldState.FindSlot(buf.StartDay)
                     bufpoi = Painter.IslandCatalog.bul(bufsat.Value2)
                     ' The 40x40 icon is offset -20,-40 so its bottom centre sits on the event
                     ' point.
                     x = (bufpoi.Strength - 200) \ 10 - 20
                     y = (bufpoi.Intellect - 100) \ 10 - 40
 
-                    pg.DrawImage(Painter.ImageStore.pz("info"), x, y, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+                    pg.DrawImage(Painter.ImageStore.GetBitmap("info"), x, y, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
                 End If
 
             End Using
@@ -382,7 +382,7 @@ Public Class VoyageMapView
 
             spead = Painter.FleetState.ffv()
 
-            buftusn = Painter.WorldState.exr(slctedi)
+            buftusn = Painter.WorldState.GetCounters(slctedi)
             ' Wind and waves come from the target island's record, not the current one.
             wind = CType(buftusn.Value6, GameLabels.WindKind)
 
@@ -451,7 +451,7 @@ Public Class VoyageMapView
             Using pg As Graphics = Graphics.FromImage(Disp.Image)
                 ' The background under the info panel is restored first. Otherwise the translucent
                 ' overlay would darken more on every hover.
-                pg.DrawImage(Painter.ImageStore.pz("埠頭"), rct.Left, rct.Top, rct, GraphicsUnit.Pixel)
+                pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), rct.Left, rct.Top, rct, GraphicsUnit.Pixel)
 
                 Call CommonUtils.OverlayColorOnGraphics(pg, rct.Location, rct.Size, Color.Black, 30)
 
@@ -473,24 +473,24 @@ Public Class VoyageMapView
             Disp.Refresh()
         ElseIf Not GetSea AndAlso colo = "000000" Then '範囲外だった場合
             Using pg As Graphics = Graphics.FromImage(pbMap.Image)
-                pg.DrawImage(Painter.ImageStore.pz("埠頭"), 0, 0, New Rectangle(pbMap.Left, pbMap.Top, 500, 300), GraphicsUnit.Pixel)
-                pg.DrawImage(Painter.ImageStore.pz("海図"), 0, 0, New Rectangle(0, 0, 500, 300), GraphicsUnit.Pixel)
-                If Painter.WorldState.igi > 0 Then '情報マークの描画
+                pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(pbMap.Left, pbMap.Top, 500, 300), GraphicsUnit.Pixel)
+                pg.DrawImage(Painter.ImageStore.GetBitmap("海図"), 0, 0, New Rectangle(0, 0, 500, 300), GraphicsUnit.Pixel)
+                If Painter.WorldState.Gold > 0 Then '情報マークの描画
                     Dim buf As EventRecord
                     Dim bufsat As ExtendedCounters
                     Dim bufpoi As UnitRecord2
                     Dim x As Integer, y As Integer
-                    buf = Painter.IslandCatalog.bvn(Painter.WorldState.igi)
-                    bufsat = Painter.WorldState.euy(buf.StartDay)
+                    buf = Painter.IslandCatalog.bvn(Painter.WorldState.Gold)
+                    bufsat = Painter.WorldState.FindSlot(buf.StartDay)
                     bufpoi = Painter.IslandCatalog.bul(bufsat.Value2)
                     x = (bufpoi.Strength - 200) \ 10 - 20
                     y = (bufpoi.Intellect - 100) \ 10 - 40
 
-                    pg.DrawImage(Painter.ImageStore.pz("info"), x, y, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
+                    pg.DrawImage(Painter.ImageStore.GetBitmap("info"), x, y, New Rectangle(0, 0, 40, 40), GraphicsUnit.Pixel)
                 End If
             End Using
             Using pg As Graphics = Graphics.FromImage(Disp.Image)
-                pg.DrawImage(Painter.ImageStore.pz("埠頭"), rct.Left, rct.Top, rct, GraphicsUnit.Pixel)
+                pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), rct.Left, rct.Top, rct, GraphicsUnit.Pixel)
 
                 DrawFleetCards(pg, Painter.CompanyState.igu)
 

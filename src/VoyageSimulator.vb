@@ -48,7 +48,7 @@ Partial Public Class VoyageSimulator
     Private Sub DrawMap(ByRef e As System.Drawing.Graphics, ByVal g As Stats)
         ' Copies a window-sized part of the sea image with the lead ship's position at its centre,
         ' matching the lead ship drawn at screen centre.
-        e.DrawImage(Painter.ImageStore.GetImage("海"), 0, 0, New Rectangle(g.Level - myBack.ClientSize.Width \ 2, g.Rank - myBack.ClientSize.Height \ 2, myBack.ClientSize.Width, myBack.ClientSize.Height), GraphicsUnit.Pixel)
+        e.DrawImage(Painter.ImageStore.GetBitmap("海"), 0, 0, New Rectangle(g.Level - myBack.ClientSize.Width \ 2, g.Rank - myBack.ClientSize.Height \ 2, myBack.ClientSize.Width, myBack.ClientSize.Height), GraphicsUnit.Pixel)
     End Sub
     ''' <summary>
     ''' メッセージを描画
@@ -137,11 +137,11 @@ Partial Public Class VoyageSimulator
                                 numarad = "6"
                         End Select
                         If orgIndex = 0 Then
-                            e.DrawImage(Painter.ImageStore.GetImage(dAircraft.RecordName & "_" & numarad), (myBack.Width - asize) \ 2, (myBack.Height - asize) \ 2, New Rectangle(0, 0, asize, asize), GraphicsUnit.Pixel)
+                            e.DrawImage(Painter.ImageStore.GetBitmap(dAircraft.RecordName & "_" & numarad), (myBack.Width - asize) \ 2, (myBack.Height - asize) \ 2, New Rectangle(0, 0, asize, asize), GraphicsUnit.Pixel)
                         Else
                             ' The map is centred on the lead ship, so a follower is offset from
                             ' centre by the distance between its trail position and the lead's.
-                            e.DrawImage(Painter.ImageStore.GetImage(dAircraft.RecordName & "_" & numarad), ((myBack.Width - asize) \ 2) - (damp(0).Level - damp(orgIndex * aircraftsize).Level), (myBack.Height - asize) \ 2 - (damp(0).Rank - damp(orgIndex * aircraftsize).Rank), New Rectangle(0, 0, asize, asize), GraphicsUnit.Pixel)
+                            e.DrawImage(Painter.ImageStore.GetBitmap(dAircraft.RecordName & "_" & numarad), ((myBack.Width - asize) \ 2) - (damp(0).Level - damp(orgIndex * aircraftsize).Level), (myBack.Height - asize) \ 2 - (damp(0).Rank - damp(orgIndex * aircraftsize).Rank), New Rectangle(0, 0, asize, asize), GraphicsUnit.Pixel)
                         End If
                     End If
                 End With
@@ -195,7 +195,7 @@ Partial Public Class VoyageSimulator
     ''' <param name="b">中止フラグ</param>
     ''' <remarks></remarks>
     Public Sub SetAutoMode(ByVal b As Boolean)
-        Painter.Config.PlayMusic("航海")
+        Painter.Config.FmodSoundBgmStart("航海")
         Sailing_Stop = b
         Sailing_Active = False
     End Sub
@@ -213,7 +213,7 @@ Partial Public Class VoyageSimulator
         '背景を表示
         myBack.Visible = True
         'BGMを切り替え
-        Painter.Config.PlayMusic("航海")
+        Painter.Config.FmodSoundBgmStart("航海")
         '出航地と目的地
         Dim ipld1 As Integer = Painter.CompanyState.CurrentIsland
         Dim ipld2 As Integer = tgtIsl
@@ -502,7 +502,7 @@ Partial Public Class VoyageSimulator
         Painter.CompanyState.AddLifetimeStat(GameLabels.LifetimeStat.Voyages, 1)
         Painter.CompanyState.CurrentIsland = tgtIsl
         '---------------------------------------
-        Painter.Config.PlayMusic("島")
+        Painter.Config.FmodSoundBgmStart("島")
         RaiseEvent VoyageCompleted(ret)
         myBack.Visible = False
     End Sub
