@@ -79,7 +79,7 @@ Partial Public Class PlayerStats
         End Set
     End Property
     Public Sub New(ByRef name As String)
-        dbx(name)
+        InitializeFields(name)
     End Sub
     Public Function Serialize() As String
         ' values(6) declares seven slots, indices 0 to 6. This order is the text format the
@@ -98,11 +98,11 @@ Partial Public Class PlayerStats
         Return result
     End Function
     Public Sub New(ByRef name As String, data As String)
-        dbx(name)
+        InitializeFields(name)
         ' Split always returns at least one part, so the first check always passes. An empty
         ' text yields one empty part, and CInt of an empty or non-numeric part throws
         ' InvalidCastException. Parts past the seventh are ignored, and fields with no part
-        ' keep the value they had after dbx(name).
+        ' keep the value they had after InitializeFields(name).
         Dim parts() As String = data.Split(";"c)
         ' CInt rounds a decimal part with halves going to even, so "2.5" stores 2 and "3.5"
         ' stores 4.
@@ -113,6 +113,15 @@ Partial Public Class PlayerStats
         If UBound(parts) >= 4 Then : uiHeightS.SetValue(CInt(parts(4))) : End If
         If UBound(parts) >= 5 Then : uiWidth.SetValue(CInt(parts(5))) : End If
         If UBound(parts) >= 6 Then : uiHeight.SetValue(CInt(parts(6))) : End If
+    End Sub
+    Private Sub InitializeFields(ByRef name As String)
+        uiLeft = New ProtectedLong(name, 0, "")
+        uiTop = New ProtectedLong(name, 0, "")
+        uiStyle = New ProtectedLong(name, 0, "")
+        uiWidthS = New ProtectedLong(name, 0, "")
+        uiHeightS = New ProtectedLong(name, 0, "")
+        uiWidth = New ProtectedLong(name, 0, "")
+        uiHeight = New ProtectedLong(name, 0, "")
     End Sub
 End Class
 Public Class ResourceStats
@@ -235,7 +244,7 @@ Partial Public Class EquipmentStats
         End Set
     End Property
     Public Sub New(ByRef name As String)
-        dcy(name)
+        InitializeFields(name)
     End Sub
     Public Function Serialize() As String
         ' Four parts: the count first, then positions 0 to 2. A count of 2 with positions 1, 3
@@ -249,14 +258,20 @@ Partial Public Class EquipmentStats
         Return result
     End Function
     Public Sub New(ByRef name As String, data As String)
-        dcy(name)
+        InitializeFields(name)
         ' Part 0 holds the count, so part i+1 restores position i. Missing trailing parts
-        ' leave positions as they were after dcy(name).
+        ' leave positions as they were after InitializeFields(name).
         Dim parts() As String = data.Split(";"c)
         If UBound(parts) >= 0 Then : shownCharCount.SetValue(CInt(parts(0))) : End If
         If UBound(parts) >= 1 Then : charPositions(0).SetValue(CInt(parts(1))) : End If
         If UBound(parts) >= 2 Then : charPositions(1).SetValue(CInt(parts(2))) : End If
         If UBound(parts) >= 3 Then : charPositions(2).SetValue(CInt(parts(3))) : End If
+    End Sub
+    Private Sub InitializeFields(ByRef name As String)
+        shownCharCount = New ProtectedLong(name, 0, "")
+        For i As Integer = 0 To 2
+            charPositions(i) = New ProtectedLong(name, 0, "")
+        Next
     End Sub
 End Class
 Public Class StatusStats
@@ -424,7 +439,7 @@ Partial Public Class AttributeStats
         End Set
     End Property
     Public Sub New(ByRef name As String)
-        des(name)
+        InitializeFields(name)
     End Sub
     Public Function Serialize() As String
         ' Twelve slots, saved in numeric order, so part n-1 of the text restores contentType
@@ -446,9 +461,9 @@ Partial Public Class AttributeStats
         Return result
     End Function
     Public Sub New(ByRef name As String, data As String)
-        des(name)
+        InitializeFields(name)
         ' Parts past the twelfth are ignored. Missing trailing parts leave their counters as
-        ' they were after des(name).
+        ' they were after InitializeFields(name).
         Dim parts() As String = data.Split(";"c)
         If UBound(parts) >= 0 Then : contentType01.SetValue(CInt(parts(0))) : End If
         If UBound(parts) >= 1 Then : contentType02.SetValue(CInt(parts(1))) : End If
@@ -462,6 +477,20 @@ Partial Public Class AttributeStats
         If UBound(parts) >= 9 Then : contentType10.SetValue(CInt(parts(9))) : End If
         If UBound(parts) >= 10 Then : contentType11.SetValue(CInt(parts(10))) : End If
         If UBound(parts) >= 11 Then : contentType12.SetValue(CInt(parts(11))) : End If
+    End Sub
+    Private Sub InitializeFields(ByRef name As String)
+        contentType01 = New ProtectedLong(name, 0, "")
+        contentType02 = New ProtectedLong(name, 0, "")
+        contentType03 = New ProtectedLong(name, 0, "")
+        contentType04 = New ProtectedLong(name, 0, "")
+        contentType05 = New ProtectedLong(name, 0, "")
+        contentType06 = New ProtectedLong(name, 0, "")
+        contentType07 = New ProtectedLong(name, 0, "")
+        contentType08 = New ProtectedLong(name, 0, "")
+        contentType09 = New ProtectedLong(name, 0, "")
+        contentType10 = New ProtectedLong(name, 0, "")
+        contentType11 = New ProtectedLong(name, 0, "")
+        contentType12 = New ProtectedLong(name, 0, "")
     End Sub
 End Class
 ''' <summary>
@@ -519,7 +548,7 @@ Partial Public Class InventoryStats
         End Set
     End Property
     Public Sub New(ByRef name As String)
-        dfh(name)
+        InitializeFields(name)
     End Sub
     Public Function Serialize() As String
         ' 27 slots: the shown count, then the 26 per-character values. A count of 1 whose
@@ -534,15 +563,21 @@ Partial Public Class InventoryStats
         Return result
     End Function
     Public Sub New(ByRef name As String, data As String)
-        dfh(name)
+        InitializeFields(name)
         ' The empty-text case throws here as in the other constructors, because the first part
         ' always exists.
         Dim parts() As String = data.Split(";"c)
         If UBound(parts) >= 0 Then : shownCount.SetValue(CInt(parts(0))) : End If
         For i As Integer = 0 To 25
             ' Part i+1 feeds charValues(i). A text with fewer than 27 parts leaves the later
-            ' values as they were after dfh(name).
+            ' values as they were after InitializeFields(name).
             If UBound(parts) >= (i + 1) Then : charValues(i).SetValue(CInt(parts(i + 1))) : End If
+        Next
+    End Sub
+    Private Sub InitializeFields(ByRef name As String)
+        shownCount = New ProtectedLong(name, 0, "")
+        For i As Integer = 0 To 25
+            charValues(i) = New ProtectedLong(name, 0, "")
         Next
     End Sub
 End Class

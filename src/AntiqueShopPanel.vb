@@ -18,10 +18,10 @@ Public Class AntiqueShopPanel
         Select Case Me.currentMode
             Case GameLabels.ActionKind.buy_curios
                 Me.SetConfirmButtonText("購入する")
-                Dim stock As ArrayList = Painter.WorldState.GetAntiqueStock(Me.shopId)
+                Dim stock As ArrayList = Painter.WorldState.GetItemRows(Me.shopId)
 
                 If stock.Count > 0 Then
-                    Me.cList.LoadGrid(Painter.LocalText.GetListHeaders("骨董品リスト"), stock, True)
+                    Me.cList.LoadGrid(Painter.LocalText.GetGroupHeaders("骨董品リスト"), stock, True)
                     Me.cList.Visible = True
                 End If
 
@@ -31,14 +31,14 @@ Public Class AntiqueShopPanel
                 Dim fee As Integer = 0
 
                 For i = 0 To exchangeItems.Count - 1
-                    fee = Painter.CompanyState.ResourceExchangeFee(i)
+                    fee = Painter.CompanyState.GetWorkshopCost(i)
                     If i < 4 Then
-                        If Painter.CompanyState.ResourceCount(i) < 100 OrElse Painter.CompanyState.Money < fee Then
+                        If Painter.CompanyState.GetWorkshopLevel(i) < 100 OrElse Painter.CompanyState.Gold < fee Then
                             exchangeItems(i).TextColor = Color.Red
                             exchangeItems(i).HoverEnabled = False
                         End If
                     Else
-                        If Painter.CompanyState.ResourceCount(i - 3) < 20 OrElse Painter.CompanyState.Money < fee Then
+                        If Painter.CompanyState.GetWorkshopLevel(i - 3) < 20 OrElse Painter.CompanyState.Gold < fee Then
                             exchangeItems(i).TextColor = Color.Red
                             exchangeItems(i).HoverEnabled = False
                         End If
@@ -53,7 +53,7 @@ Public Class AntiqueShopPanel
                 Dim items As ArrayList = Painter.Finance.GetSellableItems()
 
                 If items.Count > 0 Then
-                    Me.cList.LoadGrid(Painter.LocalText.GetListHeaders("買取リスト"), items, True)
+                    Me.cList.LoadGrid(Painter.LocalText.GetGroupHeaders("買取リスト"), items, True)
 
                     Me.cList.Visible = True
                 End If
@@ -61,10 +61,10 @@ Public Class AntiqueShopPanel
             Case GameLabels.ActionKind.boat_sell
                 Me.SetConfirmButtonText("売却する")
 
-                Dim items As ArrayList = Painter.FleetState.GetShipItemsForSale()
+                Dim items As ArrayList = Painter.FleetState.BuildStockpileRows()
 
                 If items.Count > 0 Then
-                    Me.cList.LoadGrid(Painter.LocalText.GetListHeaders("船アイテム売却リスト"), items, True)
+                    Me.cList.LoadGrid(Painter.LocalText.GetGroupHeaders("船アイテム売却リスト"), items, True)
 
                     Me.cList.Visible = True
                 End If
@@ -78,7 +78,7 @@ Public Class AntiqueShopPanel
         lines = New Collection
 
         If itemId > 0 Then
-            Dim record As QuestRecord = Painter.IslandCatalog.GetQuestRecord(itemId)
+            Dim record As QuestRecord = Painter.IslandCatalog.FindBoss(itemId)
 
             If record.Stage > 1 Then
                 Painter.AddTextItem(lines, Painter.Labels.EquipmentKindLabel(record.Stage) & " 威力 " & record.Reward, _
@@ -116,7 +116,7 @@ Public Class AntiqueShopPanel
                 Dim totalLine As New GraphicsHelpers.TextLine("合計金額 valueJ", total, _
                                 baseX, baseY, 260, 20)
 
-                If total > Painter.CompanyState.Money Then
+                If total > Painter.CompanyState.Gold Then
                     totalLine.ValueColorHex = "ff0000"
                 ElseIf total > 0 Then
                     canConfirm = True
@@ -143,16 +143,16 @@ Public Class AntiqueShopPanel
                         itemId = CInt(Me.cList.GetCellTextByHeader(i, "ID"))
 
                         Select Case kind
-                            Case GameLabels.ItemCondition.item
-                                Dim record As QuestRecord = Painter.IslandCatalog.GetQuestRecord(itemId)
+                            Case GameLabels.ItemCondition.BrokenItem
+                                Dim record As QuestRecord = Painter.IslandCatalog.FindBoss(itemId)
                                 gains(record.Duration) += (record.TimeLimit \ 2) * count
 
-                            Case GameLabels.ItemCondition.busou_armor
-                                Dim record As QuestRecord = Painter.IslandCatalog.GetQuestRecord(itemId)
+                            Case GameLabels.ItemCondition.Item
+                                Dim record As QuestRecord = Painter.IslandCatalog.FindBoss(itemId)
                                 gains(record.Duration) += record.TimeLimit * count
 
-                            Case GameLabels.ItemCondition.busou_weapon
-                                Dim record As ShopRecord = Painter.IslandCatalog.GetShopRecord(itemId)
+                            Case GameLabels.ItemCondition.Medicine
+                                Dim record As ShopRecord = Painter.IslandCatalog.FindCutscene(itemId)
                                 gains(record.TaxRate) += record.VendorLevel * count
                         End Select
                     End If
@@ -194,7 +194,7 @@ Public Class AntiqueShopPanel
         Me.ShowBackdrop(True)
         Me.currentMode = mode
 
-        Me.shopId = Painter.WorldState.GetShopId(Painter.CompanyState.CurrentTown, shopIndex)
+        Me.shopId = Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, shopIndex)
         Me.RefreshList()
         Me.ShowSummary()
     End Sub
@@ -225,7 +225,7 @@ Public Class AntiqueShopPanel
 
         For itemIndex = 0 To Me.exchangeItems.Count - 1
             Me.exchangeItems(itemIndex) = New HoverPictureBox(Me.DisplayBox)
-            fee = Painter.CompanyState.ResourceExchangeFee(itemIndex)
+            fee = Painter.CompanyState.GetWorkshopCost(itemIndex)
 
             With Me.exchangeItems(itemIndex)
                 .Location = New Point(itemX, top + itemIndex * spacing)
@@ -260,7 +260,7 @@ Public Class AntiqueShopPanel
         Dim index As Integer = CInt(CType(sender, PictureBox).Tag)
 
         If exchangeItems(index).HoverEnabled Then
-            Painter.CompanyState.ExchangeResources(index)
+            Painter.CompanyState.UpgradeWorkshop(index)
 
             If Me.PromptYesNo("", True) Then
                 Me.ShowBackdrop(True)
@@ -378,7 +378,7 @@ Public Class AntiqueShopPanel
                     If Me.cList.IsRowChecked(rowIndex) Then
                         itemId = CInt(cList.GetCellTextByHeader(rowIndex, "ID"))
 
-                        paid = paid + Painter.WorldState.BuyAntique(itemId)
+                        paid = paid + Painter.WorldState.UseItem(itemId)
                     End If
                 Next
                 message = paid & "J支払いました"
@@ -412,7 +412,7 @@ Public Class AntiqueShopPanel
 
                     If count > 0 Then
                         itemId = CInt(cList.GetCellTextByHeader(rowIndex, "ID"))
-                        earned = earned + Painter.FleetState.SellShipItem(itemId, count)
+                        earned = earned + Painter.FleetState.ConsumeStockpile(itemId, count)
                     End If
                 Next
 

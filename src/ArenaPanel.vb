@@ -176,7 +176,7 @@ Partial Public Class ArenaPanel
 
         ' Higher BattleSpeed values give a longer mInterval. Values above 3, or negative, get
         ' 2000.
-        Select Case Painter.Expedition.BattleSpeed
+        Select Case Painter.Expedition.Hammers
             Case 0
                 mInterval = 10
 
@@ -199,17 +199,17 @@ Partial Public Class ArenaPanel
 
         End Select
 
-        Painter.Expedition.RegisterArena(rank)
+        Painter.Expedition.MarkPlotHarvested(rank)
 
         '3回勝負
         Dim kaisu As Integer = 0
         Using g2 As Graphics = Graphics.FromImage(Disp.Image)
             For cnt As Integer = 0 To 2
-                Dim opponents As Collection = Painter.Expedition.GetOpponents(rank, cnt)
+                Dim opponents As Collection = Painter.Expedition.BuildTileGrid(rank, cnt)
 
                 ' RunBattle returning False counts as winning the round, and True ends the
                 ' tournament. kaisu ends as the number of rounds won, from 0 to 3.
-                If cBattle.RunBattle(g2, Painter.Expedition.BattleFieldId, mStats, mUnits, opponents, ArenaName) = False Then
+                If cBattle.RunBattle(g2, Painter.Expedition.Hammers, mStats, mUnits, opponents, ArenaName) = False Then
                     ' After a first or second win an interim result is shown with an empty reward
                     ' column. The third win goes straight to the final result.
                     If kaisu < 2 Then 'まだ
@@ -260,7 +260,7 @@ Partial Public Class ArenaPanel
 
             If kaisu = 3 Then
                 Painter.AddTextItem(c1, "優勝おめでとうございます", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
-                Painter.AddTextItem(c1, Painter.Expedition.GetPrizeMessage(rank), -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
+                Painter.AddTextItem(c1, Painter.Expedition.HarvestPrize(rank), -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
             Else
                 ' kaisu + 1 is the round that was lost. For example, losing round 2 leaves kaisu
                 ' at 1.

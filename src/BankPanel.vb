@@ -20,7 +20,7 @@ Public Class BankPanel
             Case GameLabels.ActionKind.bank
                 For grade = 1 To 5
                     With menuItems(grade - 1)
-                        .Text = Painter.CompanyState.Rank * 2000 * grade & "Jを借りる　季節ごとに" & (Painter.CompanyState.Rank * 2000 * grade * (1 + (grade * 10 / 100)) / (grade + 1)) & "Jを" & grade + 1 & "回払い"
+                        .Text = Painter.CompanyState.Level * 2000 * grade & "Jを借りる　季節ごとに" & (Painter.CompanyState.Level * 2000 * grade * (1 + (grade * 10 / 100)) / (grade + 1)) & "Jを" & grade + 1 & "回払い"
                     End With
                     menuItems(grade - 1).Visible = True
                     menuItems(grade - 1).RenderOverlay()
@@ -30,14 +30,14 @@ Public Class BankPanel
                 Next
 
             Case GameLabels.ActionKind.bank_return
-                Me.loans = Painter.CompanyState.GetLoans()
+                Me.loans = Painter.CompanyState.GetLoanOptions()
 
                 If Me.loans.Count > 0 Then
                     For i = 1 To Me.loans.Count
                         loan = CType(Me.loans.Item(i), Row)
                         Me.menuItems(i - 1).Text = loan.GetText(0)
 
-                        If CInt(loan.GetText(2)) > Painter.CompanyState.Money Then
+                        If CInt(loan.GetText(2)) > Painter.CompanyState.Gold Then
                             Me.menuItems(i - 1).HoverEnabled = False
                             Me.menuItems(i - 1).TextColor = Color.Red
                         End If
@@ -52,19 +52,19 @@ Public Class BankPanel
                 Dim oneCount As Integer = 1
 
                 For i = 0 To Me.menuItems.Count - 1
-                    Dim fee As Integer = Painter.CompanyState.TicketExchangeFee(i)
+                    Dim fee As Integer = Painter.CompanyState.GetFacilityCost(i)
 
                     If i < 4 Then
                         menuItems(i).Text = Painter.Labels.TicketGradeLabel(i) & manyCount & "枚を" & Painter.Labels.TicketGradeLabel(i + 1) & oneCount & "枚に交換する　手数料" & fee & "J"
 
-                        If Painter.CompanyState(i) < 3 OrElse fee > Painter.CompanyState.Money Then
+                        If Painter.CompanyState(i) < 3 OrElse fee > Painter.CompanyState.Gold Then
                             Me.menuItems(i).TextColor = Color.Red
                             Me.menuItems(i).HoverEnabled = False
                         End If
                     Else
                         menuItems(i).Text = Painter.Labels.TicketGradeLabel(i - 3) & oneCount & "枚を" & Painter.Labels.TicketGradeLabel(i - 4) & manyCount & "枚に交換する　手数料" & fee & "J"
 
-                        If Painter.CompanyState(i - 3) < 1 OrElse fee > Painter.CompanyState.Money Then
+                        If Painter.CompanyState(i - 3) < 1 OrElse fee > Painter.CompanyState.Gold Then
                             Me.menuItems(i).TextColor = Color.Red
                             Me.menuItems(i).HoverEnabled = False
                         End If
@@ -118,17 +118,17 @@ Public Class BankPanel
         If menuItems(index).HoverEnabled Then
             Select Case Me.currentMode
                 Case GameLabels.ActionKind.bank
-                    amount = Painter.CompanyState.Rank * 2000 * (index + 1)
+                    amount = Painter.CompanyState.Level * 2000 * (index + 1)
                     If Me.PromptYesNo(amount & "Jを借りますか?", True) = False Then Exit Sub
 
-                    Painter.CompanyState.BorrowLoan(index)
+                    Painter.CompanyState.AddLoan(index)
                     Me.HideOverlay()
 
                 Case GameLabels.ActionKind.bank_return
                     Dim loan As Row = CType(loans.Item(index + 1), Row)
                     Dim repaid As Integer = Painter.CompanyState.RepayLoan(CInt(loan.GetText(1)))
 
-                    If Painter.CompanyState.LoanCount() = 0 AndAlso Painter.CompanyState.LoansSettled Then
+                    If Painter.CompanyState.GetLoanCount() = 0 AndAlso Painter.CompanyState.HasPaidOffDebt Then
                         Me.PromptYesNo(repaid & "Jを返済しました", False)
                         Me.HideOverlay()
                     Else
@@ -143,7 +143,7 @@ Public Class BankPanel
                     End If
 
                 Case GameLabels.ActionKind.change_material
-                    Painter.CompanyState.ExchangeTickets(index)
+                    Painter.CompanyState.UpgradeFacility(index)
 
                     If Me.PromptYesNo("", True) Then
                         Me.ShowBackdrop(True)

@@ -157,7 +157,7 @@ Partial Public Class BattleSystem
                     Dim index As Integer
                     For index = 0 To 2
                         If .GetLimit(index) > 0 Then
-                            Dim item As ItemData = Painter.IslandCatalog.GetItem(.GetLimit(index))
+                            Dim item As ItemData = Painter.IslandCatalog.FindBonus(.GetLimit(index))
                             Dim effect As EffectType = CType(item.Id, EffectType)
                             If CommonUtils.NextRandom(1, 100) <= Painter.Finance.GetRate(index) Then
                                 Select Case effect
@@ -242,7 +242,7 @@ Partial Public Class BattleSystem
                     Dim cost As Integer
                     For index = 0 To 2
                         If unit.GetLimit(index) > 0 Then
-                            item = Painter.IslandCatalog.GetItem(unit.GetLimit(index))
+                            item = Painter.IslandCatalog.FindBonus(unit.GetLimit(index))
                             effect = CType(item.Id, EffectType)
                             With unit
                                 cost = item.Rarity + item.ItemLevel * .GetBonus(index)
@@ -493,7 +493,7 @@ Partial Public Class BattleSystem
         For index As Integer = 0 To 2
             If action.GetSlotValue(index) > 0 Then
                 Painter.Finance.RecordUse(attacker.Level, action.GetSlotValue(index))
-                Dim item As ItemData = Painter.IslandCatalog.GetItem(action.GetSlotValue(index))
+                Dim item As ItemData = Painter.IslandCatalog.FindBonus(action.GetSlotValue(index))
                 ' Each use of item Id 15 raises the bonus through UpdateBonus for the first limit
                 ' slot holding that item.
                 If item.Id = 15 Then
@@ -530,7 +530,7 @@ Partial Public Class BattleSystem
             If power < 0 Then
                 power = 1
             End If
-            Dim character As CharacterRecord = Painter.IslandCatalog.GetCharacter(attacker.Level)
+            Dim character As CharacterRecord = Painter.IslandCatalog.FindDialog(attacker.Level)
             Dim weapon As GameLabels.EquipmentKind = CType(character.Stat17, GameLabels.EquipmentKind)
             Select Case weapon
                 Case GameLabels.EquipmentKind.ShortSword, GameLabels.EquipmentKind.LongSword
@@ -546,7 +546,7 @@ Partial Public Class BattleSystem
                 With target
                     .Title = ""
                     If .Experience > 0 AndAlso .IsRecruited = False Then
-                        Dim armor As ItemRecord = Painter.IslandCatalog.GetItemRecord(.Dexterity)
+                        Dim armor As ItemRecord = Painter.IslandCatalog.FindHint(.Dexterity)
                         Dim allyRow As Integer = FindFrontRow(allies)
                         Dim enemyRow As Integer = FindFrontRow(enemies)
                         ' Distance counts how many rows each side stands behind its own front row.
@@ -713,7 +713,7 @@ Partial Public Class BattleSystem
         ClearLabels(enemies)
         If attacker.IsFlagSet(2) = True Then
             If CommonUtils.NextRandom(1, 100) <= 15 Then
-                AddMessage(Painter.Expedition.GetName(attacker.Level) & "は麻痺で動けない")
+                AddMessage(Painter.Expedition.GetMonsterName(attacker.Dexterity) & "は麻痺で動けない")
                 Return
             End If
         End If
@@ -751,9 +751,9 @@ Partial Public Class BattleSystem
                         Dim enemyRow As Integer = FindFrontRow(enemies)
                         Dim distance As Integer = target.Charm - allyRow + attacker.Charm - enemyRow
 
-                        Dim character As CharacterRecord = Painter.IslandCatalog.GetCharacter(.Level)
+                        Dim character As CharacterRecord = Painter.IslandCatalog.FindDialog(.Level)
                         Dim weapon As GameLabels.EquipmentKind = CType(character.Stat17, GameLabels.EquipmentKind)
-                        Dim armor As ItemRecord = Painter.IslandCatalog.GetItemRecord(attacker.Dexterity)
+                        Dim armor As ItemRecord = Painter.IslandCatalog.FindHint(attacker.Dexterity)
                         ' Reach comes from the attacker's item record: Near 1, Middle 4, Far 7
                         ' rows.
                         Dim range As GameLabels.Distance = CType(armor.Value16, GameLabels.Distance)
@@ -797,11 +797,11 @@ Partial Public Class BattleSystem
                             End If
                             Dim baseDistance As Integer = 1
                             Select Case range
-                                Case GameLabels.Distance.Near
+                                Case GameLabels.Distance.NearRange
                                     baseDistance = 1
-                                Case GameLabels.Distance.Middle
+                                Case GameLabels.Distance.MidRange
                                     baseDistance = 4
-                                Case GameLabels.Distance.Far
+                                Case GameLabels.Distance.FarRange
                                     baseDistance = 7
                             End Select
                             If distance > baseDistance Then

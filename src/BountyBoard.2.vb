@@ -6,9 +6,9 @@ Partial Public Class BountyBoard
 
         Dim 出力変数 As New PlayerStats2("王国見聞録Ⅲ")
 
-        Call DetermineQuality(Painter.CompanyState.fcz)
+        Call DetermineQuality(Painter.CompanyState.GetSeedTotal)
         Call UpdateLevelGaps()
-        If Painter.CompanyState.fdb = 1 Then
+        If Painter.CompanyState.GetTurnOfYear = 1 Then
             Call ResetLoot()
         End If
 
@@ -46,7 +46,7 @@ Partial Public Class BountyBoard
                 If 現在ライン.Flag1 AndAlso 現在ライン.Value5 > 0 AndAlso 現在ライン.Value7 > 0 AndAlso 現在ライン.Value8 > 0 _
                 AndAlso 現在ライン.Flag2 = False Then
 
-                    Dim 生産物情報 As ProfileRecord = Painter.IslandCatalog.buv(現在ライン.Value8)
+                    Dim 生産物情報 As ProfileRecord = Painter.IslandCatalog.FindEnemy(現在ライン.Value8)
 
                     ' 一旦保留 starts True and becomes False as soon as any nonzero input slot reports
                     ' IsLocked False. So the line produces only when every linked input is locked,
@@ -140,7 +140,7 @@ Partial Public Class BountyBoard
             Next
         Loop While 繰り返し = True
 
-        If Painter.CompanyState.fdb = 1 Then
+        If Painter.CompanyState.GetTurnOfYear = 1 Then
             '罹患進行
             Dim 罹患進行人数 As Integer = 0
             For Each 商品ライン As ExtendedCounters In Me._plots
@@ -161,13 +161,13 @@ Partial Public Class BountyBoard
             出力変数.Stamina = 罹患進行人数
 
             '新発生罹患
-            If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.fcz) <= 20 Then
+            If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal) <= 20 Then
                 Dim 病名 As GameLabels.DisasterKind = 0
                 ' When fda is 4 the disease is always 不治, whatever the seeded roll.
-                If Painter.CompanyState.fda = 4 Then
-                    病名 = GameLabels.DisasterKind.不治
+                If Painter.CompanyState.GetSeasonIndex = 4 Then
+                    病名 = GameLabels.DisasterKind.HeavySnow
                 Else
-                    病名 = CommonUtils.NextSeededRandom(1, 4, Painter.CompanyState.fcz + 1)
+                    病名 = CommonUtils.NextSeededRandom(1, 4, Painter.CompanyState.GetSeedTotal + 1)
                 End If
                 Dim 重度下限 As Integer = 0
                 Dim 重度上限 As Integer = 0
@@ -175,32 +175,32 @@ Partial Public Class BountyBoard
 
                 Dim 罹患都市 As Integer()
                 Select Case 病名
-                    Case GameLabels.DisasterKind.ワーカー熱
+                    Case GameLabels.DisasterKind.Eruption
                         ' ワーカー熱 always hits exactly one city. Other diseases hit a sample of 1 to
                         ' 5 cities drawn from 1..20.
                         ReDim 罹患都市(0)
-                        罹患都市(0) = CommonUtils.NextSeededRandom(1, 20, Painter.CompanyState.fcz + 2)
+                        罹患都市(0) = CommonUtils.NextSeededRandom(1, 20, Painter.CompanyState.GetSeedTotal + 2)
                     Case Else
-                        罹患都市 = CommonUtils.CreateRandomSample(CommonUtils.NextSeededRandom(1, 5, Painter.CompanyState.fcz + 3), 1, 20, Painter.CompanyState.fcz + 4)
+                        罹患都市 = CommonUtils.CreateRandomSample(CommonUtils.NextSeededRandom(1, 5, Painter.CompanyState.GetSeedTotal + 3), 1, 20, Painter.CompanyState.GetSeedTotal + 4)
                 End Select
 
                 Select Case 病名
-                    Case GameLabels.DisasterKind.ワーカー熱
+                    Case GameLabels.DisasterKind.Eruption
                         重度下限 = 30
                         重度上限 = 90
-                    Case GameLabels.DisasterKind.鱗狼眼
-                        罹患居住性 = GameLabels.TerrainType.金食狼
+                    Case GameLabels.DisasterKind.Tsunami
+                        罹患居住性 = GameLabels.TerrainType.Coast
                         重度下限 = 50
                         重度上限 = 90
-                    Case GameLabels.DisasterKind.不治
+                    Case GameLabels.DisasterKind.HeavySnow
                         重度下限 = 20
                         重度上限 = 50
-                    Case GameLabels.DisasterKind.阿片中毒
-                        罹患居住性 = GameLabels.TerrainType.金食鼠
+                    Case GameLabels.DisasterKind.StrongWind
+                        罹患居住性 = GameLabels.TerrainType.Plain
                         重度下限 = 25
                         重度上限 = 75
-                    Case GameLabels.DisasterKind.水水症
-                        罹患居住性 = GameLabels.TerrainType.金食牛
+                    Case GameLabels.DisasterKind.Landslide
+                        罹患居住性 = GameLabels.TerrainType.Mountain
                         重度下限 = 10
                         重度上限 = 40
                 End Select
@@ -231,7 +231,7 @@ Partial Public Class BountyBoard
             Call ResetLoot()
         End If
 
-        If Me.Stamina > 0 AndAlso HasBuildingOfCategory(Painter.CompanyState.igu, GameLabels.FacilityType.出港中) = True Then
+        If Me.Stamina > 0 AndAlso HasBuildingOfCategory(Painter.CompanyState.Rank, GameLabels.FacilityType.出港中) = True Then
             Call DrainStamina(1)
         End If
 
@@ -255,12 +255,12 @@ Partial Public Class BountyBoard
         End If
 
 
-        If Painter.CompanyState.fdb = 1 Then
+        If Painter.CompanyState.GetTurnOfYear = 1 Then
             '資源消滅
             For Each 商品ライン As ExtendedCounters In Me._plots
                 With 商品ライン
                     If .Flag1 AndAlso .Value5 > 0 AndAlso .Value7 > 0 Then
-                        Dim 商品情報 As CharacterRecord2 = Painter.IslandCatalog.but(商品ライン.Value5)
+                        Dim 商品情報 As CharacterRecord2 = Painter.IslandCatalog.FindStage(商品ライン.Value5)
                         Dim 商品種別 As GameLabels.FacilityType = 商品情報.Level
                         Select Case 商品種別
                             Case GameLabels.FacilityType.種資源
@@ -283,17 +283,17 @@ Partial Public Class BountyBoard
                 End With
             Next
 
-            Painter.CompanyState.fan(出力変数.Wins)
-            Painter.CompanyState.faj(出力変数.Losses)
+            Painter.CompanyState.AddStockpile(出力変数.Wins)
+            Painter.CompanyState.AddReputation(出力変数.Losses)
             For 民族 As Integer = 0 To 4
-                Painter.CompanyState.faz(民族, 出力変数.GetRankSlot(民族))
-                Painter.CompanyState.fbd(民族, 出力変数.GetSkillSlot(民族))
+                Painter.CompanyState.AddUpgradeLevel(民族, 出力変数.GetRankSlot(民族))
+                Painter.CompanyState.AddWorkshopLevel(民族, 出力変数.GetSkillSlot(民族))
             Next
 
             '復興報酬を出すか判断
 
             If Me.Health > 0 Then
-                Dim 当選結果 As Integer() = CommonUtils.CreateRandomSample(2, 1, 100000, Painter.CompanyState.igy)
+                Dim 当選結果 As Integer() = CommonUtils.CreateRandomSample(2, 1, 100000, Painter.CompanyState.Seed)
                 ' The chance falls with Morale. Morale 2 with a roll of 10 gives 90 - 20 = 70.
                 If CommonUtils.NextSeededRandom(1, 100, 当選結果(0)) <= (90 - CommonUtils.NextSeededRandom(5, 20, 当選結果(1)) * Me.Morale) Then
                     出力変数.Deaths = Me.Health + 1000
@@ -303,7 +303,7 @@ Partial Public Class BountyBoard
                     Call ChangeMorale(1)
                 End If
             Else
-                Dim 当選結果 As Integer() = CommonUtils.CreateRandomSample(2, 1, 100000, Painter.CompanyState.igy)
+                Dim 当選結果 As Integer() = CommonUtils.CreateRandomSample(2, 1, 100000, Painter.CompanyState.Seed)
                 If CommonUtils.NextSeededRandom(1, 100, 当選結果(0)) <= 15 Then
                     Me.Health = CommonUtils.NextSeededRandom(1, 14, 当選結果(1))
                     出力変数.Deaths = Me.Health
@@ -323,15 +323,15 @@ Partial Public Class BountyBoard
     Public Function GetImprovementEffect(ByVal 商品ID As Integer, ByVal 数 As Integer, ByVal 生産タイプ As GameLabels.FacilityAction) As Integer
         Dim 出力値 As Integer = 0
 
-        Dim 商品情報 As CharacterRecord2 = Painter.IslandCatalog.but(商品ID)
+        Dim 商品情報 As CharacterRecord2 = Painter.IslandCatalog.FindStage(商品ID)
         Dim 商品種別 As GameLabels.FacilityType = 商品情報.Level
 
         Select Case 生産タイプ
-            Case GameLabels.FacilityAction.不満
+            Case GameLabels.FacilityAction.ComplaintResolution
                 出力値 = Me.GetLevelExpReward(商品ID, 数)
-            Case GameLabels.FacilityAction.工夫
+            Case GameLabels.FacilityAction.Management
                 出力値 = Me.GetLevelExpThreshold(商品ID, 数)
-            Case GameLabels.FacilityAction.改修, GameLabels.FacilityAction.修復
+            Case GameLabels.FacilityAction.Renovation, GameLabels.FacilityAction.Restoration
                 出力値 = Me.GetBuildCost(商品ID, 数)
         End Select
 
@@ -365,43 +365,43 @@ Partial Public Class BountyBoard
 
         With 出力対象
             Select Case 手紙輸送可否
-                Case GameLabels.RewardItem.手紙配達中
+                Case GameLabels.RewardItem.Letter
                     出力文 = "手紙を渡しました"
                     手紙達成判定 = True
                     Exit Select
-                Case GameLabels.RewardItem.資源運搬
-                    If Painter.CompanyState.fbb(.Attribute06) >= .Attribute10 Then
-                        Painter.CompanyState.fbe(.Attribute06, .Attribute10)
+                Case GameLabels.RewardItem.Resource
+                    If Painter.CompanyState.GetWorkshopLevel(.Attribute06) >= .Attribute10 Then
+                        Painter.CompanyState.RemoveWorkshopLevel(.Attribute06, .Attribute10)
                         出力文 = Painter.Labels.ResourceGradeLabel(.Attribute06) & "を" & .Attribute10 & "個渡しました"
                         手紙達成判定 = True
                     Else
                         出力文 = Painter.Labels.ResourceGradeLabel(.Attribute06) & "を" & .Attribute10 & "個がありません"
                     End If
                     Exit Select
-                Case GameLabels.RewardItem.お金運び
-                    If Painter.CompanyState.igt >= .Attribute10 Then
-                        Painter.CompanyState.fau(.Attribute10, True)
+                Case GameLabels.RewardItem.Money
+                    If Painter.CompanyState.Gold >= .Attribute10 Then
+                        Painter.CompanyState.RemoveGold(.Attribute10, True)
                         出力文 = "お金" & .Attribute10 & "Jを渡しました"
                         手紙達成判定 = True
                     Else
                         出力文 = "お金" & .Attribute10 & "Jがありません"
                     End If
                     Exit Select
-                Case GameLabels.RewardItem.手工芸品運び
+                Case GameLabels.RewardItem.Ticket
                     If Painter.CompanyState(.Attribute06) >= .Attribute10 Then
-                        Painter.CompanyState.fba(.Attribute06, .Attribute10)
+                        Painter.CompanyState.RemoveUpgradeLevel(.Attribute06, .Attribute10)
                         出力文 = Painter.Labels.TicketGradeLabel(.Attribute06) & .Attribute10 & "枚を渡しました"
                         手紙達成判定 = True
                     Else
                         出力文 = Painter.Labels.TicketGradeLabel(.Attribute06) & .Attribute10 & "枚がありません"
                     End If
                     Exit Select
-                Case GameLabels.RewardItem.納品依頼
-                    Dim 納品商品 As ProfileRecord = Painter.IslandCatalog.buv(.Attribute06)
-                    Dim 所持量 As Integer = Painter.FleetState.ffc(.Attribute06)
+                Case GameLabels.RewardItem.TradeGoods
+                    Dim 納品商品 As ProfileRecord = Painter.IslandCatalog.FindEnemy(.Attribute06)
+                    Dim 所持量 As Integer = Painter.FleetState.SumCrewAssigned(.Attribute06)
 
                     If 所持量 >= .Attribute10 Then
-                        Painter.FleetState.ffd(.Attribute06, .Attribute10)
+                        Painter.FleetState.UnassignCrew(.Attribute06, .Attribute10)
                         出力文 = 納品商品.Label & "を" & .Attribute10 & "個納品しました"
                         手紙達成判定 = True
                     Else
@@ -409,7 +409,7 @@ Partial Public Class BountyBoard
                         ' request stays open, and Attribute12 keeps the original amount for the
                         ' progress display.
                         If 所持量 > 0 Then
-                            Painter.FleetState.ffd(.Attribute06, 所持量)
+                            Painter.FleetState.UnassignCrew(.Attribute06, 所持量)
                             Dim 残量 As Integer = .Attribute10 - 所持量
                             出力文 = 納品商品.Label & "を" & 所持量 & "個納品しました(残り" & 残量 & "個)"
                             .Attribute10 -= 所持量
@@ -417,17 +417,17 @@ Partial Public Class BountyBoard
                             出力文 = 納品商品.Label & "がありません"
                         End If
                     End If
-                Case GameLabels.RewardItem.木材運び
-                    If Painter.CompanyState.igq >= .Attribute10 Then
-                        Painter.CompanyState.fak(.Attribute10)
+                Case GameLabels.RewardItem.Lumber
+                    If Painter.CompanyState.Reputation >= .Attribute10 Then
+                        Painter.CompanyState.RemoveReputation(.Attribute10)
                         出力文 = "木材" & .Attribute10 & "を渡しました"
                         手紙達成判定 = True
                     Else
                         出力文 = "木材" & .Attribute10 & "がありません"
                     End If
-                Case GameLabels.RewardItem.ハンマー運び
-                    If Painter.CompanyState.igr >= .Attribute10 Then
-                        Painter.CompanyState.fao(.Attribute10)
+                Case GameLabels.RewardItem.Hammer
+                    If Painter.CompanyState.Stockpile >= .Attribute10 Then
+                        Painter.CompanyState.RemoveStockpile(.Attribute10)
                         出力文 = "ハンマー" & .Attribute10 & "個を渡しました"
                         手紙達成判定 = True
                     Else
@@ -439,7 +439,7 @@ Partial Public Class BountyBoard
             If 手紙達成判定 = True Then
                 出力文 &= vbNewLine & Me.DescribeReward(.Attribute07, .Attribute08, .Attribute09)
                 Me._decorations.Remove("ID" & 出力対象.Attribute01)
-                Painter.CompanyState.fcg(GameLabels.LifetimeStat.郵便物, 1)
+                Painter.CompanyState.SetRegionRecordByRegion(GameLabels.LifetimeStat.RandomRequestsDone, 1)
             End If
         End With
 
@@ -453,28 +453,28 @@ Partial Public Class BountyBoard
 
         Dim 出力文 As String = ""
         Select Case 報酬種
-            Case GameLabels.InventoryKind.ハンマー
-                Painter.CompanyState.fan(数)
+            Case GameLabels.InventoryKind.Hammer
+                Painter.CompanyState.AddStockpile(数)
                 出力文 = "報酬としてハンマー" & 数 & "個貰いました"
-            Case GameLabels.InventoryKind.施設
+            Case GameLabels.InventoryKind.Item
                 Painter.Finance.byw(報酬対象, 数)
-                Dim 報酬施設名称 As String = Painter.IslandCatalog.bvd(報酬対象).QuestTitle
+                Dim 報酬施設名称 As String = Painter.IslandCatalog.FindBoss(報酬対象).QuestTitle
                 出力文 = "報酬として" & 報酬施設名称 & "を" & 数 & "個貰いました"
-            Case GameLabels.InventoryKind.資源
-                Painter.CompanyState.fbd(報酬対象, 数)
+            Case GameLabels.InventoryKind.Resource
+                Painter.CompanyState.AddWorkshopLevel(報酬対象, 数)
                 出力文 = "報酬として" & Painter.Labels.ResourceGradeLabel(報酬対象) & 数 & "個を貰いました"
-            Case GameLabels.InventoryKind.店舗
+            Case GameLabels.InventoryKind.Medicine
                 Painter.Finance.bzu(報酬対象, 数)
-                Dim 報酬工芸品名称 As String = Painter.IslandCatalog.bvg(報酬対象).ShopName
+                Dim 報酬工芸品名称 As String = Painter.IslandCatalog.FindCutscene(報酬対象).ShopName
                 出力文 = "報酬として" & 報酬工芸品名称 & "を" & 数 & "個貰いました"
-            Case GameLabels.InventoryKind.資金
-                Painter.CompanyState.fat(数, True)
+            Case GameLabels.InventoryKind.Money
+                Painter.CompanyState.AddGold(数, True)
                 出力文 = "報酬として" & 数 & "J貰いました"
-            Case GameLabels.InventoryKind.手工芸品
-                Painter.CompanyState.faz(報酬対象, 数)
+            Case GameLabels.InventoryKind.Ticket
+                Painter.CompanyState.AddUpgradeLevel(報酬対象, 数)
                 出力文 = "報酬として" & Painter.Labels.TicketGradeLabel(報酬対象) & 数 & "枚貰いました"
-            Case GameLabels.InventoryKind.木材
-                Painter.CompanyState.faj(数)
+            Case GameLabels.InventoryKind.Lumber
+                Painter.CompanyState.AddReputation(数)
                 出力文 = "報酬として木材" & 数 & "を貰いました"
 
         End Select
@@ -488,19 +488,19 @@ Partial Public Class BountyBoard
     Public Function DescribeRequest(ByVal 手紙内容 As GameLabels.RewardItem, ByVal 対象物ID As Integer, ByVal 個数 As Integer) As String
         Dim 出力文 As String = ""
         Select Case 手紙内容
-            Case GameLabels.RewardItem.手紙配達中
+            Case GameLabels.RewardItem.Letter
                 出力文 = "手紙の配達"
-            Case GameLabels.RewardItem.納品依頼
+            Case GameLabels.RewardItem.TradeGoods
                 出力文 = Painter.WorldState.GetItemName(対象物ID) & 個数 & "個の配達"
-            Case GameLabels.RewardItem.お金運び
+            Case GameLabels.RewardItem.Money
                 出力文 = "資金" & 個数 & "Jの融通"
-            Case GameLabels.RewardItem.資源運搬
+            Case GameLabels.RewardItem.Resource
                 出力文 = Painter.Labels.ResourceGradeLabel(対象物ID) & 個数 & "個の融通"
-            Case GameLabels.RewardItem.手工芸品運び
+            Case GameLabels.RewardItem.Ticket
                 出力文 = Painter.Labels.TicketGradeLabel(対象物ID) & 個数 & "枚の融通"
-            Case GameLabels.RewardItem.木材運び
+            Case GameLabels.RewardItem.Lumber
                 出力文 = "木材" & 個数 & "の融通"
-            Case GameLabels.RewardItem.ハンマー運び
+            Case GameLabels.RewardItem.Hammer
                 出力文 = "ハンマー" & 個数 & "個の融通"
         End Select
         Return 出力文
@@ -509,19 +509,19 @@ Partial Public Class BountyBoard
     Public Function DescribeRewardAmount(ByVal 報酬内容 As GameLabels.InventoryKind, ByVal 対象物ID As Integer, ByVal 数 As Integer) As String
         Dim 出力文 As String = ""
         Select Case 報酬内容
-            Case GameLabels.InventoryKind.ハンマー
+            Case GameLabels.InventoryKind.Hammer
                 出力文 = "ハンマー" & 数 & "個"
-            Case GameLabels.InventoryKind.施設
+            Case GameLabels.InventoryKind.Item
                 出力文 = Painter.Finance.bzj(対象物ID) & 数 & "個"
-            Case GameLabels.InventoryKind.資源
+            Case GameLabels.InventoryKind.Resource
                 出力文 = Painter.Labels.ResourceGradeLabel(対象物ID) & 数 & "個"
-            Case GameLabels.InventoryKind.店舗
+            Case GameLabels.InventoryKind.Medicine
                 出力文 = Painter.Finance.bzx(対象物ID) & 数 & "個"
-            Case GameLabels.InventoryKind.資金
+            Case GameLabels.InventoryKind.Money
                 出力文 = "お金" & 数 & "J"
-            Case GameLabels.InventoryKind.手工芸品
+            Case GameLabels.InventoryKind.Ticket
                 出力文 = Painter.Labels.TicketGradeLabel(対象物ID) & 数 & "枚"
-            Case GameLabels.InventoryKind.木材
+            Case GameLabels.InventoryKind.Lumber
                 出力文 = "木材" & 数
         End Select
         Return 出力文
@@ -545,7 +545,7 @@ Partial Public Class BountyBoard
             Next
 
             '関連する商品系統にポイント付与
-            Dim 依頼結果 As EventRecord = Painter.IslandCatalog.bvn(CInt(Me._calendar.GetValue()))
+            Dim 依頼結果 As EventRecord = Painter.IslandCatalog.FindMount(CInt(Me._calendar.GetValue()))
             Dim 関連対象 As ExtendedCounters = Me.FindSlot(依頼結果.StartDay)
             Dim 関連名 As String = Painter.WorldState.GetSlotDisplayName(関連対象.Value1)
             Dim 推定必要度 As Integer = 関連対象.Value7
@@ -553,13 +553,13 @@ Partial Public Class BountyBoard
             With 依頼結果
                 Dim 関連LV種 As GameLabels.FacilityAction = .TriggerX
                 ' 改修 is priced at the next level, so the slot's level + 1.
-                If 関連LV種 = GameLabels.FacilityAction.改修 Then 推定必要度 += 1
+                If 関連LV種 = GameLabels.FacilityAction.Renovation Then 推定必要度 += 1
                 Dim 報酬額 As Integer = Painter.WorldState.GetImprovementEffect(関連対象.Value5, 推定必要度, 関連LV種)
                 報酬額 = CType(Fix((報酬額 / 100) * .TriggerY), Integer)
                 Select Case 関連LV種
-                    Case GameLabels.FacilityAction.不満
+                    Case GameLabels.FacilityAction.ComplaintResolution
                         関連対象.AddToValue9(報酬額)
-                    Case GameLabels.FacilityAction.修復
+                    Case GameLabels.FacilityAction.Restoration
                         関連対象.AddToValue12(報酬額)
                 End Select
             End With
@@ -604,7 +604,7 @@ Partial Public Class BountyBoard
                 .Attribute11 = 報酬者.Attribute11
                 ' This is the same call CompleteRequest uses to hand over money, applied here with
                 ' Attribute11.
-                Painter.CompanyState.fau(報酬者.Attribute11, True)
+                Painter.CompanyState.RemoveGold(報酬者.Attribute11, True)
             End With
             ' The key must match Attribute01 so that CompleteRequest and its removal find the
             ' entry.
@@ -626,14 +626,14 @@ Partial Public Class BountyBoard
     Public Function BuildRequestRows() As ArrayList
         Dim 出力値 As New ArrayList
         If Me.Gold > 0 Then
-            Dim 依頼者 As EventRecord = Painter.IslandCatalog.bvn(CInt(Me._calendar.GetValue()))
+            Dim 依頼者 As EventRecord = Painter.IslandCatalog.FindMount(CInt(Me._calendar.GetValue()))
             Dim 関連対象 As ExtendedCounters = Me.FindSlot(依頼者.StartDay)
             Dim 関連名 As String = Painter.WorldState.GetSlotDisplayName(関連対象.Value1)
             Dim 推定必要度 As Integer = 関連対象.Value7
 
             With 依頼者
                 Dim 関連LV種 As GameLabels.FacilityAction = .TriggerX
-                If 関連LV種 = GameLabels.FacilityAction.改修 Then 推定必要度 += 1
+                If 関連LV種 = GameLabels.FacilityAction.Renovation Then 推定必要度 += 1
                 Dim 報酬額 As Integer = Painter.WorldState.GetImprovementEffect(関連対象.Value5, 推定必要度, 関連LV種)
                 報酬額 = CType(Fix((報酬額 / 100) * .TriggerY), Integer)
 
@@ -644,13 +644,13 @@ Partial Public Class BountyBoard
                 出力.NextText = 関連名 & "の" & Painter.Labels.FacilityActionLabel(関連LV種)
                 ' 工夫 and 改修 show current against target. 不満 and 修復 show only the raw value.
                 Select Case 関連LV種
-                    Case GameLabels.FacilityAction.不満
+                    Case GameLabels.FacilityAction.ComplaintResolution
                         出力.NextText = 関連対象.Value9
-                    Case GameLabels.FacilityAction.工夫
+                    Case GameLabels.FacilityAction.Management
                         出力.NextText = CType(関連対象.Value10, String) & " / " & 報酬額
-                    Case GameLabels.FacilityAction.改修
+                    Case GameLabels.FacilityAction.Renovation
                         出力.NextText = CType(関連対象.Value11, String) & " / " & 報酬額
-                    Case GameLabels.FacilityAction.修復
+                    Case GameLabels.FacilityAction.Restoration
                         出力.NextText = 関連対象.Value12
                 End Select
                 出力.NextText = GetUnitName(関連対象.Value2)
@@ -667,7 +667,7 @@ Partial Public Class BountyBoard
                 Dim 出力 As New Row(10)
                 出力.NextText = Me.DescribeRequest(.Attribute03, .Attribute06, .Attribute10)
                 Select Case .Attribute03
-                    Case GameLabels.RewardItem.納品依頼
+                    Case GameLabels.RewardItem.TradeGoods
                         出力.NextText = CType(.Attribute12 - .Attribute10, String) & " / " & .Attribute12
                     Case Else
                         出力.NextText = ""
@@ -714,23 +714,23 @@ Partial Public Class BountyBoard
                 Dim 手紙内容 As String = Me.DescribeRequest(手紙対象, .Attribute06, .Attribute10)
                 出力値 = 手紙内容
             Else
-                Dim 手紙関連者 As EventRecord = Painter.IslandCatalog.bvn(.Attribute02)
+                Dim 手紙関連者 As EventRecord = Painter.IslandCatalog.FindMount(.Attribute02)
                 Dim 関連対象 As ExtendedCounters = Painter.WorldState.FindSlot(手紙関連者.StartDay)
                 Dim 手紙種類 As GameLabels.FacilityAction = 手紙関連者.TriggerX
                 Dim 関連国名 As String = Painter.WorldState.GetSlotDisplayName(関連対象.Value1)
                 Dim 関連LV種 As GameLabels.FacilityAction = 手紙関連者.TriggerX
                 Dim 推定必要度 As Integer = 関連対象.Value7
-                If 関連LV種 = GameLabels.FacilityAction.改修 Then 推定必要度 += 1
+                If 関連LV種 = GameLabels.FacilityAction.Renovation Then 推定必要度 += 1
                 Dim 報酬額 As Integer = Painter.WorldState.GetImprovementEffect(関連対象.Value5, 推定必要度, .Attribute03)
                 報酬額 = CType(Fix((報酬額 / 100) * .Attribute10), Integer)
                 Select Case 手紙種類
-                    Case GameLabels.FacilityAction.不満
+                    Case GameLabels.FacilityAction.ComplaintResolution
                         関連国名 &= "の不満解消(" & 報酬額 & ")"
-                    Case GameLabels.FacilityAction.工夫
+                    Case GameLabels.FacilityAction.Management
                         関連国名 &= "の経営(" & 報酬額 & ")"
-                    Case GameLabels.FacilityAction.改修
+                    Case GameLabels.FacilityAction.Renovation
                         関連国名 &= "の改修(" & 報酬額 & ")"
-                    Case GameLabels.FacilityAction.修復
+                    Case GameLabels.FacilityAction.Restoration
                         関連国名 &= "の修復(" & 報酬額 & ")"
                 End Select
 

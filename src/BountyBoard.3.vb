@@ -51,7 +51,7 @@ Partial Public Class BountyBoard
                 Dim lcData As EventRecord
                 For i As Integer = 0 To lgNum - 1
                     If lnMissionID(i) > 0 Then
-                        lcData = Painter.IslandCatalog.bvn(lnMissionID(i))
+                        lcData = Painter.IslandCatalog.FindMount(lnMissionID(i))
 
                         lcNewQuest = New AttributeStats("王国見聞録Ⅲ")
                         ' FindSlot returns a fresh record when the site has no plot entry, so this
@@ -79,11 +79,11 @@ Partial Public Class BountyBoard
         '配置済み任務データの作成
         If _restockSchedule.GetValue() = 0 Then
             'スロット数の作成
-            Dim lnSlot As Integer = CommonUtils.NextSeededRandom(3, 6, Painter.CompanyState.igy)
+            Dim lnSlot As Integer = CommonUtils.NextSeededRandom(3, 6, Painter.CompanyState.Seed)
 
             '報酬データを半ランダム生成
             '乱数生成(1～10万まで)
-            Dim lnPayData() As Integer = CommonUtils.CreateRandomSample(lnSlot, 1, 100000, Painter.CompanyState.igy)
+            Dim lnPayData() As Integer = CommonUtils.CreateRandomSample(lnSlot, 1, 100000, Painter.CompanyState.Seed)
 
             ' Mission offers take keys ID1 to ID3, and the first restock ID is lnID + 1. With
             ' three mission offers, lnID is 4 and five slots get IDs 5 to 9, so the "ID" keys
@@ -106,36 +106,36 @@ Partial Public Class BountyBoard
                     ' The site draw is seeded with this slot's pay value, so each slot gets its
                     ' own draw.
                     .Attribute05 = CommonUtils.NextSeededRandom(1, 20, lnPayData(i - 1))
-                    ' The target site must differ from Painter.CompanyState.igu. A clash moves it
+                    ' The target site must differ from Painter.CompanyState.Rank. A clash moves it
                     ' up by one, and 20 wraps to 1, so the result stays in 1 to 20 and always
                     ' differs.
-                    If .Attribute05 = Painter.CompanyState.igu Then
+                    If .Attribute05 = Painter.CompanyState.Rank Then
                         '同じだった場合一つずらす
                         .Attribute05 += 1
                         If .Attribute05 > 20 Then .Attribute05 = 1
                     End If
 
                     ' lnExisting is read only by the Approval case.
-                    Dim lnExisting As Integer = GetDistance(Painter.CompanyState.igu, .Attribute05)
+                    Dim lnExisting As Integer = GetDistance(Painter.CompanyState.Rank, .Attribute05)
 
                     'タイプごとのイニシャライズ
                     Select Case CType(.Attribute03, GameLabels.RewardItem)
-                        Case GameLabels.RewardItem.Stairs
+                        Case GameLabels.RewardItem.Letter
                             '坂・段
-                            .Attribute11 = Painter.CompanyState.igo * 500
+                            .Attribute11 = Painter.CompanyState.Level * 500
                             ' (igo - 1) \ 5 is the grade and (igo - 1) Mod 5 + 1 is the step
                             ' within it. Example: igo 13 gives grade 2 and step 3, so Attribute10
                             ' is drawn up to 3 and Attribute09 is 25 times it.
-                            .Attribute06 = (Painter.CompanyState.igo - 1) \ 5
-                            .Attribute10 = CommonUtils.NextRandom(1, (Painter.CompanyState.igo - 1) Mod 5 + 1)
+                            .Attribute06 = (Painter.CompanyState.Level - 1) \ 5
+                            .Attribute10 = CommonUtils.NextRandom(1, (Painter.CompanyState.Level - 1) Mod 5 + 1)
 
                             'ミッション
-                            .Attribute07 = GameLabels.InventoryKind.Residents
+                            .Attribute07 = GameLabels.InventoryKind.Resource
                             .Attribute08 = .Attribute06
                             .Attribute09 = 25 * .Attribute10
 
-                        Case GameLabels.RewardItem.Relationship
-                            .Attribute11 = Painter.CompanyState.igo * 200
+                        Case GameLabels.RewardItem.TradeGoods
+                            .Attribute11 = Painter.CompanyState.Level * 200
 
                             '達成対象を検索(現在の関係値)
                             Dim llCheck As New Collection
@@ -180,9 +180,9 @@ Partial Public Class BountyBoard
                                     ' Attribute06.
                                     If 0 < .Attribute06 Then
                                         .Attribute10 = 10
-                                        Dim lcHumanAbility As ProfileRecord = Painter.IslandCatalog.buv(.Attribute06)
+                                        Dim lcHumanAbility As ProfileRecord = Painter.IslandCatalog.FindEnemy(.Attribute06)
                                         'ミッション
-                                        .Attribute07 = GameLabels.InventoryKind.Members
+                                        .Attribute07 = GameLabels.InventoryKind.Ticket
                                         .Attribute08 = lcHumanAbility.Luck - 1
                                         ' Rank 1 uses a third of Luck instead of Luck - 1.
                                         ' Example: Luck 9 gives 3 instead of 8.
@@ -200,83 +200,83 @@ Partial Public Class BountyBoard
                                 bl = False
                             End If
 
-                        Case GameLabels.RewardItem.Wall
+                        Case GameLabels.RewardItem.Money
                             Dim llMission As Integer
-                            .Attribute11 = Painter.CompanyState.igo * 300
-                            .Attribute06 = (Painter.CompanyState.igo - 1) \ 5
+                            .Attribute11 = Painter.CompanyState.Level * 300
+                            .Attribute06 = (Painter.CompanyState.Level - 1) \ 5
                             llMission = CommonUtils.NextRandom(1, 100)
                             If llMission Mod 2 = 0 Then
                                 '柵
-                                .Attribute07 = GameLabels.InventoryKind.Fences             'ミッション
-                                Dim lnPer As Integer = (Painter.CompanyState.igo - 1) Mod 5 + 1
+                                .Attribute07 = GameLabels.InventoryKind.Item             'ミッション
+                                Dim lnPer As Integer = (Painter.CompanyState.Level - 1) Mod 5 + 1
                                 Dim lnRand As Integer = CommonUtils.NextRandom(1, lnPer)
                                 .Attribute10 = lnRand * 20
                                 ' Example: igo 13 gives 2 + 31 = 33.
-                                .Attribute08 = (Painter.CompanyState.igo - 1) \ 5 + 31
+                                .Attribute08 = (Painter.CompanyState.Level - 1) \ 5 + 31
                                 .Attribute09 = lnRand               '高さ
                             Else
                                 '壁レンガ
-                                .Attribute07 = GameLabels.InventoryKind.Bricks     'ミッション
+                                .Attribute07 = GameLabels.InventoryKind.Lumber     'ミッション
                                 .Attribute10 = 25
                                 ' ^ yields a Double. Example: Attribute06 2 gives 3^3*20 = 540.
                                 .Attribute09 = ((.Attribute06 + 1) ^ 3) * 20
                             End If
 
-                        Case GameLabels.RewardItem.Approval
+                        Case GameLabels.RewardItem.Resource
                             .Attribute11 = 10
-                            .Attribute07 = GameLabels.InventoryKind.None
+                            .Attribute07 = GameLabels.InventoryKind.Money
                             ' Example: lnExisting 1234 gives (2+1)*100 = 300.
                             .Attribute09 = (lnExisting \ 500 + 1) * 100
 
-                        Case GameLabels.RewardItem.Terrace
+                        Case GameLabels.RewardItem.Ticket
                             '高台・平地
-                            Dim lnLabo As Integer = (Painter.CompanyState.igo - 1) \ 5 + 1          '等級
-                            Dim lnPer As Integer = CommonUtils.NextRandom(1, (Painter.CompanyState.igo - 1) Mod 5 + 1)            '加算等級
+                            Dim lnLabo As Integer = (Painter.CompanyState.Level - 1) \ 5 + 1          '等級
+                            Dim lnPer As Integer = CommonUtils.NextRandom(1, (Painter.CompanyState.Level - 1) Mod 5 + 1)            '加算等級
                             .Attribute11 = lnLabo * 400
                             .Attribute10 = (GetStorageLimit(CType(lnLabo - 1, GameLabels.TicketGrade)) \ 2) * lnPer
 
                             ' Of the values 1 to 100, 67 have Mod 3 of 0 or 1, so Members is
                             ' picked about two times in three.
                             If CommonUtils.NextRandom(1, 100) Mod 3 <= 1 Then
-                                .Attribute07 = GameLabels.InventoryKind.Members     'ミッション
+                                .Attribute07 = GameLabels.InventoryKind.Ticket     'ミッション
                                 .Attribute08 = lnLabo - 1       '対象等級以下
                                 ' The member grade is capped at 4 however high lnLabo is.
                                 If 4 < .Attribute08 Then .Attribute08 = 4
                                 .Attribute09 = lnPer            '追加数
                             Else
-                                .Attribute07 = GameLabels.InventoryKind.Materials     'ミッション
+                                .Attribute07 = GameLabels.InventoryKind.Hammer     'ミッション
                                 .Attribute09 = .Attribute10 \ 3000
                             End If
 
-                        Case GameLabels.RewardItem.Pier
+                        Case GameLabels.RewardItem.Lumber
                             '桟橋
-                            .Attribute11 = Painter.CompanyState.igo * 100
+                            .Attribute11 = Painter.CompanyState.Level * 100
                             ' igo ^ 2 is a Double, but it is a whole number, so \ divides cleanly.
                             ' Example: igo 10 gives (100\4+1)*20 = 520.
-                            .Attribute10 = Fix(((Painter.CompanyState.igo ^ 2) \ 4 + 1) * 20)
-                            .Attribute07 = GameLabels.InventoryKind.Materials     'ミッション
-                            .Attribute09 = Painter.CompanyState.igo
+                            .Attribute10 = Fix(((Painter.CompanyState.Level ^ 2) \ 4 + 1) * 20)
+                            .Attribute07 = GameLabels.InventoryKind.Hammer     'ミッション
+                            .Attribute09 = Painter.CompanyState.Level
 
-                        Case GameLabels.RewardItem.Fire
+                        Case GameLabels.RewardItem.Hammer
 
                             '火事
-                            .Attribute11 = Painter.CompanyState.igo * 150
-                            Dim lnLabo As Integer = (Painter.CompanyState.igo - 1) \ 5          '等級
+                            .Attribute11 = Painter.CompanyState.Level * 150
+                            Dim lnLabo As Integer = (Painter.CompanyState.Level - 1) \ 5          '等級
                             ' Example: igo 13 gives lnLabo 2, so 4^2*2 = 32, plus 2*2^2.4 (about
                             ' 10.56), plus 13, about 55.6. For igo 1 to 5, lnLabo is 0, so only
                             ' igo remains.
-                            .Attribute10 = ((lnLabo + 2) ^ 2) * lnLabo + ((Painter.CompanyState.igo - 1) Mod 5) * ((lnLabo) ^ 2.4) + Painter.CompanyState.igo
+                            .Attribute10 = ((lnLabo + 2) ^ 2) * lnLabo + ((Painter.CompanyState.Level - 1) Mod 5) * ((lnLabo) ^ 2.4) + Painter.CompanyState.Level
 
                             If CommonUtils.NextRandom(1, 100) Mod 2 = 0 Then
                                 '人
-                                .Attribute07 = GameLabels.InventoryKind.Residents     'ミッション
+                                .Attribute07 = GameLabels.InventoryKind.Resource     'ミッション
                                 .Attribute08 = lnLabo
-                                .Attribute09 = 20 * ((Painter.CompanyState.igo - 1) Mod 5 + 1)
+                                .Attribute09 = 20 * ((Painter.CompanyState.Level - 1) Mod 5 + 1)
                             Else
                                 '草
-                                .Attribute07 = GameLabels.InventoryKind.Fences     'ミッション
+                                .Attribute07 = GameLabels.InventoryKind.Item     'ミッション
                                 .Attribute08 = lnLabo + 31
-                                .Attribute09 = 1 + (Painter.CompanyState.igo - 1) Mod 5
+                                .Attribute09 = 1 + (Painter.CompanyState.Level - 1) Mod 5
                             End If
                     End Select
 
@@ -318,7 +318,7 @@ Partial Public Class BountyBoard
     ''' </summary>
     Private Function GetEligibleSites() As Collection
         Dim llRet As New Collection
-        Dim llMission As Collection = Painter.IslandCatalog.bua()
+        Dim llMission As Collection = Painter.IslandCatalog.MountList()
 
         For Each lcSample As EventRecord In llMission
             With lcSample
@@ -349,30 +349,30 @@ Partial Public Class BountyBoard
         ' target is used only for WeaponStrength and FacilityLevels. Any stat not listed returns
         ' False.
         Select Case stat
-            Case GameLabels.FleetStat.Citizens       '国民数
-                If Painter.CompanyState.igo >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.Farmland       '農地数
-                If Painter.CompanyState.igr >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.FishingPorts       '漁港数
-                If Painter.CompanyState.fch(GameLabels.LifetimeStat.FishingPorts) >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.TotalValue
+            Case GameLabels.FleetStat.FleetCost       '国民数
+                If Painter.CompanyState.Level >= threshold Then ldRet = True
+            Case GameLabels.FleetStat.Hammer       '農地数
+                If Painter.CompanyState.Stockpile >= threshold Then ldRet = True
+            Case GameLabels.FleetStat.PassengerCount       '漁港数
+                If Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalPassengers) >= threshold Then ldRet = True
+            Case GameLabels.FleetStat.TotalSoldWeight
                 If GetTotalValue() >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.ForeignCurrency       '外貨チェック
-                If Painter.FleetState.fgg() >= threshold Then ldRet = True
+            Case GameLabels.FleetStat.ShipItemCount       '外貨チェック
+                If Painter.FleetState.CountStockpileTotal() >= threshold Then ldRet = True
 
-            Case GameLabels.FleetStat.WeaponStrength
+            Case GameLabels.FleetStat.RecipeCount
                 If Painter.Finance.bzb(CType(target, GameLabels.WeaponGroup)) >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.TransportShips       '運搬船数
-                If Painter.CompanyState.fch(GameLabels.LifetimeStat.TransportShips) >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.FacilityLevels       '施設L合計チェック
-                If Painter.CompanyState.fbf(target) >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.TotalQuantity
+            Case GameLabels.FleetStat.RandomRequestsCompleted       '運搬船数
+                If Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.RandomRequestsDone) >= threshold Then ldRet = True
+            Case GameLabels.FleetStat.SubGroupLevel       '施設L合計チェック
+                If Painter.CompanyState.GetCapacity(target) >= threshold Then ldRet = True
+            Case GameLabels.FleetStat.TradeGoodsSoldCount
                 If GetTotalQuantity() >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.Piers       '桟橋数
-                If Painter.CompanyState.igt >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.Ships       '船数
-                If Painter.CompanyState.fch(GameLabels.LifetimeStat.Ships) >= threshold Then ldRet = True
-            Case GameLabels.FleetStat.StockedItems
+            Case GameLabels.FleetStat.Cash       '桟橋数
+                If Painter.CompanyState.Gold >= threshold Then ldRet = True
+            Case GameLabels.FleetStat.Sales       '船数
+                If Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales) >= threshold Then ldRet = True
+            Case GameLabels.FleetStat.TradeGoodsHandledCount
                 If CountStockedItems() >= threshold Then ldRet = True
         End Select
 
@@ -384,7 +384,7 @@ Partial Public Class BountyBoard
     Public Function FindSiteId(ByVal site As Integer, ByVal level As Integer) As Integer
         Dim liRet As Integer = 0                                    '戻り値
 
-        For Each lcSample As EventRecord In Painter.IslandCatalog.bua()
+        For Each lcSample As EventRecord In Painter.IslandCatalog.MountList()
             With lcSample
                 ' The first event matching both site and level wins, and 0 means none.
                 If .StartDay = site AndAlso .EndDay = level Then
@@ -403,13 +403,13 @@ Partial Public Class BountyBoard
         Dim ldRet As Boolean = False                                    '戻り値
 
         If _calendar.GetValue() > 0 Then
-            Dim lcData As EventRecord = Painter.IslandCatalog.bvn(_calendar.GetValue())          '任務区分データ
+            Dim lcData As EventRecord = Painter.IslandCatalog.FindMount(_calendar.GetValue())          '任務区分データ
             If lcData.StartDay = site Then
                 ' Only Construct and Remove mission types can match. Any other type returns False.
                 Select Case CType(lcData.TriggerX, GameLabels.FacilityAction)      '対象届出区分チェック
-                    Case GameLabels.FacilityAction.Construct
+                    Case GameLabels.FacilityAction.Renovation
                         If action = GameLabels.ActionKind.Construct Then ldRet = True
-                    Case GameLabels.FacilityAction.Remove
+                    Case GameLabels.FacilityAction.ComplaintResolution
                         If action = GameLabels.ActionKind.Remove Then ldRet = True
                 End Select
             End If
@@ -530,7 +530,7 @@ Partial Public Class BountyBoard
                     lsRet = "平地"
             End Select
         Else
-            Dim lcData As CharacterRecord2 = Painter.IslandCatalog.but(itemId)
+            Dim lcData As CharacterRecord2 = Painter.IslandCatalog.FindStage(itemId)
             Dim lsAdd As String = ""
 
             Select Case terrain
@@ -550,7 +550,7 @@ Partial Public Class BountyBoard
     ''' <summary>里所属獲得スコア</summary>
     Public Function SumMaterialYield() As Integer
         Dim lnRet As Integer = 0                                    '戻り値
-        Dim llHouse As Collection = Painter.IslandCatalog.btk()
+        Dim llHouse As Collection = Painter.IslandCatalog.TowerList()
 
         For Each lcSample As ExtendedCounters In _plots
             With lcSample
@@ -590,7 +590,7 @@ Partial Public Class BountyBoard
             With lcSample
                 If .Value2 = site AndAlso 0 < .Value5 Then
                     '手付き施設
-                    Dim lcV As CharacterRecord2 = Painter.IslandCatalog.but(.Value5)
+                    Dim lcV As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                     Select Case CType(lcV.Level, GameLabels.FacilityType)
                         Case GameLabels.FacilityType.Battery, GameLabels.FacilityType.Fort, GameLabels.FacilityType.Tower, GameLabels.FacilityType.Gate, GameLabels.FacilityType.Barracks, GameLabels.FacilityType.Armory, GameLabels.FacilityType.Outpost, GameLabels.FacilityType.Bastion
                             '対象施設
@@ -598,9 +598,9 @@ Partial Public Class BountyBoard
                                 Dim lcKaryoku As ProfileRecord
                                 ' A plot's Value16 overrides Value8 unless ignoreOverride is set.
                                 If 0 < .Value16 AndAlso Not ignoreOverride Then
-                                    lcKaryoku = Painter.IslandCatalog.buv(.Value16)
+                                    lcKaryoku = Painter.IslandCatalog.FindEnemy(.Value16)
                                 Else
-                                    lcKaryoku = Painter.IslandCatalog.buv(.Value8)
+                                    lcKaryoku = Painter.IslandCatalog.FindEnemy(.Value8)
                                 End If
                                 Dim lcData As New CounterGroup("王国見聞録Ⅲ")
                                 lcData.Value2 = .Value1
@@ -629,18 +629,18 @@ Partial Public Class BountyBoard
         Dim lnCounter As Integer = 0
         For Each lcSample As ExtendedCounters In _plots
             With lcSample
-                If .Value2 = Painter.CompanyState.igu AndAlso 0 < .Value5 Then
+                If .Value2 = Painter.CompanyState.Rank AndAlso 0 < .Value5 Then
                     '手付き施設
-                    Dim lcV As CharacterRecord2 = Painter.IslandCatalog.but(.Value5)
+                    Dim lcV As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                     Select Case CType(lcV.Level, GameLabels.FacilityType)
                         Case GameLabels.FacilityType.Battery, GameLabels.FacilityType.Fort, GameLabels.FacilityType.Tower, GameLabels.FacilityType.Gate, GameLabels.FacilityType.Barracks, GameLabels.FacilityType.Armory, GameLabels.FacilityType.Outpost, GameLabels.FacilityType.Bastion
                             '対象施設
                             If 0 < .Value8 Then
                                 Dim lcKaryoku As ProfileRecord
                                 If 0 < .Value16 Then
-                                    lcKaryoku = Painter.IslandCatalog.buv(.Value16)
+                                    lcKaryoku = Painter.IslandCatalog.FindEnemy(.Value16)
                                 Else
-                                    lcKaryoku = Painter.IslandCatalog.buv(.Value8)
+                                    lcKaryoku = Painter.IslandCatalog.FindEnemy(.Value8)
                                 End If
                                 Dim lcData As New CounterGroup("王国見聞録Ⅲ")
                                 lcData.Value2 = .Value1
@@ -665,7 +665,7 @@ Partial Public Class BountyBoard
         Return llRet
     End Function
     Public Function CalculateValue(ByVal site As Integer, ByVal terrain As GameLabels.TerrainType) As Integer
-        Dim lcData As UnitRecord2 = Painter.IslandCatalog.bul(site)
+        Dim lcData As UnitRecord2 = Painter.IslandCatalog.FindWeapon(site)
 
         Dim lfPer As Double = 1.0
         ' Plain and any unlisted terrain keep the full rate.
@@ -678,7 +678,7 @@ Partial Public Class BountyBoard
 
         ' Fix truncates toward zero. Example: Perception 40 times fdd 1.5 on Coast gives
         ' 40*1.5*0.8 = 48.
-        Return CInt(Fix(lcData.Perception * Painter.CompanyState.fdd() * lfPer))
+        Return CInt(Fix(lcData.Perception * Painter.CompanyState.GetMoodMultiplier() * lfPer))
     End Function
     ''' <summary>クエストの達成を表に反映する</summary>
     Public Sub Activate(ByVal id As Integer)
@@ -730,7 +730,7 @@ Partial Public Class BountyBoard
         ' Returns the Integer 0 boxed as Object when no building is set.
         If 0 < lgQuest.Value5 Then
             '建設建造物がある
-            Dim lcData As CharacterRecord2 = Painter.IslandCatalog.but(lgQuest.Value5)
+            Dim lcData As CharacterRecord2 = Painter.IslandCatalog.FindStage(lgQuest.Value5)
             lcReturn = lcData.Level
         End If
 

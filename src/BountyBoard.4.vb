@@ -26,7 +26,7 @@ Partial Public Class BountyBoard
         End If
         If キャラ.Value5 > 0 And キャラ.Flag1 = False Then
             '建設中
-            Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.but(キャラ.Value5)
+            Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.FindStage(キャラ.Value5)
             Dim 建設種別 As GameLabels.FacilityType = 仕事.Level
             Select Case 建設種別
                 Case GameLabels.FacilityType.倉庫の管理
@@ -35,17 +35,17 @@ Partial Public Class BountyBoard
                     AppendEntry(戻り値, GameLabels.ActionKind.補給)
                     AppendEntry(戻り値, GameLabels.ActionKind.売却)
                 Case GameLabels.FacilityType.船の運用
-                    Dim 船ID As Integer = Painter.Expedition.cjq(キャラ.Value1)
-                    If Painter.Expedition.cjz(船ID) = True Then
+                    Dim 船ID As Integer = Painter.Expedition.FindEquipmentId(キャラ.Value1)
+                    If Painter.Expedition.IsExplorerFound(船ID) = True Then
                         AppendEntry(戻り値, GameLabels.ActionKind.進水)
                     Else
                         AppendEntry(戻り値, GameLabels.ActionKind.乗船)
                     End If
                 Case GameLabels.FacilityType.建物の建築
-                    If Painter.CompanyState.fcq < 3 Then
+                    If Painter.CompanyState.GetLoanCount < 3 Then
                         AppendEntry(戻り値, GameLabels.ActionKind.建築)
                     End If
-                    If Painter.CompanyState.fcq > 0 Or Painter.CompanyState.iha = False Then
+                    If Painter.CompanyState.GetLoanCount > 0 Or Painter.CompanyState.HasPaidOffDebt = False Then
                         AppendEntry(戻り値, GameLabels.ActionKind.改築)
                     End If
                     AppendEntry(戻り値, GameLabels.ActionKind.撤去)
@@ -61,9 +61,9 @@ Partial Public Class BountyBoard
                     End If
                 Case GameLabels.FacilityType.クエストの受注
                     ' When hww is True no action is added, even if cid is also True.
-                    If Painter.Expedition.hww = True Then
+                    If Painter.Expedition.AutoExplore = True Then
 
-                    ElseIf Painter.Expedition.cid = True Then
+                    ElseIf Painter.Expedition.IsRankUnlocked = True Then
                         AppendEntry(戻り値, GameLabels.ActionKind.出航)
                     End If
                 Case GameLabels.FacilityType.ダンジョン生産
@@ -86,12 +86,12 @@ Partial Public Class BountyBoard
                     AppendEntry(戻り値, GameLabels.ActionKind.冒険)
                     AppendEntry(戻り値, GameLabels.ActionKind.雇用)
                     AppendEntry(戻り値, GameLabels.ActionKind.撤去)
-                    If Painter.FleetState.fgf = True Then
+                    If Painter.FleetState.HasStockpile = True Then
                         AppendEntry(戻り値, GameLabels.ActionKind.配属)
                     End If
                 Case GameLabels.FacilityType.メンバー加入
                     AppendEntry(戻り値, GameLabels.ActionKind.乗船)
-                    If Painter.CompanyState.fcm < 3 Then
+                    If Painter.CompanyState.GetPurchaseCount < 3 Then
                         AppendEntry(戻り値, GameLabels.ActionKind.採用)
                     End If
                 Case GameLabels.FacilityType.研究実施
@@ -100,7 +100,7 @@ Partial Public Class BountyBoard
                     ' decorations match igu.
                     For Each e As AttributeStats In _decorations
                         With e
-                            If .Attribute05 = Painter.CompanyState.igu Then
+                            If .Attribute05 = Painter.CompanyState.Rank Then
                                 AppendEntry(戻り値, GameLabels.ActionKind.探索)
                                 Exit For
                             End If
@@ -114,13 +114,13 @@ Partial Public Class BountyBoard
                 Case Else
                     '依頼をしていた場合
                     If _calendar.GetValue > 0 Then
-                        Dim 依頼 As EventRecord = Painter.IslandCatalog.bvn(CInt(_calendar.GetValue))
+                        Dim 依頼 As EventRecord = Painter.IslandCatalog.FindMount(CInt(_calendar.GetValue))
                         If 依頼.StartDay = キャラ.Value1 Then
                             '依頼内容(対象）だった場合
                             Select Case 依頼.TriggerX
-                                Case GameLabels.FacilityAction.船出し
+                                Case GameLabels.FacilityAction.Restoration
                                     AppendEntry(戻り値, GameLabels.ActionKind.修理)
-                                Case GameLabels.FacilityAction.建物の修理
+                                Case GameLabels.FacilityAction.Management
                                     AppendEntry(戻り値, GameLabels.ActionKind.生産)
                             End Select
                         End If
@@ -139,7 +139,7 @@ Partial Public Class BountyBoard
         End If
         '建設後
         If キャラ.Value5 > 0 Then
-            Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.but(キャラ.Value5)
+            Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.FindStage(キャラ.Value5)
             Dim 建設種別 As GameLabels.FacilityType = 仕事.Level
             ' Craft is offered only from level 1 up and only while experience is still below the
             ' level threshold.
@@ -201,7 +201,7 @@ EndProcedure:
                 If レベルアップ = True Then
                     '依頼をしていた場合(達成の表記）
                     If Gold > 0 Then
-                        Dim 依頼 As EventRecord = Painter.IslandCatalog.bvn(Gold)
+                        Dim 依頼 As EventRecord = Painter.IslandCatalog.FindMount(Gold)
                         If 依頼.StartDay = キャラID Then
                             '依頼内容(対象）だった場合
                             Dim p2 As New GraphicsHelpers.TextLine(GetSlotDisplayName(キャラID) & "の依頼を達成しました", 0, 0, 300, 20)
@@ -229,7 +229,7 @@ EndProcedure:
         ' level. The first matching row wins. btk columns: Value2 type, Value3 level, Value4 build
         ' cost, Value5 requirement, Value6 experience threshold, Value7 dissatisfaction cap.
         Dim 戻り値 As Integer = Nothing
-        Dim 一覧 As Collection = Painter.IslandCatalog.btk
+        Dim 一覧 As Collection = Painter.IslandCatalog.TowerList
         For Each ch As SevenIntRecord In 一覧
             If ch.Value2 = 種類 Then
                 If ch.Value3 = レベル Then
@@ -291,7 +291,7 @@ EndProcedure:
                     エフェクト.Add(p1)
                     If _calendar.GetValue > 0 Then
                         '依頼をしていた場合(達成の表記）
-                        Dim 依頼 As EventRecord = Painter.IslandCatalog.bvn(Gold)
+                        Dim 依頼 As EventRecord = Painter.IslandCatalog.FindMount(Gold)
                         If 依頼.StartDay = キャラID Then
                             '依頼内容(対象）だった場合
                             Dim p2 As New GraphicsHelpers.TextLine(GetSlotDisplayName(キャラID) & "の依頼を達成しました", 0, 0, 300, 20)
@@ -302,22 +302,22 @@ EndProcedure:
                             MarkClaimed(依頼.EventId)
                             ' The unlock messages depend on the facility type and are shown only
                             ' when a commission for this slot was completed.
-                            Dim x As CharacterRecord2 = Painter.IslandCatalog.but(.Value5)
+                            Dim x As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                             Dim 建設種別 As GameLabels.FacilityType = x.Level
                             Select Case 建設種別
                                 Case GameLabels.FacilityType.商品の生産
-                                    Dim 情報 As Collection = Painter.IslandCatalog.bty
+                                    Dim 情報 As Collection = Painter.IslandCatalog.KeyList
                                     For Each s As FourIntRecord In 情報
                                         If s.Value2 = キャラID Then
                                             '固有があれば'
                                             If .Value7 = s.Value3 Then
-                                                Dim 獲得 As RecordEntry = Painter.IslandCatalog.bun(s.Value4)
+                                                Dim 獲得 As RecordEntry = Painter.IslandCatalog.FindMap(s.Value4)
                                                 Painter.AddTextItem(エフェクト, 獲得.RecordName & "を建造できるようになりました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                                             End If
                                         End If
                                     Next
                                 Case GameLabels.FacilityType.ダンジョン生産
-                                    Dim 情報 As Collection = Painter.IslandCatalog.bub
+                                    Dim 情報 As Collection = Painter.IslandCatalog.GateList
                                     For Each k As ThreeIntRecord In 情報
                                         ' Matches on the slot's Value2. Exit For limits this to
                                         ' one message per level-up.
@@ -361,7 +361,7 @@ EndProcedure:
     Public Function GetBuildCost(職種 As Integer, レベル As Integer) As Integer
         ' Returns 0 when btk has no row for this type and level.
         Dim 戻り値 As Integer = Nothing
-        Dim 一覧 As Collection = Painter.IslandCatalog.btk
+        Dim 一覧 As Collection = Painter.IslandCatalog.TowerList
         For Each ch As SevenIntRecord In 一覧
             If ch.Value2 = 職種 Then
                 If ch.Value3 = レベル Then
@@ -475,7 +475,7 @@ EndProcedure:
     Public Function GetAvailableRecipes(キャラID As Integer) As ArrayList
         Dim 戻り値 As New ArrayList
         Dim 仕事種類取得 As GameLabels.TerrainType
-        Dim 一覧 As Collection = Painter.IslandCatalog.btg
+        Dim 一覧 As Collection = Painter.IslandCatalog.StageList
         Dim キャラ As ExtendedCounters = FindSlot(キャラID)
         仕事種類取得 = CType(キャラ.Value4, GameLabels.TerrainType)
         For Each j As CharacterRecord2 In 一覧
@@ -483,11 +483,11 @@ EndProcedure:
                 If .IsCleared = True Then
                     Dim 建設可能 As Boolean = False
                     Select Case 仕事種類取得
-                        Case GameLabels.TerrainType.船舶
+                        Case GameLabels.TerrainType.Coast
                             建設可能 = .IsVisited
-                        Case GameLabels.TerrainType.クエスト
+                        Case GameLabels.TerrainType.Plain
                             建設可能 = .IsMarked
-                        Case GameLabels.TerrainType.建築
+                        Case GameLabels.TerrainType.Mountain
                             建設可能 = .IsRecruited
                     End Select
                     Dim 種別 As GameLabels.FacilityType = .Level
@@ -497,10 +497,10 @@ EndProcedure:
                         If 建設可能 = True Then
                             建設可能 = False
                             If HasBuildingOfCategory(キャラ.Value2, 種別) = False Then
-                                Dim 船種類 As UnitRecord2 = Painter.IslandCatalog.bul(キャラ.Value2)
+                                Dim 船種類 As UnitRecord2 = Painter.IslandCatalog.FindWeapon(キャラ.Value2)
                                 If 船種類.Endurance > 0 Then
-                                    Dim 建造情報 As ProfileRecord = Painter.IslandCatalog.buv(船種類.Endurance)
-                                    If Painter.CompanyState.fbf(建造情報.Speed) >= 建造情報.Defense Then
+                                    Dim 建造情報 As ProfileRecord = Painter.IslandCatalog.FindEnemy(船種類.Endurance)
+                                    If Painter.CompanyState.GetCapacity(建造情報.Speed) >= 建造情報.Defense Then
                                         建設可能 = True
                                     End If
                                 End If
@@ -527,7 +527,7 @@ EndProcedure:
                         t2.SetText(2, Painter.Labels.FacilityTypeLabel(.Level))
                         t2.SetText(3, .Rank)
                         ' A rank above fbb(0) is shown in red.
-                        If .Rank > Painter.CompanyState.fbb(0) Then
+                        If .Rank > Painter.CompanyState.GetWorkshopLevel(0) Then
                             t2.SetAltText(3, "ff0000")
                         End If
                         ' The cost of level 1 is what a new build must reach.
@@ -549,7 +549,7 @@ EndProcedure:
     ''' <remarks></remarks>
     Public Function GetLevelExpReward(職種 As Integer, レベル As Integer) As Integer
         Dim 戻り値 As Integer = Nothing
-        Dim 一覧 As Collection = Painter.IslandCatalog.btk
+        Dim 一覧 As Collection = Painter.IslandCatalog.TowerList
         For Each ch As SevenIntRecord In 一覧
             If ch.Value2 = 職種 Then
                 If ch.Value3 = レベル Then
@@ -615,7 +615,7 @@ EndProcedure:
                 If .Value5 > 0 Then
                     If .Value2 = 要素 Then
                         Dim i23 As Integer = キャラ.Value5
-                        Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.but(i23)
+                        Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.FindStage(i23)
                         Dim 仕事種別_tmp As GameLabels.FacilityType = 仕事.Level
                         If 仕事種別 = 仕事種別_tmp Then
                             戻り値 = True
@@ -708,14 +708,14 @@ EndProcedure:
     Public Function GetBuildingName(建設種別 As Integer) As String
         Dim 戻り値 As String = ""
         If 建設種別 > 0 Then
-            Dim t1 As CharacterRecord2 = Painter.IslandCatalog.but(建設種別)
+            Dim t1 As CharacterRecord2 = Painter.IslandCatalog.FindStage(建設種別)
             戻り値 = t1.Label
         End If
         Return 戻り値
     End Function
     Public Function GetLevelRequirement(職種 As Integer, レベル As Integer) As Integer
         Dim 戻り値 As Integer = Nothing
-        Dim 一覧 As Collection = Painter.IslandCatalog.btk
+        Dim 一覧 As Collection = Painter.IslandCatalog.TowerList
         For Each ch As SevenIntRecord In 一覧
             With ch
                 If .Value2 = 職種 Then
@@ -730,7 +730,7 @@ EndProcedure:
     End Function
     Public Function PickRandomSlotId() As Integer
         Dim 戻り値 As Integer = Nothing
-        Dim 読み込み As Collection = Painter.IslandCatalog.bto
+        Dim 読み込み As Collection = Painter.IslandCatalog.RecipeList
         ' At least one nonzero id in bto must be unowned; otherwise the loop keeps drawing.
         Do
             Dim t1 As IntStringRecord = 読み込み(CommonUtils.NextRandom(1, 読み込み.Count))
@@ -743,7 +743,7 @@ EndProcedure:
     Public Function GetSlotLabel(仕事種類 As Integer) As String
         Dim 戻り値 As String = ""
         If 仕事種類 > 0 Then
-            Dim 仕事種類情報 As IntStringRecord = Painter.IslandCatalog.bvb(仕事種類)
+            Dim 仕事種類情報 As IntStringRecord = Painter.IslandCatalog.FindRecipe(仕事種類)
             戻り値 = 仕事種類情報.Label
         End If
         Return 戻り値
@@ -755,7 +755,7 @@ EndProcedure:
         ' followed by "の".
         If キャラ.Value6 > 0 Then
             '人名
-            Dim t1 As IntStringRecord = Painter.IslandCatalog.bvb(キャラ.Value6)
+            Dim t1 As IntStringRecord = Painter.IslandCatalog.FindRecipe(キャラ.Value6)
             戻り値 = t1.Label
         Else
             戻り値 = GetUnitName(キャラ.Value2) + "の"
@@ -763,13 +763,13 @@ EndProcedure:
         If キャラ.Value5 > 0 Then
             'と（状態)
             Dim i23 As Integer = キャラ.Value5
-            Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.but(i23)
+            Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.FindStage(i23)
             Dim 仕事種別 As GameLabels.FacilityType = 仕事.Level
             Select Case 仕事種別
                 ' Ship operation replaces the whole name with the ship label.
                 Case GameLabels.FacilityType.船の運用
-                    Dim t1 As Integer = Painter.Expedition.cjq(キャラID)
-                    Dim i1 As TenFieldRecord = Painter.IslandCatalog.buq(t1)
+                    Dim t1 As Integer = Painter.Expedition.FindEquipmentId(キャラID)
+                    Dim i1 As TenFieldRecord = Painter.IslandCatalog.FindCharacter(t1)
                     戻り値 = i1.Label
                 ' Recruitment and quest facilities drop the person name. Other facilities append
                 ' their label.
@@ -805,7 +805,7 @@ EndProcedure:
                     If .Flag1 = False Then
                         If _calendar.GetValue > 0 Then
                             '依頼をしていた場合(達成の表記）
-                            Dim 依頼 As EventRecord = Painter.IslandCatalog.bvn(CInt(_calendar.GetValue))
+                            Dim 依頼 As EventRecord = Painter.IslandCatalog.FindMount(CInt(_calendar.GetValue))
                             If キャラ.Value1 = 依頼.StartDay Then
                                 '依頼内容(対象）だった場合
                                 Dim p2 As New GraphicsHelpers.TextLine(GetSlotDisplayName(キャラID) & "の依頼を達成しました", 0, 0, 300, 20)
@@ -845,7 +845,7 @@ EndProcedure:
                     If .Flag1 = False Then
                         If _calendar.GetValue > 0 Then
                             '依頼をしていた場合(達成の表記）
-                            Dim 依頼 As EventRecord = Painter.IslandCatalog.bvn(CInt(_calendar.GetValue))
+                            Dim 依頼 As EventRecord = Painter.IslandCatalog.FindMount(CInt(_calendar.GetValue))
                             If キャラ.Value1 = 依頼.StartDay Then
                                 '依頼内容(対象）だった場合
                                 Dim p2 As New GraphicsHelpers.TextLine(GetSlotDisplayName(キャラID) & "の依頼を達成しました", 0, 0, 300, 20)
@@ -910,8 +910,8 @@ EndProcedure:
         With キャラ
             Dim 費用 As Integer = GetSlotTotalCost(キャラID)
             ' When funds are short nothing changes, and Flag1 stays False.
-            If Painter.CompanyState.igt >= 費用 Then
-                Painter.CompanyState.fau(GetSlotTotalCost(キャラID), True)
+            If Painter.CompanyState.Gold >= 費用 Then
+                Painter.CompanyState.RemoveGold(GetSlotTotalCost(キャラID), True)
                 .Flag1 = True
             End If
         End With
@@ -927,7 +927,7 @@ EndProcedure:
         Dim キャラ As ExtendedCounters = FindSlot(キャラID)
         With キャラ
             Dim 基本費用 As Integer = CalculateValue(.Value2, .Value4)
-            Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.but(.Value5)
+            Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
             戻り値 = 基本費用 + GetBuildCost(仕事.Number, .Value7) * 100
         End With
         Return 戻り値

@@ -32,7 +32,7 @@ Partial Public Class BountyBoard
                 itm = FindSlot(itmid)
 
                 Dim item As ProfileRecord
-                item = Painter.IslandCatalog.GetProfileRecord(itm.Value8)
+                item = Painter.IslandCatalog.FindEnemy(itm.Value8)
 
                 With itm
 
@@ -123,7 +123,7 @@ Partial Public Class BountyBoard
         If IsNumeric(key) Then
             wI0 = CInt(key)
             Dim h As ProfileRecord
-            h = Painter.IslandCatalog.GetProfileRecord(wI0)
+            h = Painter.IslandCatalog.FindEnemy(wI0)
 
             With h
 
@@ -250,7 +250,7 @@ Partial Public Class BountyBoard
                 If .Value2 = placeId Then
                     If .Value5 > 0 AndAlso .Value7 > 0 Then
                         Dim rU1 As CharacterRecord2
-                        rU1 = Painter.IslandCatalog.GetCharacterRecord(.Value5)
+                        rU1 = Painter.IslandCatalog.FindStage(.Value5)
                         Dim pT As GameLabels.FacilityType
                         pT = rU1.Level
                         If pT = GameLabels.FacilityType.Market Then
@@ -327,27 +327,27 @@ Partial Public Class BountyBoard
         itm1 = FindSlot(slotId)
 
         Dim rU1 As CharacterRecord2
-        rU1 = Painter.IslandCatalog.GetCharacterRecord(itm1.Value5)
+        rU1 = Painter.IslandCatalog.FindStage(itm1.Value5)
 
         Dim pT As GameLabels.FacilityType
         pT = rU1.Level
 
         Dim col2 As Collection
-        col2 = Painter.IslandCatalog.GetRankTable
+        col2 = Painter.IslandCatalog.GuildList
 
         For Each itm As FlagCounters In StockEntries
             Dim item As ProfileRecord
-            item = Painter.IslandCatalog.GetProfileRecord(itm.Value1)
+            item = Painter.IslandCatalog.FindEnemy(itm.Value1)
 
             With item
                 If .Charm <> rU1.Number Then Continue For
 
                 If .Luck <= itm1.Value7 Then
-                    If Painter.CompanyState.GetTagLevel(.Speed) >= .Defense Then
+                    If Painter.CompanyState.GetCapacity(.Speed) >= .Defense Then
                         Dim br As Boolean = True
                         If pT = GameLabels.FacilityType.Mine Then
                             Dim rU2 As UnitRecord2
-                            rU2 = Painter.IslandCatalog.GetUnitRecord(itm1.Value2)
+                            rU2 = Painter.IslandCatalog.FindWeapon(itm1.Value2)
                             If rU2.Endurance <> item.RecordId Then
                                 br = False
                             End If
@@ -415,7 +415,7 @@ Partial Public Class BountyBoard
         Dim itmnum As Integer
 
         Dim item As ProfileRecord
-        item = Painter.IslandCatalog.GetProfileRecord(itemId)
+        item = Painter.IslandCatalog.FindEnemy(itemId)
         itmnum = 0
         With item
             Select Case index
@@ -430,7 +430,7 @@ Partial Public Class BountyBoard
 
         If itmnum > 0 Then
             Dim iT As ProfileRecord
-            iT = Painter.IslandCatalog.GetProfileRecord(itmnum)
+            iT = Painter.IslandCatalog.FindEnemy(itmnum)
 
             If addBlank > 0 Then
                 Dim obj As Row
@@ -538,7 +538,7 @@ Partial Public Class BountyBoard
         itm = FindSlot(slotId)
 
         Dim g1 As ProfileRecord
-        g1 = Painter.IslandCatalog.GetProfileRecord(itm.Value8)
+        g1 = Painter.IslandCatalog.FindEnemy(itm.Value8)
 
         With itm
             If itm(index) > 0 Then
@@ -622,7 +622,7 @@ Partial Public Class BountyBoard
         w2 = FindSlot(slotId)
 
         Dim item As ProfileRecord
-        item = Painter.IslandCatalog.GetProfileRecord(w2.Value8)
+        item = Painter.IslandCatalog.FindEnemy(w2.Value8)
 
         With w2
 
@@ -648,7 +648,7 @@ Partial Public Class BountyBoard
                 s2 = FindSlot(targetId)
 
                 Dim itm2 As ProfileRecord
-                itm2 = Painter.IslandCatalog.GetProfileRecord(s2.Value8)
+                itm2 = Painter.IslandCatalog.FindEnemy(s2.Value8)
 
                 Dim w4 As Integer = 0
                 With itm2
@@ -688,7 +688,7 @@ Partial Public Class BountyBoard
             With itm
                 If .Flag1 AndAlso .Value7 > 0 AndAlso .Value5 > 0 AndAlso .Value2 <> placeId AndAlso .Value16 = 0 Then
                     Dim rU1 As CharacterRecord2
-                    rU1 = Painter.IslandCatalog.GetCharacterRecord(.Value5)
+                    rU1 = Painter.IslandCatalog.FindStage(.Value5)
                     Dim pT As GameLabels.FacilityType
                     pT = rU1.Level
                     Select Case pT
@@ -713,7 +713,7 @@ Partial Public Class BountyBoard
                     End If
                     Dim fee As Integer
                     fee = GetFeeEstimate(placeId, .Value2)
-                    If fee > Painter.CompanyState.FeeLimit Then
+                    If fee > Painter.CompanyState.Gold Then
                         obj.AltText = "ff0000"
                     End If
                     obj.NextText = fee
@@ -846,7 +846,7 @@ Partial Public Class BountyBoard
 
         Dim h As ProfileRecord
         Dim n As Integer = 0
-        h = Painter.IslandCatalog.GetProfileRecord(itemId)
+        h = Painter.IslandCatalog.FindEnemy(itemId)
         n = h.Vitality
 
         Return n
@@ -875,7 +875,7 @@ Partial Public Class BountyBoard
 
         Dim h As ProfileRecord
         Dim n As Integer = 0
-        h = Painter.IslandCatalog.GetProfileRecord(itemId)
+        h = Painter.IslandCatalog.FindEnemy(itemId)
         Select Case index
             Case 0
                 n = h.Tier
@@ -909,7 +909,7 @@ Partial Public Class BountyBoard
 
         Dim s As String = ""
         If itemId > 0 Then
-            Dim h As ProfileRecord = Painter.IslandCatalog.GetProfileRecord(itemId)
+            Dim h As ProfileRecord = Painter.IslandCatalog.FindEnemy(itemId)
             s = h.Label
         End If
 

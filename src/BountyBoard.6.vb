@@ -12,7 +12,7 @@ Partial Public Class BountyBoard
 
 
 
-        Dim jyo As ProfileRecord = Painter.IslandCatalog.buv(syid)
+        Dim jyo As ProfileRecord = Painter.IslandCatalog.FindEnemy(syid)
 
 
         Dim ranc As Integer = 0
@@ -20,7 +20,7 @@ Partial Public Class BountyBoard
 
 
         '商業施設を取得する
-        Dim frls As Collection = Painter.IslandCatalog.btp()
+        Dim frls As Collection = Painter.IslandCatalog.GuildList()
 
         '商業施設による加算を行なう
         Dim add1 As Double = 1.0
@@ -75,7 +75,7 @@ Partial Public Class BountyBoard
 
             Dim radder As Double = 1
             ' A value outside these cases keeps the multiplier at 1.
-            Select Case Painter.CompanyState.igs
+            Select Case Painter.CompanyState.Climate
                 Case GameLabels.QualityRank.蒼都 : radder = 0.85
                 Case GameLabels.QualityRank.ナシュア : radder = 2.0
                 Case GameLabels.QualityRank.フェシル : radder = 1.4
@@ -116,12 +116,12 @@ Partial Public Class BountyBoard
 
                             '特典を獲得する
                             shni(i) = True
-                            Dim jyu As ProfileRecord = Painter.IslandCatalog.buv(.Value1)
+                            Dim jyu As ProfileRecord = Painter.IslandCatalog.FindEnemy(.Value1)
                             Dim sei As GameLabels.TagKind = jyu.Attack
                             '仙女キャラ全員ボーナス
-                            Painter.CompanyState.fbh(jyu.Attack, 1)
+                            Painter.CompanyState.AddCapacity(jyu.Attack, 1)
                             If sei = GameLabels.TagKind.仙女スペシャル Then
-                                Painter.CompanyState.ezx(1)
+                                Painter.CompanyState.AddEnergy(1)
                             End If
 
                             'スキルポイント獲得
@@ -176,12 +176,12 @@ Partial Public Class BountyBoard
 
                         '特典を獲得する
                         tyai(i) = True
-                        Dim jyu As ProfileRecord = Painter.IslandCatalog.buv(.Value1)
+                        Dim jyu As ProfileRecord = Painter.IslandCatalog.FindEnemy(.Value1)
                         Dim sei As GameLabels.TagKind = jyu.Attack
                         '仙女キャラ全員ボーナス
-                        Painter.CompanyState.fbh(jyu.Attack, 1)
+                        Painter.CompanyState.AddCapacity(jyu.Attack, 1)
                         If sei = GameLabels.TagKind.仙女スペシャル Then
-                            Painter.CompanyState.ezx(1)
+                            Painter.CompanyState.AddEnergy(1)
                         End If
 
                         'スキルポイント獲得
@@ -215,11 +215,11 @@ Partial Public Class BountyBoard
     ''' Defense. It also sets that item's Flag1, so the same item is reported by one call only.
     ''' </summary>
     Public Sub CollectUnlockedItems(ByRef nyusyokks As Collection)
-        Dim nyusyokkl As Collection = Painter.IslandCatalog.bti()
+        Dim nyusyokkl As Collection = Painter.IslandCatalog.EnemyList()
         For Each kik As ProfileRecord In nyusyokkl
             With kik
                 If Me.IsUnlocked(.RecordId) = False Then
-                    If Painter.CompanyState.fbf(.Speed) >= .Defense Then
+                    If Painter.CompanyState.GetCapacity(.Speed) >= .Defense Then
                         nyusyokks.Add(.RecordId)
 
                         Dim dno As Boolean = False
@@ -258,8 +258,8 @@ Partial Public Class BountyBoard
             nyusyokks.Add(ad)
 
             For Each nyu As Integer In nyujapi
-                Dim jyo As ProfileRecord = Painter.IslandCatalog.buv(nyu)
-                Dim syo As CharacterRecord2 = Painter.IslandCatalog.but(jyo.Charm)
+                Dim jyo As ProfileRecord = Painter.IslandCatalog.FindEnemy(nyu)
+                Dim syo As CharacterRecord2 = Painter.IslandCatalog.FindStage(jyo.Charm)
                 Dim tategata As GameLabels.FacilityType = syo.Level
 
                 ad = New GraphicsHelpers.TextLine("<color 00ffff>" & jyo.Label _
@@ -268,7 +268,7 @@ Partial Public Class BountyBoard
 
 
                 If tategata = GameLabels.FacilityType.舞台 Then
-                    Dim dls As Collection = Painter.IslandCatalog.bsx()
+                    Dim dls As Collection = Painter.IslandCatalog.WeaponList()
 
                     For Each fna As UnitRecord2 In dls
                         If fna.Endurance = jyo.RecordId Then
@@ -321,8 +321,8 @@ Partial Public Class BountyBoard
 
         Dim fd As ProfileCounters = Me.GetCounters(syokkid)
 
-        Dim elk As ProfileRecord = Painter.IslandCatalog.buv(kojid)
-        Dim frls As Collection = Painter.IslandCatalog.btp()
+        Dim elk As ProfileRecord = Painter.IslandCatalog.FindEnemy(kojid)
+        Dim frls As Collection = Painter.IslandCatalog.GuildList()
         Dim spow As Double = 1
         For Each frl As FourIntSetRecord In frls
             With frl
@@ -367,7 +367,7 @@ Partial Public Class BountyBoard
         For Each yu As FlagCounters In StockEntries
             With yu
 
-                Dim elk As ProfileRecord = Painter.IslandCatalog.buv(.Value1)
+                Dim elk As ProfileRecord = Painter.IslandCatalog.FindEnemy(.Value1)
                 Dim tat As GameLabels.ItemCategory = elk.Rank
                 If tat = GameLabels.ItemCategory.生産施設 Then
                     ans += 1
@@ -464,7 +464,7 @@ Partial Public Class BountyBoard
                 If .Value2 = syid Then
                     If .Value5 > 0 Then
 
-                        Dim jyu As CharacterRecord2 = Painter.IslandCatalog.but(.Value5)
+                        Dim jyu As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                         Dim tat As GameLabels.FacilityType = jyu.Level
                         ' The empty Case arms are the accepted facility types. Any other type
                         ' jumps to morou and the plot is skipped. Entries are returned in _plots
@@ -506,7 +506,7 @@ morou:
     Public Function CanPlace(ByVal kojid As Integer, Optional ByVal reigif As Boolean = False) As Boolean
         Dim ans As Boolean = False
 
-        Dim elk As CharacterRecord2 = Painter.IslandCatalog.but(kojid)
+        Dim elk As CharacterRecord2 = Painter.IslandCatalog.FindStage(kojid)
         Dim tat As GameLabels.FacilityType = elk.Level
         Select Case tat
             Case GameLabels.FacilityType.仁, GameLabels.FacilityType.生産施設, GameLabels.FacilityType.修練場, _
@@ -531,10 +531,10 @@ morou:
         Dim resu As String
 
         Dim ps As ProfileCounters = Me.GetCounters(syid)
-        Dim elk As UnitRecord2 = Painter.IslandCatalog.bul(syid)
+        Dim elk As UnitRecord2 = Painter.IslandCatalog.FindWeapon(syid)
 
-        ' The amount passed to fau is computed for CompanyState.igu, not for syid.
-        Painter.CompanyState.fau(Painter.WorldState.GetMonthlyInvestment(Painter.CompanyState.igu), True)
+        ' The amount passed to fau is computed for CompanyState.Rank, not for syid.
+        Painter.CompanyState.RemoveGold(Painter.WorldState.GetMonthlyInvestment(Painter.CompanyState.Rank), True)
 
         ' The level before cvg is kept here, and the loop below counts upward from it.
         Dim oildle As Integer = ps.Value3
@@ -552,7 +552,7 @@ morou:
             If i Mod 5 = 0 Then
                 '5の倍数になった
 
-                Painter.CompanyState.faz(elk.Charisma, 1)
+                Painter.CompanyState.AddUpgradeLevel(elk.Charisma, 1)
 
                 tens += 1
             End If
@@ -596,7 +596,7 @@ morou:
 
         Dim result As Integer = 0
         Dim ps As ProfileCounters = Me.GetCounters(syokinid)
-        Dim elk As UnitRecord2 = Painter.IslandCatalog.bul(syokinid)
+        Dim elk As UnitRecord2 = Painter.IslandCatalog.FindWeapon(syokinid)
 
         Dim itoukc As Integer = Me.GetInvestmentCount
 
@@ -605,7 +605,7 @@ morou:
         For i As Integer = 1 To itoukc
             ' Each step i adds (Charisma + i) × 1000 × (Value3 + i) × fdd. Charisma 2, Value3 4,
             ' fdd 1 and a count of 2 give 15000 + 24000 = 39000. A count of zero gives 0.
-            result += Fix((elk.Charisma + i) * 1000 * (ps.Value3 + i) * Painter.CompanyState.fdd)
+            result += Fix((elk.Charisma + i) * 1000 * (ps.Value3 + i) * Painter.CompanyState.GetMoodMultiplier)
         Next
 
         Return result
@@ -645,7 +645,7 @@ morou:
     Public Function GetUnitName(ByVal kojid As Integer) As String
         Dim rresult As String = ""
 
-        Dim elkel As UnitRecord2 = Painter.IslandCatalog.bul(kojid)
+        Dim elkel As UnitRecord2 = Painter.IslandCatalog.FindWeapon(kojid)
         rresult = elkel.UnitName
 
         Return rresult
@@ -680,8 +680,8 @@ morou:
         Dim result As Integer = 0
 
         Try
-            Dim fa1 As UnitRecord2 = Painter.IslandCatalog.bul(sisetu1)
-            Dim fa2 As UnitRecord2 = Painter.IslandCatalog.bul(sisetu2)
+            Dim fa1 As UnitRecord2 = Painter.IslandCatalog.FindWeapon(sisetu1)
+            Dim fa2 As UnitRecord2 = Painter.IslandCatalog.FindWeapon(sisetu2)
 
             ' Straight-line distance on the Strength and Intellect coordinates, truncated. For
             ' example, (0,0) to (3,4) gives 5. Any failure returns 0.
@@ -697,9 +697,9 @@ morou:
     '質の決定
     Public Sub DetermineQuality(Optional ByVal myjisei As Integer = 1)
 
-        Dim raruls As Collection = Painter.IslandCatalog.bta() '生産可能リスト
-        Dim stkls As Collection = Painter.IslandCatalog.btb()
-        Dim itevel As GameLabels.Season = Painter.CompanyState.fda
+        Dim raruls As Collection = Painter.IslandCatalog.ShopList() '生産可能リスト
+        Dim stkls As Collection = Painter.IslandCatalog.EventList()
+        Dim itevel As GameLabels.Season = Painter.CompanyState.GetSeasonIndex
         ' The sample is indexed by Value1 - 1 below, so every Value1 in ResourceEntries must run
         ' from 1 to the sample size.
         Dim jisei() As Integer = CommonUtils.CreateRandomSample(20, 1, 100000, myjisei)
@@ -708,7 +708,7 @@ morou:
         Dim ranks As Integer = 0
         For Each ps As ProfileCounters In ResourceEntries
             With ps
-                Dim elk As UnitRecord2 = Painter.IslandCatalog.bul(.Value1)
+                Dim elk As UnitRecord2 = Painter.IslandCatalog.FindWeapon(.Value1)
 
                 For Each ralu As FourIntListRecord In raruls
                     If ralu.Value2 = .Value1 AndAlso _
@@ -802,7 +802,7 @@ morou:
     Public Sub UpdateLevelGaps()
 
 
-        Dim kyoy As ProfileCounters = GetCounters(Painter.CompanyState.igu)
+        Dim kyoy As ProfileCounters = GetCounters(Painter.CompanyState.Rank)
         Dim levelus As Integer = kyoy.Value5
 
         Dim shitsu1 As GameLabels.Weather
@@ -817,7 +817,7 @@ morou:
         For Each fps As ProfileCounters In ResourceEntries
             With fps
                 If .Value1 <> kyoy.Value1 Then
-                    Dim elk As UnitRecord2 = Painter.IslandCatalog.bul(.Value1)
+                    Dim elk As UnitRecord2 = Painter.IslandCatalog.FindWeapon(.Value1)
 
                     ' The gap codes do not follow gap size: a gap of 0 to 3 gives 4, 4 to 5 gives
                     ' 1, 6 to 8 gives 3, and 9 or more gives 2.
@@ -885,12 +885,12 @@ morou:
         For Each ekip As ExtendedCounters In _plots
             With ekip
                 If .Value5 > 0 Then
-                    Dim sis As CharacterRecord2 = Painter.IslandCatalog.but(.Value5)
+                    Dim sis As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
 
                     Dim syid As GameLabels.FacilityType = sis.Level
                     If syid = GameLabels.FacilityType.遺跡 Then
                         'ランダムな遺跡を決定
-                        Dim izej As Integer() = CommonUtils.CreateRandomArray(21, 1, 1000000, Painter.CompanyState.fcz + .Value1 + Me.ItemEntries.Count)
+                        Dim izej As Integer() = CommonUtils.CreateRandomArray(21, 1, 1000000, Painter.CompanyState.GetSeedTotal + .Value1 + Me.ItemEntries.Count)
 
                         ' The seed above includes the current loot count, so a plot's draw depends
                         ' on how many items earlier plots produced and on the order of _plots.
@@ -913,7 +913,7 @@ morou:
 
                                     '優れずまだ付加がなされていない品目をランダムで探す
 
-                                    Dim shnj As Collection = Painter.IslandCatalog.btq()
+                                    Dim shnj As Collection = Painter.IslandCatalog.BossList()
                                     Dim shnt As New Collection
                                     For Each shnl As QuestRecord In shnj
                                         If shnl.Stage > 1 AndAlso shnl.Duration <= 1 Then
@@ -934,7 +934,7 @@ morou:
                                     namae = GameLabels.LootKind.宝玉
 
                                     ' Example: igo 2 and a roll of 3 give 60 gems worth 24000.
-                                    ransus = Painter.CompanyState.igo * 10 * CommonUtils.NextRandom(1, 5)
+                                    ransus = Painter.CompanyState.Level * 10 * CommonUtils.NextRandom(1, 5)
 
                                     soujyo1 = ransus * 400
 
@@ -948,7 +948,7 @@ morou:
                                 Case 2 '素材
 
                                     namae = GameLabels.LootKind.素材
-                                    Dim tniou As QuestRecord = Painter.IslandCatalog.bvd(CommonUtils.NextRandom(1, 90))
+                                    Dim tniou As QuestRecord = Painter.IslandCatalog.FindBoss(CommonUtils.NextRandom(1, 90))
                                     rarakas = tniou.QuestId
 
                                     ransus = CommonUtils.NextRandom(3, 10)
@@ -971,7 +971,7 @@ morou:
 
                                     namae = GameLabels.LootKind.雑貨
                                     Dim tniou As LabeledSixRecord = _
-                                        Painter.IslandCatalog.bur(CommonUtils.NextSeededRandom(1, 50, izej(g)))
+                                        Painter.IslandCatalog.FindParty(CommonUtils.NextSeededRandom(1, 50, izej(g)))
                                     ransus = 1
 
                                     rarakas = tniou.Value1

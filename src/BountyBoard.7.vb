@@ -20,18 +20,18 @@ Partial Public Class BountyBoard
                         Dim kind As GameLabels.LootKind = .FourthStat
                         Select Case kind
                             Case GameLabels.LootKind.拡張
-                                Dim quest As QuestRecord = Painter.IslandCatalog.GetQuest(.SixthStat)
+                                Dim quest As QuestRecord = Painter.IslandCatalog.FindBoss(.SixthStat)
                                 cells.SetText(1, "壊れた" & quest.QuestTitle & "(" & Painter.Labels.EquipmentKindLabel(quest.Stage) & " 威力" & quest.Reward & ")" & .FifthStat & "個")
                             Case GameLabels.LootKind.設置
                                 cells.SetText(1, "ハンマー" & .FifthStat & "個")
                             Case GameLabels.LootKind.汎用島
-                                Dim material As QuestRecord = Painter.IslandCatalog.GetQuest(.SixthStat)
+                                Dim material As QuestRecord = Painter.IslandCatalog.FindBoss(.SixthStat)
                                 cells.SetText(1, material.QuestTitle & .FifthStat & "個")
                             Case GameLabels.LootKind.コーヒー
                                 cells.SetText(1, Painter.Labels.ResourceGradeLabel(.SixthStat) & .FifthStat & "個")
                             Case GameLabels.LootKind.求人
-                                Dim recruit As LabeledSixRecord = Painter.IslandCatalog.GetLabeledRecord(.SixthStat)
-                                cells.SetText(1, recruit.Label & "(" & Painter.Labels.ShipPartLabel(recruit.Value2) & " " & Painter.FleetState.GetRoleName(recruit.Value1) & ")")
+                                Dim recruit As LabeledSixRecord = Painter.IslandCatalog.FindParty(.SixthStat)
+                                cells.SetText(1, recruit.Label & "(" & Painter.Labels.ShipPartLabel(recruit.Value2) & " " & Painter.FleetState.GetBonusLabel(recruit.Value1) & ")")
                             Case GameLabels.LootKind.書物
                                 cells.SetText(1, Painter.Labels.TicketGradeLabel(.SixthStat) & .FifthStat & "枚")
                             Case GameLabels.LootKind.木材
@@ -59,27 +59,27 @@ Partial Public Class BountyBoard
         For Each item In Me.ItemEntries
             With item
                 If .FirstStat = itemId Then
-                    If Painter.CompanyState.Funds >= .ThirdStat Then
+                    If Painter.CompanyState.Gold >= .ThirdStat Then
 
                         cost = .ThirdStat
                         .Flag = True
-                        Painter.CompanyState.SpendFunds(.ThirdStat, True)
+                        Painter.CompanyState.RemoveGold(.ThirdStat, True)
 
                         Select Case CType(.FourthStat, GameLabels.LootKind)
                             Case GameLabels.LootKind.拡張
                                 Painter.Finance.AddEquipment(.SixthStat, .FifthStat)
                             Case GameLabels.LootKind.設置
-                                Painter.CompanyState.AddHammers(.FifthStat)
+                                Painter.CompanyState.AddStockpile(.FifthStat)
                             Case GameLabels.LootKind.汎用島
                                 Painter.Finance.AddItem(.SixthStat, .FifthStat)
                             Case GameLabels.LootKind.コーヒー
-                                Painter.CompanyState.AddResource(.SixthStat, .FifthStat)
+                                Painter.CompanyState.AddWorkshopLevel(.SixthStat, .FifthStat)
                             Case GameLabels.LootKind.求人
-                                Painter.FleetState.Recruit(.SixthStat)
+                                Painter.FleetState.AddStockpile(.SixthStat)
                             Case GameLabels.LootKind.書物
-                                Painter.CompanyState.AddTickets(.SixthStat, .FifthStat)
+                                Painter.CompanyState.AddUpgradeLevel(.SixthStat, .FifthStat)
                             Case GameLabels.LootKind.木材
-                                Painter.CompanyState.AddLumber(.FifthStat)
+                                Painter.CompanyState.AddReputation(.FifthStat)
                         End Select
 
                     End If
@@ -96,8 +96,8 @@ Partial Public Class BountyBoard
 
         Dim result As New ArrayList
 
-        Dim units As Collection = Painter.IslandCatalog.GetUnits()
-        Dim ranks As Collection = Painter.IslandCatalog.GetUnitRanks()
+        Dim units As Collection = Painter.IslandCatalog.WeaponList()
+        Dim ranks As Collection = Painter.IslandCatalog.GuildList()
 
         For Each unit As UnitRecord2 In units
 
@@ -142,9 +142,9 @@ Partial Public Class BountyBoard
 
             If unit.Endurance > 0 Then
 
-                Dim profile As ProfileRecord = Painter.IslandCatalog.GetProfile(unit.Endurance)
+                Dim profile As ProfileRecord = Painter.IslandCatalog.FindEnemy(unit.Endurance)
 
-                If Painter.CompanyState.GetTagLevel(profile.Speed) >= profile.Defense Then
+                If Painter.CompanyState.GetCapacity(profile.Speed) >= profile.Defense Then
                     cells.NextText = profile.Label
                 Else
                     cells.NextText = ""
@@ -174,7 +174,7 @@ Partial Public Class BountyBoard
                 If .Flag1 Then
                     If .Value5 > 0 Then
 
-                        Dim character As CharacterRecord2 = Painter.IslandCatalog.GetCharacter(.Value5)
+                        Dim character As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                         Dim facility As GameLabels.FacilityType = character.Level
 
                         Dim cells As New Row(14)
@@ -219,7 +219,7 @@ Partial Public Class BountyBoard
                 If .Flag1 = False Then
                     If .Value5 > 0 Then
 
-                        Dim character As CharacterRecord2 = Painter.IslandCatalog.GetCharacter(.Value5)
+                        Dim character As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                         Dim facility As GameLabels.FacilityType = character.Level
 
                         If CanPlace(.Value5, False) = False _
@@ -270,7 +270,7 @@ Partial Public Class BountyBoard
     Public Function GetLevelUpLabel(ByVal profileId As Integer) As String
 
         Dim label As String = ""
-        Dim profile As ProfileRecord = Painter.IslandCatalog.GetProfile(profileId)
+        Dim profile As ProfileRecord = Painter.IslandCatalog.FindEnemy(profileId)
 
         Dim kind As GameLabels.TagKind = profile.Attack
 
@@ -290,7 +290,7 @@ Partial Public Class BountyBoard
 
         Dim result As New ArrayList
 
-        Dim profiles As Collection = Painter.IslandCatalog.GetProfiles()
+        Dim profiles As Collection = Painter.IslandCatalog.EnemyList()
 
         For Each profile As ProfileRecord In profiles
 
@@ -300,7 +300,7 @@ Partial Public Class BountyBoard
 
                 cells.NextText = .Magic
 
-                If Painter.CompanyState.GetTagLevel(.Speed) >= .Defense OrElse GetStockAmount(.RecordId) > 0 Then
+                If Painter.CompanyState.GetCapacity(.Speed) >= .Defense OrElse GetStockAmount(.RecordId) > 0 Then
 
                     cells.NextText = .Label
                     cells.NextText = Painter.Labels.TagKindLabel(.Speed)
@@ -313,9 +313,9 @@ Partial Public Class BountyBoard
                         cells.NextText = "なし"
                     End If
                     cells.NextText = GetStockAmount(.RecordId)
-                    Dim character As CharacterRecord2 = Painter.IslandCatalog.GetCharacter(.Charm)
+                    Dim character As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Charm)
                     cells.NextText = Painter.Labels.FacilityTypeLabel(CType(character.Level, GameLabels.FacilityType))
-                    If Painter.CompanyState.GetTagLevel(.Speed) < .Defense Then
+                    If Painter.CompanyState.GetCapacity(.Speed) < .Defense Then
                         cells.AltText = "ff0000"
                     End If
                     cells.NextText = Painter.Labels.TagKindLabel(CType(.Speed, GameLabels.TagKind)) & "Lv" & .Defense
@@ -329,7 +329,7 @@ Partial Public Class BountyBoard
 
                 Else
                     '不明 初期化
-                    cells.SetText(Painter.LocalText.GetColumnIndex("gh交易品") - 1, "0")
+                    cells.SetText(Painter.LocalText.CountGroup("gh交易品") - 1, "0")
                 End If
 
             End With
@@ -351,7 +351,7 @@ Partial Public Class BountyBoard
 
         Dim result As New ArrayList
 
-        Dim characters As Collection = Painter.IslandCatalog.GetCharacters()
+        Dim characters As Collection = Painter.IslandCatalog.StageList()
 
         For Each character As CharacterRecord2 In characters
 
@@ -429,7 +429,7 @@ Partial Public Class BountyBoard
 
                     If .Flag1 = False Then
 
-                        Dim character As CharacterRecord2 = Painter.IslandCatalog.GetCharacter(.Value5)
+                        Dim character As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                         Dim facility As GameLabels.FacilityType = character.Level
 
                         If facility = GameLabels.FacilityType.闘技場 AndAlso .Value7 = arenaLevel Then
@@ -475,7 +475,7 @@ Partial Public Class BountyBoard
         For Each counter In Me.StockEntries
             With counter
 
-                profile = Painter.IslandCatalog.GetProfile(.Value1)
+                profile = Painter.IslandCatalog.FindEnemy(.Value1)
                 total += .Value2 * profile.Wisdom
 
             End With
@@ -528,7 +528,7 @@ Partial Public Class BountyBoard
 
         Call Me.Reset()
 
-        Dim units As Collection = Painter.IslandCatalog.GetUnits()
+        Dim units As Collection = Painter.IslandCatalog.WeaponList()
 
         For Each unit As UnitRecord2 In units
             Dim entry As ProfileCounters
@@ -541,7 +541,7 @@ Partial Public Class BountyBoard
             End With
         Next
 
-        Dim sites As Collection = Painter.IslandCatalog.GetSites()
+        Dim sites As Collection = Painter.IslandCatalog.BattleList()
 
         For Each site As SixIntRecord In sites
             Dim slot As ExtendedCounters
@@ -565,7 +565,7 @@ Partial Public Class BountyBoard
 
                 ElseIf .Value6 > 0 Then
                     'クリーチャーハウス
-                    Dim detail As FiveIntRecord = Painter.IslandCatalog.GetSiteDetail(.Value6)
+                    Dim detail As FiveIntRecord = Painter.IslandCatalog.FindAbility(.Value6)
 
                     With detail
                         slot.Value5 = .Value2
@@ -587,7 +587,7 @@ Partial Public Class BountyBoard
         Call Me.UpdateLevelGaps()
         Call Me.ResetLoot()
 
-        Dim fixedSlots As Collection = Painter.IslandCatalog.GetFixedSlots()
+        Dim fixedSlots As Collection = Painter.IslandCatalog.CharacterList()
 
         For Each fixedSlot As TenFieldRecord In fixedSlots
             With Me.FindSlot(fixedSlot.Value5)
@@ -596,7 +596,7 @@ Partial Public Class BountyBoard
 
         Next
 
-        Dim events As Collection = Painter.IslandCatalog.GetEvents()
+        Dim events As Collection = Painter.IslandCatalog.MountList()
         Dim request As StatusStats
         Dim pending As New ArrayList
 
@@ -679,7 +679,7 @@ Partial Public Class BountyBoard
     ' 交易品属性のタウンの依頼内容リスト書き込み
     Private Sub BuildRequestReport()
 
-        Dim events As Collection = Painter.IslandCatalog.GetEvents()
+        Dim events As Collection = Painter.IslandCatalog.MountList()
 
         Dim report As String = ""
         Dim cost As Integer
@@ -707,11 +707,11 @@ Partial Public Class BountyBoard
 
                 Select Case condition
 
-                    Case GameLabels.FleetStat.社会統計
+                    Case GameLabels.FleetStat.RecipeCount
 
                         conditionText &= Painter.Labels.WeaponGroupLabel(CType(.RepeatCount, GameLabels.WeaponGroup)) & .Cooldown
 
-                    Case GameLabels.FleetStat.自己統計
+                    Case GameLabels.FleetStat.SubGroupLevel
 
                         conditionText &= Painter.Labels.TagKindLabel(CType(.RepeatCount, GameLabels.TagKind)) & "Lv" & .Cooldown
 
@@ -724,7 +724,7 @@ Partial Public Class BountyBoard
 
                 level = slot.Value7
 
-                character = Painter.IslandCatalog.GetCharacter(slot.Value5)
+                character = Painter.IslandCatalog.FindStage(slot.Value5)
                 facility = character.Level
 
                 Select Case facility
@@ -736,7 +736,7 @@ Partial Public Class BountyBoard
 
                 action = CType(.TriggerX, GameLabels.FacilityAction)
 
-                If action = GameLabels.FacilityAction.段階クエスト Then
+                If action = GameLabels.FacilityAction.Renovation Then
 
                     level += 1
 

@@ -270,9 +270,9 @@ Partial Public Class BountyBoard
                                 ' A nonzero Value16 replaces Value8 as the profile source for this
                                 ' one payout and is then cleared. Value14 is zeroed so the same
                                 ' amount is not paid twice.
-                                gain = Painter.IslandCatalog.GetProfile(.Value16).Vitality * .Value14
+                                gain = Painter.IslandCatalog.FindEnemy(.Value16).Vitality * .Value14
                             Else
-                                gain = Painter.IslandCatalog.GetProfile(.Value8).Vitality * .Value14
+                                gain = Painter.IslandCatalog.FindEnemy(.Value8).Vitality * .Value14
                             End If
                             .Value14 = 0
                             result.AddToPrimary(gain)
@@ -296,22 +296,22 @@ Partial Public Class BountyBoard
             With plot
                 If .Flag1 = True Then
                     If .Value5 > 0 AndAlso .Value7 > 0 Then
-                        Dim character As CharacterRecord2 = Painter.IslandCatalog.GetCharacter(.Value5)
+                        Dim character As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                         Dim uaVari As ProfileCounters = GetCounters(.Value2)
-                        Dim unit As UnitRecord2 = Painter.IslandCatalog.GetUnit(.Value2)
+                        Dim unit As UnitRecord2 = Painter.IslandCatalog.FindWeapon(.Value2)
                         ' Only characters whose Level is this facility type earn experience. Every
                         ' other case records nothing for the plot.
                         Select Case character.Level
                             Case GameLabels.FacilityType.一字一句を確かめる
                                 Dim rate As Double = 0 '確率を決定する
                                 Dim exp As Integer = 0 'EXPを決定する
-                                For Each uaVari2 As ItemRecord2 In Painter.IslandCatalog.GetItems
+                                For Each uaVari2 As ItemRecord2 In Painter.IslandCatalog.VehicleList
                                     If uaVari2.ItemId = .Value5 Then
                                         '一字一句を確かめる専門学問
                                         exp = uaVari2.SellValue * (((.Value7 + 1) ^ 2) / 2.5)
                                         ' Seasons 1 to 4 each pick one item stat worth a tenth of
                                         ' its value. Any other season adds nothing.
-                                        Select Case Painter.CompanyState.GetSeason
+                                        Select Case Painter.CompanyState.GetSeasonIndex
                                             Case 1
                                                 rate += uaVari2.Damage / 10
                                             Case 2
@@ -402,9 +402,9 @@ Partial Public Class BountyBoard
 
                                         rate += skillBonus
                                         If rate > 0 Then
-                                            rate += ((unit.Charisma + 1) * 100) / CommonUtils.NextSeededRandom(150, 250, Painter.CompanyState.GetDay + .Value1)
+                                            rate += ((unit.Charisma + 1) * 100) / CommonUtils.NextSeededRandom(150, 250, Painter.CompanyState.GetSeedTotal + .Value1)
                                             ' Period 1 adds nothing, and each later period adds 3.
-                                            rate += (Painter.CompanyState.GetPeriod * 3) - 3
+                                            rate += (Painter.CompanyState.GetYear * 3) - 3
                                             ' Divides the rate among the slots CountMatchingSlots
                                             ' reports for this profile and item.
                                             rate /= CountMatchingSlots(.Value2, .Value5)

@@ -17,21 +17,21 @@ Partial Public Class CaptainRoom
                 "仲間の経験値アップ", "陣形経験値アップ", "探索アップ", "建設アップ", "交渉アップ", "研究アップ", _
                 "商人ランキング"}
         Dim value(caption.Count - 1) As Integer
-        value(0) = Painter.CompanyState.GetLifetimeStat(GameLabels.LifetimeStat.stShIs)
-        value(1) = Painter.WorldState.CountTradedGoods()
-        value(2) = Painter.WorldState.TotalGoodsSoldQuantity()
-        value(3) = Painter.WorldState.TotalGoodsSoldWeight()
-        value(4) = Painter.CompanyState.GetLifetimeStat(GameLabels.LifetimeStat.stUri)
-        value(5) = Painter.CompanyState.GetLifetimeStat(GameLabels.LifetimeStat.stIrc)
-        value(6) = Painter.CompanyState.GetLifetimeStat(GameLabels.LifetimeStat.stKok)
-        value(7) = Painter.CompanyState.GetLifetimeStat(GameLabels.LifetimeStat.stSsk)
-        value(8) = Painter.CompanyState.GetLifetimeStat(GameLabels.LifetimeStat.stShk)
-        value(9) = Painter.CompanyState.GetLifetimeStat(GameLabels.LifetimeStat.stUnx)
-        value(10) = Painter.WorldState.TotalOwnedPropertyLevel()
-        value(11) = Painter.Expedition.CountDungeonExplorations()
-        value(12) = Painter.Expedition.CountDungeonsCompleted()
+        value(0) = Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalIslandsVisited)
+        value(1) = Painter.WorldState.CountStockedItems()
+        value(2) = Painter.WorldState.GetTotalQuantity()
+        value(3) = Painter.WorldState.GetTotalValue()
+        value(4) = Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales)
+        value(5) = Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.RandomRequestsDone)
+        value(6) = Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSailDistance)
+        value(7) = Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalActionPowerUsed)
+        value(8) = Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalPassengers)
+        value(9) = Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalFares)
+        value(10) = Painter.WorldState.SumCompletedLevels()
+        value(11) = Painter.Expedition.CountRecruitedExplorers()
+        value(12) = Painter.Expedition.CountWorkingExplorers()
         value(13) = Painter.Finance.CountResearchedItems()
-        value(14) = Painter.Expedition.CountTreasuresFound()
+        value(14) = Painter.Expedition.CountFoundExplorers()
 
         Dim intervalX As Integer = 20
         Dim intervalY As Integer = 55
@@ -46,20 +46,20 @@ Partial Public Class CaptainRoom
         Next
         For i = 15 To 20
             Painter.AddTextItem(sList, caption(i), , , , intervalX + 10, intervalY + 10 + i * 20, 300, 20)
-            Painter.AddTextItem(sList, Painter.CompanyState.GetUpgradeLevel(i + 1), , , , intervalX + 10 + 150, intervalY + 10 + i * 20, 130, 20, StringAlignment.Far)
+            Painter.AddTextItem(sList, Painter.CompanyState.GetCapacity(i + 1), , , , intervalX + 10 + 150, intervalY + 10 + i * 20, 130, 20, StringAlignment.Far)
         Next
         Painter.AddTextItem(sList, caption(21), , , , intervalX + 10, intervalY + 10 + 420, 300, 20)
-        Painter.AddTextItem(sList, Painter.FleetState.GetMerchantRank(), , , , intervalX + 10 + 150, intervalY + 10 + 420, 130, 20, StringAlignment.Far)
+        Painter.AddTextItem(sList, Painter.FleetState.CountOverloadedFleets(), , , , intervalX + 10 + 150, intervalY + 10 + 420, 130, 20, StringAlignment.Far)
 
-        If (Painter.CompanyState.airlineGoalChecked = False) Then
+        If (Painter.CompanyState.HasPaidOffDebt = False) Then
             Painter.AddTextItem(sList, "目的 20年以内に、借金100万ジェリーを銀行に一括返済する", , , , intervalX + 10, intervalY + 10 + 460, 600, 20)
-        ElseIf (Painter.CompanyState.airlineGoal2Checked = False) Then
+        ElseIf (Painter.CompanyState.IsEnded = False) Then
             Painter.AddTextItem(sList, "目的 季節の売り上げ400万ジェリー以上、闘技場ランク5大会で優勝する", , , , intervalX + 10, intervalY + 10 + 460, 600, 20)
         Else
             Painter.AddTextItem(sList, "目的 なし", , , , intervalX + 10, intervalY + 10 + 460, 300, 20)
         End If
 
-        Painter.CompanyState.AppendStatusLines(sList, intervalX, intervalY)
+        Painter.CompanyState.DrawSeasonSummary(sList, intervalX, intervalY)
 
 
         Using g As Graphics = Graphics.FromImage(Me.DisplayBox.Image)
@@ -96,11 +96,11 @@ Partial Public Class CaptainRoom
             Case "基本情報"
                 sUpdateKihonList()
             Case "島"
-                strs = Painter.WorldState.GetIslandList()
+                strs = Painter.WorldState.GetRankedRows()
             Case "自社物件"
-                strs = Painter.WorldState.GetOwnPropertyList()
+                strs = Painter.WorldState.GetCompletedFacilityRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(280, 120)
                 End With
                 With Me.lastList
@@ -108,9 +108,9 @@ Partial Public Class CaptainRoom
                     .Size = New Size(280, 135)
                 End With
             Case "独立物件"
-                strs = Painter.WorldState.GetIndependentPropertyList()
+                strs = Painter.WorldState.GetAvailableFacilityRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(280, 120)
                 End With
                 With Me.lastList
@@ -118,9 +118,9 @@ Partial Public Class CaptainRoom
                     .Size = New Size(280, 135)
                 End With
             Case "交易品"
-                strs = Painter.WorldState.GetTradeGoodsList()
+                strs = Painter.WorldState.GetStockpileRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(56, 56)
                 End With
                 With Me.lastList
@@ -143,35 +143,35 @@ Partial Public Class CaptainRoom
             Case "薬"
                 strs = Painter.Finance.GetMedicineList()
             Case "船"
-                strs = Painter.FleetState.GetShipList()
+                strs = Painter.FleetState.BuildShipyardRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(50, 50)
                 End With
             Case "船アイテム"
-                strs = Painter.FleetState.GetShipItemList()
+                strs = Painter.FleetState.BuildStockpileSummaryRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(56, 56)
                 End With
             Case "ライバル船"
-                strs = Painter.FleetState.GetRivalShipList()
+                strs = Painter.FleetState.BuildFleetSummaryRows()
             Case "迷宮"
-                strs = Painter.Expedition.GetDungeonList()
+                strs = Painter.Expedition.BuildExplorerRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(200, 120)
                 End With
             Case "財宝"
-                strs = Painter.Expedition.GetTreasureList()
+                strs = Painter.Expedition.BuildTreasureRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(56, 56)
                 End With
             Case "モンスター"
-                strs = Painter.Expedition.GetMonsterList()
+                strs = Painter.Expedition.BuildMonsterRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(200, 60)
                 End With
                 With Me.lastList
@@ -180,9 +180,9 @@ Partial Public Class CaptainRoom
                 End With
 
             Case "陣形"
-                strs = Painter.Expedition.GetFormationList()
+                strs = Painter.Expedition.BuildLocationRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 20 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 20 + sLeft, 55)
                     .Size = New Size(430, 130)
                 End With
                 With Me.lastList
@@ -190,12 +190,12 @@ Partial Public Class CaptainRoom
                     .Size = New Size(400, 300)
                 End With
             Case "闘技場"
-                strs = Painter.Expedition.GetArenaList()
+                strs = Painter.Expedition.BuildPlotRows()
 
             Case "建物"
-                strs = Painter.WorldState.GetBuildingList()
+                strs = Painter.WorldState.GetIslandRequirementRows()
                 With Me.thisList
-                    .Location = New Point(Painter.LocalText.GetGridWidth("gh" & lastName) + 0 + sLeft, 55)
+                    .Location = New Point(Painter.LocalText.SumWidth("gh" & lastName) + 0 + sLeft, 55)
                     .Size = New Size(200, 90)
                 End With
                 With Me.lastList
@@ -204,7 +204,7 @@ Partial Public Class CaptainRoom
                 End With
         End Select
         If strs.Count > 0 Then
-            Me.cList.LoadGrid(Painter.LocalText.GetGridHeaders("gh" & lastName), strs, True)
+            Me.cList.LoadGrid(Painter.LocalText.GetGroupHeaders("gh" & lastName), strs, True)
             Me.cList.Visible = True
         End If
     End Sub
@@ -319,29 +319,29 @@ Partial Public Class CaptainRoom
                         Me.thisList.Refresh()
                         Me.thisList.Visible = True
 
-                        Dim hd As ProfileRecord = Painter.IslandCatalog.GetGoodsProfile(id)
+                        Dim hd As ProfileRecord = Painter.IslandCatalog.FindEnemy(id)
                         Using g As Graphics = Graphics.FromImage(Me.lastList.Image)
                             g.DrawImage(Me.DisplayBox.Image, 0, 0, New Rectangle(Me.lastList.Left, Me.lastList.Top, Me.lastList.Width, Me.lastList.Height), GraphicsUnit.Pixel)
                             CommonUtils.OverlayColorOnGraphics(g, New Point(0, 0), New Size(Me.lastList.Width, Me.lastList.Height), Color.Black, 50)
 
                             Dim painting As String
                             If hd.Tier > 0 Then
-                                painting = "原料1 " & Painter.WorldState.GetGoodsName(hd.Tier) & vbCrLf
+                                painting = "原料1 " & Painter.WorldState.GetItemName(hd.Tier) & vbCrLf
                             Else
                                 painting = "原料1 なし" & vbCrLf
                             End If
                             If hd.Power > 0 Then
-                                painting &= "原料2 " & Painter.WorldState.GetGoodsName(hd.Power) & vbCrLf
+                                painting &= "原料2 " & Painter.WorldState.GetItemName(hd.Power) & vbCrLf
                             Else
                                 painting &= "原料2 なし" & vbCrLf
                             End If
                             If hd.Agility > 0 Then
-                                painting &= "原料3 " & Painter.WorldState.GetGoodsName(hd.Agility)
+                                painting &= "原料3 " & Painter.WorldState.GetItemName(hd.Agility)
                             Else
                                 painting &= "原料3 なし"
                             End If
 
-                            Select Case CType(Painter.IslandCatalog.GetFacility(hd.Charm).Level, GameLabels.FacilityType)
+                            Select Case CType(Painter.IslandCatalog.FindStage(hd.Charm).Level, GameLabels.FacilityType)
                                 Case GameLabels.FacilityType.TileRestricted
                                     painting &= vbCrLf & Painter.Labels.TerrainTypeLabel(CType(hd.Resistance, GameLabels.TerrainType)) & "タイルのみ"
                             End Select
@@ -353,17 +353,17 @@ Partial Public Class CaptainRoom
                         Me.lastList.Visible = True
                     End If
                 Case Me.lastName = "迷宮"
-                    Dim cost As ResourceBlock = Painter.Expedition.GetDungeonRequirements(id)
-                    Dim m As TenFieldRecord = Painter.IslandCatalog.GetDungeon(id)
+                    Dim cost As ResourceBlock = Painter.Expedition.GetExplorer(id)
+                    Dim m As TenFieldRecord = Painter.IslandCatalog.FindCharacter(id)
 
                     Dim painting As String
-                    painting = "探索費用 " & Painter.Expedition.GetExplorationCost(id) & "J"
+                    painting = "探索費用 " & Painter.Expedition.CalcUpgradeCost(id) & "J"
                     Dim coinId As Integer = 0
                     Dim coinNum As Integer = 0
                     If m.Value2 > 2 Then
-                        Painter.Expedition.GetPermitTicket(id, coinId, coinNum)
+                        Painter.Expedition.ResolveSkillSlot(id, coinId, coinNum)
                         painting = CommonUtils.AppendLine(painting, Painter.Labels.TicketGradeLabel(CType(coinId, GameLabels.TicketGrade)) & coinNum & "枚で許可")
-                        painting = CommonUtils.AppendLine(painting, "必要な合計Lv" & Painter.Expedition.GetRequiredTotalLevel(id) & "")
+                        painting = CommonUtils.AppendLine(painting, "必要な合計Lv" & Painter.Expedition.GetExplorerPower(id) & "")
                     Else
                         painting = CommonUtils.AppendLine(painting, "")
                         painting &= vbCrLf
@@ -407,7 +407,7 @@ Partial Public Class CaptainRoom
                     Else
                         Using g As Graphics = Graphics.FromImage(Me.thisList.Image)
                             g.DrawImage(Painter.ImageStore.GetBitmap("枠船アイテム"), 0, 0, New Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
-                            g.DrawImage(Painter.ImageStore.GetBitmap(Painter.FleetState.GetShipItemImageKey(id)), 3, 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                            g.DrawImage(Painter.ImageStore.GetBitmap(Painter.FleetState.GetSoundEffectName(id)), 3, 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                         End Using
                         Me.thisList.Refresh()
                         Me.thisList.Visible = True
@@ -417,7 +417,7 @@ Partial Public Class CaptainRoom
                         Me.thisList.Visible = False
                         Me.lastList.Visible = False
                     Else
-                        Dim painting As String = Painter.Expedition.GetMonsterDescription(id)
+                        Dim painting As String = Painter.Expedition.DescribeSkills(id)
 
                         Using g As Graphics = Graphics.FromImage(Me.thisList.Image)
                             With Me.thisList
@@ -438,7 +438,7 @@ Partial Public Class CaptainRoom
 
                                 g.DrawImage(Me.DisplayBox.Image, 0, 0, New Rectangle(.Left, .Top, .Width, .Height), GraphicsUnit.Pixel)
                             End With
-                            Dim mm As ItemRecord = Painter.IslandCatalog.GetMonster(id)
+                            Dim mm As ItemRecord = Painter.IslandCatalog.FindHint(id)
                             g.DrawImage(Painter.ImageStore.GetBitmap("m" & id.ToString("000")), 0, 0, New Rectangle(0, 0, mm.Value18 * 100, mm.Value18 * 100), GraphicsUnit.Pixel)
 
                         End Using
@@ -451,7 +451,7 @@ Partial Public Class CaptainRoom
                         Me.thisList.Visible = False
                         Me.lastList.Visible = False
                     Else
-                        Dim ship As RecordEntry = Painter.IslandCatalog.GetShip(id)
+                        Dim ship As RecordEntry = Painter.IslandCatalog.FindMap(id)
                         Using g As Graphics = Graphics.FromImage(Me.thisList.Image)
                             With Me.thisList
                                 g.DrawImage(Me.DisplayBox.Image, 0, 0, New Rectangle(.Left, .Top, .Width, .Height), GraphicsUnit.Pixel)
@@ -471,7 +471,7 @@ Partial Public Class CaptainRoom
                         Me.thisList.Visible = False
                         Me.lastList.Visible = False
                     Else
-                        Dim cost As Collection = Painter.IslandCatalog.GetUpkeepTable()
+                        Dim cost As Collection = Painter.IslandCatalog.TowerList()
                         Dim painting As New Collection
                         Painter.AddTextItem(painting, "維持費")
                         For Each upkeep As SevenIntRecord In cost
@@ -499,7 +499,7 @@ Partial Public Class CaptainRoom
                             .Visible = True
                         End With
 
-                        Dim data As CharacterRecord2 = Painter.IslandCatalog.GetFacility(id)
+                        Dim data As CharacterRecord2 = Painter.IslandCatalog.FindStage(id)
                         Select Case CType(data.Level, GameLabels.FacilityType)
                             Case GameLabels.FacilityType.SeasonalSupply
                                 painting.Clear()
@@ -549,9 +549,9 @@ Partial Public Class CaptainRoom
                         Me.lastList.Visible = False
                     Else
                         Dim mformId As Integer = id
-                        Dim pList As Collection = Painter.IslandCatalog.GetFormationSlots()
-                        Dim auraList As Collection = Painter.IslandCatalog.GetFormationEffects()
-                        Dim group As FourteenFieldRecord = Painter.IslandCatalog.GetFormation(id)
+                        Dim pList As Collection = Painter.IslandCatalog.SkillList()
+                        Dim auraList As Collection = Painter.IslandCatalog.QuestList()
+                        Dim group As FourteenFieldRecord = Painter.IslandCatalog.FindItem(id)
                         Dim damage(4) As Collection
 
                         Using g As Graphics = Graphics.FromImage(Me.thisList.Image)
@@ -603,13 +603,13 @@ Partial Public Class CaptainRoom
                                 Next
                             Next
 
-                            Dim requiredList As Collection = Painter.IslandCatalog.GetFormationPrerequisites()
+                            Dim requiredList As Collection = Painter.IslandCatalog.PetList()
                             Dim descriI As Integer = 1
                             CommonUtils.DrawText(g, "閃くのに必要な陣形", Painter.ListFont, New RectangleF(280, 0, 150, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
                             For Each pi001 As ThreeIntPairRecord In requiredList
                                 With pi001
                                     If .Value2 = mformId Then
-                                        CommonUtils.DrawText(g, Painter.Expedition.GetFormationName(.Value3), Painter.ListFont, New RectangleF(280, descriI * 20, 150, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                                        CommonUtils.DrawText(g, Painter.Expedition.GetLocationName(.Value3), Painter.ListFont, New RectangleF(280, descriI * 20, 150, 20), Color.White, StringAlignment.Near, StringAlignment.Center, False)
                                         descriI += 1
                                     End If
                                 End With
@@ -636,13 +636,13 @@ Partial Public Class CaptainRoom
                             Dim iGet As Boolean = False
                             painting = ""
                             If group.Value4 > 0 Then
-                                iGet = Painter.Expedition.HasEffect(group.Value4)
+                                iGet = Painter.Expedition.IsGateOpen(group.Value4)
                                 If iGet = True Then
                                     painting = "(獲得済み)"
                                 Else
                                     painting = "(未獲得)"
                                 End If
-                                Dim fIp1 As IntStringIntRecord = Painter.IslandCatalog.GetFixedEffect(group.Value4)
+                                Dim fIp1 As IntStringIntRecord = Painter.IslandCatalog.FindMonster(group.Value4)
                                 CommonUtils.DrawText(g, "固定全体効果1 " & fIp1.Label & painting, Painter.MediumFont, _
                                        New RectangleF(iX, iY, iW, iH), Color.White, StringAlignment.Near, StringAlignment.Near, True)
                             Else
@@ -650,13 +650,13 @@ Partial Public Class CaptainRoom
                                        New RectangleF(iX, iY, iW, iH), Color.White, StringAlignment.Near, StringAlignment.Near, True)
                             End If
                             If group.Value5 > 0 Then
-                                iGet = Painter.Expedition.HasEffect(group.Value5)
+                                iGet = Painter.Expedition.IsGateOpen(group.Value5)
                                 If iGet = True Then
                                     painting = "(獲得済み)"
                                 Else
                                     painting = "(未獲得)"
                                 End If
-                                Dim fIp2 As IntStringIntRecord = Painter.IslandCatalog.GetFixedEffect(group.Value5)
+                                Dim fIp2 As IntStringIntRecord = Painter.IslandCatalog.FindMonster(group.Value5)
                                 CommonUtils.DrawText(g, "固定全体効果2 " & fIp2.Label & painting, Painter.MediumFont, _
                                        New RectangleF(iX, iY + 20, iW, iH), Color.White, StringAlignment.Near, StringAlignment.Near, True)
                             Else
@@ -664,13 +664,13 @@ Partial Public Class CaptainRoom
                                        New RectangleF(iX, iY + 20, iW, iH), Color.White, StringAlignment.Near, StringAlignment.Near, True)
                             End If
                             If group.Value6 > 0 Then
-                                iGet = Painter.Expedition.HasEffect(group.Value6)
+                                iGet = Painter.Expedition.IsGateOpen(group.Value6)
                                 If iGet = True Then
                                     painting = "(獲得済み)"
                                 Else
                                     painting = "(未獲得)"
                                 End If
-                                Dim fIp3 As IntStringIntRecord = Painter.IslandCatalog.GetFixedEffect(group.Value6)
+                                Dim fIp3 As IntStringIntRecord = Painter.IslandCatalog.FindMonster(group.Value6)
                                 CommonUtils.DrawText(g, "固定全体効果3 " & fIp3.Label & painting, Painter.MediumFont, _
                                        New RectangleF(iX, iY + 40, iW, iH), Color.White, StringAlignment.Near, StringAlignment.Near, True)
                             Else

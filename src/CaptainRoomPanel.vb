@@ -15,7 +15,7 @@ Partial Public Class CaptainRoomPanel
     Private Sub display()
         Dim gsMyTrade As ProfileRecord
         If intTrade > 0 Then
-            gsMyTrade = Painter.IslandCatalog.buv(intTrade)
+            gsMyTrade = Painter.IslandCatalog.FindEnemy(intTrade)
             lbTrade.Text = "生産交易品　" & gsMyTrade.Label
             With gsMyTrade
                 lbSend.Visible = True
@@ -67,7 +67,7 @@ Partial Public Class CaptainRoomPanel
             Dim i As Integer
 
             If intTrade > 0 Then
-                hajimeTrade = Painter.IslandCatalog.buv(intTrade)
+                hajimeTrade = Painter.IslandCatalog.FindEnemy(intTrade)
                 intSell = Painter.WorldState.GetStockCount(intTrade)
                 gr.DrawImage(Painter.ImageStore.GetBitmap("枠特産品"), np.Left, np.Top, New Drawing.Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
                 gr.DrawImage(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(intTrade)), np.Left + 3, np.Top + 3, New Drawing.Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
@@ -81,7 +81,7 @@ Partial Public Class CaptainRoomPanel
             If ftSlot.Value8 > 0 Then
                 If intTrade > 0 Then
                     If ftSlot.Value8 <> intTrade Then
-                        topicTrade = Painter.IslandCatalog.buv(ftSlot.Value8)
+                        topicTrade = Painter.IslandCatalog.FindEnemy(ftSlot.Value8)
                         hajime = Painter.WorldState.GetStockCount(ftSlot.Value8)
 
                         gr.DrawImage(Painter.ImageStore.GetBitmap("枠特産品"), np.Left, np.Top + 80, New Drawing.Rectangle(0, 0, 56, 56), GraphicsUnit.Pixel)
@@ -99,7 +99,7 @@ Partial Public Class CaptainRoomPanel
                 Dim x, y As Integer
                 x = ((i - 1) \ 7) * 140
                 y = ((i - 1) Mod 7) * 20 + 140
-                CommonUtils.DrawText(gr, Painter.Labels.TagKindLabel(CType(i, GameLabels.TagKind)) & " Lv" & Painter.CompanyState.fbf(i), Painter.MediumFont, New Drawing.RectangleF(CSng(np.Left + x), CSng(np.Top + y), 140, 20), Color.White, Drawing.StringAlignment.Near, Drawing.StringAlignment.Center, False)
+                CommonUtils.DrawText(gr, Painter.Labels.TagKindLabel(CType(i, GameLabels.TagKind)) & " Lv" & Painter.CompanyState.GetCapacity(i), Painter.MediumFont, New Drawing.RectangleF(CSng(np.Left + x), CSng(np.Top + y), 140, 20), Color.White, Drawing.StringAlignment.Near, Drawing.StringAlignment.Center, False)
             Next
 
         End Using
@@ -137,7 +137,7 @@ Partial Public Class CaptainRoomPanel
         ShowBackdrop(True)
         _highlightIndex = intIndex
         DrawHighlightRow()
-        ftSlot = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.igu, _highlightIndex))
+        ftSlot = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, _highlightIndex))
         selectClear()
     End Sub
 
@@ -211,7 +211,7 @@ Partial Public Class CaptainRoomPanel
 
     Private Sub change(ByVal sender As Object, ByVal e As MouseEventArgs) Handles lbTrade.MouseClick
         '生産交易品を取得
-        Dim col As ArrayList = Painter.WorldState.GetCandidateRows(ftSlot.Value1, Painter.CompanyState.igu)
+        Dim col As ArrayList = Painter.WorldState.GetCandidateRows(ftSlot.Value1, Painter.CompanyState.Rank)
         If col.Count > 0 Then
             Dim def As Integer = 0
             Dim np As New ProductionContext

@@ -16,7 +16,7 @@ Public Class CaptainRoomScreen
         Dim lbTextMercenary As GraphicsHelpers.TextLine
         Dim Enable As Boolean = True
         Dim CP As Integer = Painter.Finance.bwf(NS)
-        Dim FCP As Integer = Painter.Finance.bwg(Painter.CompanyState.igu, _portCode, NS, _projectKind)
+        Dim FCP As Integer = Painter.Finance.bwg(Painter.CompanyState.Rank, _portCode, NS, _projectKind)
         Dim TotalFP As Integer = TotalSelectedValue()
         Dim sX As Integer = 20
         Dim sY As Integer = 205
@@ -31,7 +31,7 @@ Public Class CaptainRoomScreen
         Labels.Add(lbText)
 
         sP = New GraphicsHelpers.TextLine("必要行動力　value", CP, sX, sY + 20, SrcPos.Width, 20)
-        If CP > Painter.CompanyState.ign Then
+        If CP > Painter.CompanyState.Energy Then
             sP.ValueColorHex = "ff0000"
             Enable = False
         End If
@@ -41,7 +41,7 @@ Public Class CaptainRoomScreen
         Labels.Add(sP)
 
         sP = New GraphicsHelpers.TextLine("必要金額　valueJ", FCP, sX, sY + 60, SrcPos.Width, 20)
-        If FCP > Painter.CompanyState.igt Then
+        If FCP > Painter.CompanyState.Gold Then
             sP.ValueColorHex = "ff0000"
             Enable = False
         End If
@@ -53,12 +53,12 @@ Public Class CaptainRoomScreen
             Else
                 If _counters.Value11 = 0 Then
 
-                    Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_structureId)
+                    Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_structureId)
                     sP = New GraphicsHelpers.TextLine("建設建物 " & BD.Label, sX, sY + 80, SrcPos.Width, 20)
                     Labels.Add(sP)
 
-                    lbTextMercenary = New GraphicsHelpers.TextLine("必要なD資源 value / " & Painter.CompanyState.fbb(0), BD.Rank, sX, sY + 100, SrcPos.Width, 20)
-                    If BD.Rank > Painter.CompanyState.fbb(0) Then
+                    lbTextMercenary = New GraphicsHelpers.TextLine("必要なD資源 value / " & Painter.CompanyState.GetWorkshopLevel(0), BD.Rank, sX, sY + 100, SrcPos.Width, 20)
+                    If BD.Rank > Painter.CompanyState.GetWorkshopLevel(0) Then
                         lbTextMercenary.ValueColorHex = "ff0000"
                         Enable = False
                     End If
@@ -70,7 +70,7 @@ Public Class CaptainRoomScreen
             End If
 
         ElseIf _projectKind = GameLabels.ProjectKind._建設 Then
-            Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_structureId)
+            Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_structureId)
             Dim lbText_Use As GraphicsHelpers.TextLine
             sP = New GraphicsHelpers.TextLine("建設建物 " & BD.Label, sX, sY + 80, SrcPos.Width, 20)
             Labels.Add(sP)
@@ -80,14 +80,14 @@ Public Class CaptainRoomScreen
             Labels.Add(lbText_Use)
             '改修計画
         ElseIf _projectKind = GameLabels.ProjectKind._改修 AndAlso _counters.Value11 = 0 Then
-            Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_counters.Value5)
+            Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_counters.Value5)
             Dim lbText_Use As GraphicsHelpers.TextLine
 
             sP = New GraphicsHelpers.TextLine("改修建物 " & BD.Label, sX, sY + 80, SrcPos.Width, 20)
             Labels.Add(sP)
 
-            lbTextMercenary = New GraphicsHelpers.TextLine("必要な" & Painter.Labels.ResourceGradeLabel(DirectCast(_counters.Value7, GameLabels.ResourceGrade)) & " value / " & Painter.CompanyState.fbb(_counters.Value7), BD.Rank, sX, sY + 100, SrcPos.Width, 20)
-            If BD.Rank > Painter.CompanyState.fbb(_counters.Value7) Then
+            lbTextMercenary = New GraphicsHelpers.TextLine("必要な" & Painter.Labels.ResourceGradeLabel(DirectCast(_counters.Value7, GameLabels.ResourceGrade)) & " value / " & Painter.CompanyState.GetWorkshopLevel(_counters.Value7), BD.Rank, sX, sY + 100, SrcPos.Width, 20)
+            If BD.Rank > Painter.CompanyState.GetWorkshopLevel(_counters.Value7) Then
                 lbTextMercenary.ValueColorHex = "ff0000"
                 Enable = False
             End If
@@ -97,7 +97,7 @@ Public Class CaptainRoomScreen
             Labels.Add(lbText_Use)
             '改修継続中
         ElseIf _projectKind = GameLabels.ProjectKind._改修 Then
-            Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_counters.Value5)
+            Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_counters.Value5)
             Dim lbText_Use As GraphicsHelpers.TextLine
 
             sP = New GraphicsHelpers.TextLine("改修建物 " & BD.Label, sX, sY + 80, SrcPos.Width, 20)
@@ -106,7 +106,7 @@ Public Class CaptainRoomScreen
             lbText_Use = New GraphicsHelpers.TextLine("改修コスト " & _counters.Value11 & " / " & Painter.WorldState.GetBuildCost(_counters.Value5, _counters.Value7 + 1), sX, sY + 100, SrcPos.Width, 20)
             Labels.Add(lbText_Use)
         ElseIf _projectKind = GameLabels.ProjectKind._修理 Then
-            Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_counters.Value5)
+            Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_counters.Value5)
             Dim lbText_Use As GraphicsHelpers.TextLine
 
             sP = New GraphicsHelpers.TextLine("修理建物 " & BD.Label, sX, sY + 80, SrcPos.Width, 20)
@@ -133,7 +133,7 @@ Public Class CaptainRoomScreen
         _nameIndex = 0
         _portCode = portCode
         ResetView()
-        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.igu, _portCode))
+        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, _portCode))
         Me.lbStructure.Visible = False
         lbNameChange.Visible = False
         lbName.Visible = False
@@ -182,17 +182,17 @@ Public Class CaptainRoomScreen
     End Sub
 
     Private Sub OnExecute() Handles MyBase.Executed
-        Painter.CompanyState.fde(Painter.Finance.bwf(CountSelected()))
-        Painter.CompanyState.fau(Painter.Finance.bwg(Painter.CompanyState.igu, _portCode, CountSelected(), _projectKind), True)
+        Painter.CompanyState.SpendEnergy(Painter.Finance.bwf(CountSelected()))
+        Painter.CompanyState.RemoveGold(Painter.Finance.bwg(Painter.CompanyState.Rank, _portCode, CountSelected(), _projectKind), True)
         Dim NS As Integer = TotalSelectedValue()
         Dim ML As Integer = Painter.Finance.bwh(_projectKind, _counters.Value7, 1)
         Dim TextList As New Collection
         For b As Integer = 0 To 11
             If _slotSelected(b) Then
-                Dim MS As CharacterRecord = Painter.IslandCatalog.buu(_slotIds(b))
+                Dim MS As CharacterRecord = Painter.IslandCatalog.FindDialog(_slotIds(b))
                 Dim SK As GameLabels.Perk = MS.Stat19
                 If SK = GameLabels.Perk._建設 Then
-                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.fcz() + Painter.CompanyState.ign) > 15 Then
+                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) > 15 Then
                         Exit For
                     End If
                     NS = NS * 1.2
@@ -203,7 +203,7 @@ Public Class CaptainRoomScreen
             End If
         Next
 
-        Dim Hedges As Integer = Painter.CompanyState.fbf(19)
+        Dim Hedges As Integer = Painter.CompanyState.GetCapacity(19)
         If Hedges > 0 Then
             NS = NS + Fix(NS / 100 * (Hedges * 6))
         End If
@@ -212,16 +212,16 @@ Public Class CaptainRoomScreen
         Select Case _projectKind
             Case GameLabels.ProjectKind._建設
                 If _counters.Value5 = 0 Then
-                    Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_structureId)
-                    Painter.CompanyState.fbe(_counters.Value7, BD.Rank)
+                    Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_structureId)
+                    Painter.CompanyState.RemoveWorkshopLevel(_counters.Value7, BD.Rank)
                     Painter.WorldState.SetSlotBuilding(_counters.Value1, _structureId, _nameIndex)
                 End If
                 Dim Suc As Boolean = Painter.WorldState.TryCompleteLevelUp(_counters.Value1, NS, TextList)
 
             Case GameLabels.ProjectKind._改修
                 If _counters.Value11 = 0 Then
-                    Dim BD As CharacterRecord2 = Painter.IslandCatalog.but(_counters.Value5)
-                    Painter.CompanyState.fbe(_counters.Value7, BD.Rank)
+                    Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_counters.Value5)
+                    Painter.CompanyState.RemoveWorkshopLevel(_counters.Value7, BD.Rank)
                 End If
                 Dim Suc As Boolean = Painter.WorldState.TryCompleteLevelUp(_counters.Value1, NS, TextList)
 

@@ -6,11 +6,10 @@ Public Class PairedStatus
     Private _first As ProtectedLong
     Private _second As ProtectedLong
     ''' <summary>
-    ''' This lowers Second through Decrease. Apart from the Second setter, the class has no call
-    ''' that raises it.
+    ''' This raises Second through Increase (a count such as the monsters met, which starts at 0).
     ''' </summary>
     Public Sub ApplySecondDelta(ByVal value As Integer)
-        _second.Decrease(value)
+        _second.Increase(value)
     End Sub
     ''' <summary>
     ''' Every field gets the same first argument and 0 as the second. The single-argument
@@ -372,6 +371,24 @@ Partial Public Class ProfileRecord
         _magic.SetValue(CInt(ver(14)))
         _resistance.SetValue(CInt(ver(15)))
         _morale.SetValue(CInt(ver(16)))
+    End Sub
+    Private Sub InitializeFields(ByRef value As String)
+        _recordId = New ProtectedLong(value, 0, "")
+        _rank = New ProtectedLong(value, 0, "")
+        _tier = New ProtectedLong(value, 0, "")
+        _power = New ProtectedLong(value, 0, "")
+        _agility = New ProtectedLong(value, 0, "")
+        _wisdom = New ProtectedLong(value, 0, "")
+        _vitality = New ProtectedLong(value, 0, "")
+        _luck = New ProtectedLong(value, 0, "")
+        _charm = New ProtectedLong(value, 0, "")
+        _stamina = New ProtectedLong(value, 0, "")
+        _speed = New ProtectedLong(value, 0, "")
+        _defense = New ProtectedLong(value, 0, "")
+        _attack = New ProtectedLong(value, 0, "")
+        _magic = New ProtectedLong(value, 0, "")
+        _resistance = New ProtectedLong(value, 0, "")
+        _morale = New ProtectedLong(value, 0, "")
     End Sub
 End Class
 
@@ -971,6 +988,14 @@ Partial Public Class QuestRecord
         _duration.SetValue(CInt(ver(5)))
         _timeLimit.SetValue(CInt(ver(6)))
     End Sub
+    Private Sub InitializeFields(ByRef value As String)
+        _questId = New ProtectedLong(value, 0, "")
+        _stage = New ProtectedLong(value, 0, "")
+        _reward = New ProtectedLong(value, 0, "")
+        _difficulty = New ProtectedLong(value, 0, "")
+        _duration = New ProtectedLong(value, 0, "")
+        _timeLimit = New ProtectedLong(value, 0, "")
+    End Sub
 End Class
 
 
@@ -1195,5 +1220,20 @@ Partial Public Class EventRecord
         _rewardMax.SetValue(CInt(ver(10)))
         _flags.SetValue(CInt(ver(11)))
         _variant.SetValue(CInt(ver(12)))
+    End Sub
+    Private Sub InitializeFields(ByRef value As String)
+        _eventId = New ProtectedLong(value, 0, "")
+        _startDay = New ProtectedLong(value, 0, "")
+        _endDay = New ProtectedLong(value, 0, "")
+        _priority = New ProtectedLong(value, 0, "")
+        _repeatCount = New ProtectedLong(value, 0, "")
+        _cooldown = New ProtectedLong(value, 0, "")
+        _triggerX = New ProtectedLong(value, 0, "")
+        _triggerY = New ProtectedLong(value, 0, "")
+        _radius = New ProtectedLong(value, 0, "")
+        _rewardMin = New ProtectedLong(value, 0, "")
+        _rewardMax = New ProtectedLong(value, 0, "")
+        _flags = New ProtectedLong(value, 0, "")
+        _variant = New ProtectedLong(value, 0, "")
     End Sub
 End Class

@@ -19,7 +19,7 @@ Partial Public Class CharacterRecord2
     ''' </summary>
     Public Sub ParseLine(ByVal line As String)
 
-        esg("王国見聞録Ⅲ")
+        InitializeFields("王国見聞録Ⅲ")
 
         ' A comma inside the label shifts every later field by one place.
         Dim str() As String = line.Split(","c)
@@ -133,4 +133,16 @@ Partial Public Class CharacterRecord2
             Return costValue.GetValue
         End Get
     End Property
+    Private Sub InitializeFields(ByRef value As String)
+        numberValue = New ProtectedLong(value, 0, "")
+        levelValue = New ProtectedLong(value, 0, "")
+        unlockedValue = New ProtectedLong(value, 0, "")
+        clearedValue = New ProtectedLong(value, 0, "")
+        visitedValue = New ProtectedLong(value, 0, "")
+        recruitedValue = New ProtectedLong(value, 0, "")
+        markedValue = New ProtectedLong(value, 0, "")
+        rankValue = New ProtectedLong(value, 0, "")
+        scoreValue = New ProtectedLong(value, 0, "")
+        costValue = New ProtectedLong(value, 0, "")
+    End Sub
 End Class

@@ -210,7 +210,7 @@ Partial Public Class DungeonScreen
         ' The single victim of an ailment trap is chosen here. It is matched later by .Level, and
         ' only Explosion (allMember) reaches the whole party.
         Dim testChara As UnitRecord = CType(Me.members(CommonUtils.NextRandom(1, Me.members.Count)), UnitRecord)
-        Dim enemyList As Collection = Painter.IslandCatalog.GetEnemyList()
+        Dim enemyList As Collection = Painter.IslandCatalog.HintList()
         Call Me.DrawScreen(grp)
         Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Skill, testChara.Level, baseEvent, restCount, Nothing)
         Me.Disp.Refresh()
@@ -394,15 +394,15 @@ Partial Public Class DungeonScreen
         Me.formationIndex = without
         Me.stats = ChTime
         Me.members = ChTaiMember
-        Me.formationBlock = Painter.Expedition.GetResourceBlock(Me.formationIndex)
-        Me.dungeonData = Painter.IslandCatalog.GetDungeon(Me.formationIndex)
+        Me.formationBlock = Painter.Expedition.GetExplorer(Me.formationIndex)
+        Me.dungeonData = Painter.IslandCatalog.FindCharacter(Me.formationIndex)
 
         ' These fields persist between runs, so the log and finds from the previous run are
         ' cleared first.
         Me.messages.Clear()
         Me.foundItems.Clear()
         Call Me.formationBlock.AddCooldown(1)
-        Call Me.seedCounter.SetValue(CommonUtils.NextSeededRandom(1, 100000, Painter.CompanyState.GetSeed()))
+        Call Me.seedCounter.SetValue(CommonUtils.NextSeededRandom(1, 100000, Painter.CompanyState.GetSeedTotal()))
         ' The starting resources are Vitality divided by 4 in odd tiers and by 2 in even tiers.
         ' For example, Vitality 10 gives 2 in tier 3 and 5 in tier 2.
         Call Me.resourceCount.SetValue(Me.stats.Vitality \ (2 + (Me.dungeonData.Value2 Mod 2) * 2))
@@ -419,7 +419,7 @@ Partial Public Class DungeonScreen
             End With
         Next
 
-        Dim raceup As Integer = Painter.CompanyState.GetPerkLevel(18)
+        Dim raceup As Integer = Painter.CompanyState.GetCapacity(18)
         If raceup > 0 Then
             ' The perk adds 6 percent per level, truncated. For example, perk level 2 on a rate of
             ' 150 gives 150 + Fix(1.5*12) = 168.
@@ -449,7 +449,7 @@ Partial Public Class DungeonScreen
         ' Wari is the delay per walk frame. Each step draws 7 frames before the event and 8 after
         ' it, so setting 0 spends about 150 ms walking per step.
         Dim Wari As Integer = 10
-        Select Case Painter.Expedition.WaitSetting
+        Select Case Painter.Expedition.Supplies
             Case 0
                 Me.waitLevel = 10
             Case 1
@@ -493,7 +493,7 @@ Partial Public Class DungeonScreen
                 Select Case rl(0)
                     Case Is <= 30
                         If rl(1) <= Me.stats.Intellect * 8 Then
-                            ev = GameLabels.ExplorationEvent.Battle
+                            ev = GameLabels.ExplorationEvent.MonsterEncounter
                         End If
                     Case Is <= 60
                         If rl(1) <= (10 - Me.stats.Agility) * 10 Then
@@ -501,7 +501,7 @@ Partial Public Class DungeonScreen
                         End If
                     Case Is <= 100
                         If rl(1) <= Me.stats.Vitality * 7 Then
-                            ev = GameLabels.ExplorationEvent.Found
+                            ev = GameLabels.ExplorationEvent.ItemFound
                         End If
                 End Select
 
@@ -509,15 +509,15 @@ Partial Public Class DungeonScreen
                 ' is not already a battle. It turns that step into a battle when rl(2) <= boun and
                 ' is then cleared either way. On a step that is already a battle, boun carries
                 ' over to a later step.
-                If boun > 0 AndAlso ev <> GameLabels.ExplorationEvent.Battle Then
+                If boun > 0 AndAlso ev <> GameLabels.ExplorationEvent.MonsterEncounter Then
                     If rl(2) <= boun Then
-                        ev = GameLabels.ExplorationEvent.Battle
+                        ev = GameLabels.ExplorationEvent.MonsterEncounter
                     End If
                     boun = 0
                 ElseIf ev = GameLabels.ExplorationEvent.None Then
 
                     If rl(2) <= Me.stats.Vitality * 5 Then
-                        ev = GameLabels.ExplorationEvent.Found
+                        ev = GameLabels.ExplorationEvent.ItemFound
                     End If
                 End If
 
@@ -531,7 +531,7 @@ Partial Public Class DungeonScreen
                 Next 'xx
 
                 Select Case ev
-                    Case GameLabels.ExplorationEvent.Found
+                    Case GameLabels.ExplorationEvent.ItemFound
                         ' A find picks by rl(2): 1-40 gives Value6, 41-70 Value7, 71-90 Value8,
                         ' and 91-100 a special item.
                         If rl(2) <= 40 Then
@@ -555,13 +555,13 @@ Partial Public Class DungeonScreen
                         Me.Disp.Refresh()
                         System.Threading.Thread.Sleep(300)
                         Application.DoEvents()
-                    Case GameLabels.ExplorationEvent.Battle
+                    Case GameLabels.ExplorationEvent.MonsterEncounter
                         Call Me.AddMessage("モンスターと遭遇した")
 
-                        Dim CHtaiLst As Collection = Painter.Expedition.CreateEnemyGroup(Me.formationIndex, rl(2), Me.stats.Resistance)
+                        Dim CHtaiLst As Collection = Painter.Expedition.BuildTileLoot(Me.formationIndex, rl(2), Me.stats.Resistance)
                         ' A true result ends the loop after this step and skips the per-step
                         ' stamina cost and the trailing walk frames.
-                        battleEnded = Me.cBattle.RunBattle(gx, Painter.Expedition.WaitSetting, Me.stats, Me.members, CHtaiLst, DungeonImageName)
+                        battleEnded = Me.cBattle.RunBattle(gx, Painter.Expedition.Supplies, Me.stats, Me.members, CHtaiLst, DungeonImageName)
                         Painter.Config.PlaySound("探索")
 
                     Case GameLabels.ExplorationEvent.Trap
@@ -678,7 +678,7 @@ Partial Public Class DungeonScreen
                                 ' Keys up to 100 are normal items and are also registered to the
                                 ' formation. Higher keys count as broken items, matching LoseItem.
                                 If .BaseValue <= 100 Then
-                                    Painter.Expedition.RegisterItem(Me.formationIndex, .BaseValue)
+                                    Painter.Expedition.AddMemberTrait(Me.formationIndex, .BaseValue)
                                     Painter.Finance.AddItem(.BaseValue, .OffsetValue)
                                     Call Painter.AddTextItem(temp, Painter.Finance.GetItemName(.BaseValue) & "を" & .OffsetValue & "個入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                                 Else
@@ -691,29 +691,29 @@ Partial Public Class DungeonScreen
                 End If
 
                 If Me.resourceCount.GetValue() > 0 Then
-                    Painter.Expedition.AddResources(Me.formationIndex, CInt(Me.resourceCount.GetValue()))
+                    Painter.Expedition.GrantSearchBonus(Me.formationIndex, CInt(Me.resourceCount.GetValue()))
                     ' The resource grade is (Value2 - 1) \ 2: tiers 1-2 give 0, 3-4 give 1 and 5-6
                     ' give 2.
                     Call Painter.AddTextItem(temp, Painter.Labels.ResourceGradeLabel(CType((Me.dungeonData.Value2 - 1) \ 2, GameLabels.ResourceGrade)) & "を" & Me.resourceCount.GetValue() & "個入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                 End If
 
-                Call Painter.Expedition.AddExploreExperience(Me.formationIndex, CInt(Me.exploreCount.GetValue()), temp, CInt(Me.seedCounter.GetValue()))
+                Call Painter.Expedition.ResolveExploration(Me.formationIndex, CInt(Me.exploreCount.GetValue()), temp, CInt(Me.seedCounter.GetValue()))
 
-                Dim tempET As ResourceStock = Painter.Expedition.AddFormationExperience(Me.stats.Health, Me.formationIndex)
+                Dim tempET As ResourceStock = Painter.Expedition.PlanCharacterLevelUp(Me.stats.Health, Me.formationIndex)
                 Call Painter.AddTextItem(temp, "陣形経験値" & tempET.Ore & "を獲得(次のレベルまであと" & tempET.Gems & ")", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
 
                 If tempET.Coal > 0 Then
                     With tempET
                         ' The new level is printed as .Stone + .Coal with .Coal as the gain. This
                         ' block runs only when .Coal > 0.
-                        Call Painter.AddTextItem(temp, Painter.Expedition.GetFormationName(.Wood) & "がLv" & (.Stone + .Coal) & "(+" & .Coal & ")になりました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
+                        Call Painter.AddTextItem(temp, Painter.Expedition.GetLocationName(.Wood) & "がLv" & (.Stone + .Coal) & "(+" & .Coal & ")になりました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                         Call Painter.AddTextItem(temp, "陣形HPが" & .Iron & "(+" & .Herbs & ")になりました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                         If .Cloth > 0 Then
-                            Dim sys As FourteenFieldRecord = Painter.IslandCatalog.GetFormationSkill(.Cloth)
+                            Dim sys As FourteenFieldRecord = Painter.IslandCatalog.FindItem(.Cloth)
                             Call Painter.AddTextItem(temp, sys.Value2 & "人用陣形　" & sys.Label & "を編み出しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                         End If
                         If .Grain > 0 Then
-                            Dim del As IntStringIntRecord = Painter.IslandCatalog.GetSlotSkill(.Grain)
+                            Dim del As IntStringIntRecord = Painter.IslandCatalog.FindMonster(.Grain)
                             Call Painter.AddTextItem(temp, del.Label & "(スロット" & del.Value2 & ")を習得しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                         End If
                     End With

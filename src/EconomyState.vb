@@ -268,6 +268,10 @@ Partial Public Class EconomyState
         End Set
     End Property
 
+    Public Sub AddSeedSalt(value As Integer)
+        mSeedSalt.Increase(value)
+    End Sub
+
     Public Sub RemoveSeedSalt(value As Integer)
         mSeedSalt.Decrease(value)
     End Sub
@@ -1102,7 +1106,7 @@ Partial Public Class EconomyState
     Public Sub SpendEnergy(ByVal pAddExp As Integer)
         RemoveEnergy(pAddExp)
         AddSeedSalt(1)
-        SetRegionRecordByRegion(GameLabels.LifetimeStat._von, pAddExp)
+        SetRegionRecordByRegion(GameLabels.LifetimeStat.TotalActionPowerUsed, pAddExp)
     End Sub
 
 
@@ -1150,9 +1154,9 @@ Partial Public Class EconomyState
             Dim cSaimu As ResourceStats = cl
             lReturn += cSaimu.ThirdCount
         Next
-        lReturn += Painter.WorldState.GetRewardCost
-        lReturn += Painter.FleetState.GetFleetCost
-        lReturn += Painter.WorldState.GetUpkeepCost
+        lReturn += Painter.WorldState.SumValue
+        lReturn += Painter.FleetState.SumVesselValues
+        lReturn += Painter.WorldState.SumMaterialYield
 
         If HasPaidOffDebt = False Then
             lReturn += GetYear() ^ 2 * 100
@@ -1176,7 +1180,7 @@ Partial Public Class EconomyState
     Public Function CanUnlockEnding() As Boolean
         Dim lReturn As Boolean = False
         If IsUnlockedLate = True AndAlso IsEnded = False Then
-            If mBestSeasonRecords(2).GetValue >= 4000000 AndAlso Painter.Expedition.IsCleared = True Then
+            If mBestSeasonRecords(2).GetValue >= 4000000 AndAlso Painter.Expedition.AnyPlotReady = True Then
                 lReturn = True
             End If
         End If
@@ -1188,9 +1192,9 @@ Partial Public Class EconomyState
         If Energy > 0 Then lReturn.First = Energy * 50
         If GetTurnOfYear() = 8 Then
             With lReturn
-                .Fourth = Painter.WorldState.GetRewardCost
-                .Sixth = Painter.WorldState.GetUpkeepCost
-                .Fifth = Painter.FleetState.GetFleetCost
+                .Fourth = Painter.WorldState.SumValue
+                .Sixth = Painter.WorldState.SumMaterialYield
+                .Fifth = Painter.FleetState.SumVesselValues
                 If HasPaidOffDebt = False Then
                     .Second = GetYear() ^ 2 * 100
                 End If

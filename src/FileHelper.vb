@@ -81,6 +81,14 @@ Public Class FileHelper
 
     End Function
 
+    Public Sub WriteAllBytes(ByVal path As String, ByVal data As Byte())
+
+        Dim fs As New FileStream(path, FileMode.Create, FileAccess.Write)
+        fs.Write(data, 0, data.Length)
+        fs.Close()
+
+    End Sub
+
     Public Function GetCreationTime(ByVal path As String) As DateTime
 
         Dim dt As DateTime = File.GetCreationTime(path)

@@ -12,7 +12,7 @@ Partial Public Class FleetManager
         For Each fleetItem In fleetList
             With fleetItem
                 roll = CommonUtils.NextRandom(1, 20)
-                Dim fleetInfo As FleetData = Painter.IslandCatalog.GetFleetData(.FleetId)
+                Dim fleetInfo As FleetData = Painter.IslandCatalog.FindSpell(.FleetId)
 
                 .AddPoints(fleetInfo.ShipClass * 10 * CommonUtils.NextRandom(1, 20))
 
@@ -21,8 +21,8 @@ Partial Public Class FleetManager
                     Dim moduleStat As Integer
                     Dim profile As ProfileRecord
 
-                    travel = Painter.WorldState.GetTravelValue(.DestinationId, roll, .LastRoll)
-                    profile = Painter.IslandCatalog.GetProfile(.DestinationId)
+                    travel = Painter.WorldState.CalculateSalePrice(.DestinationId, roll, .LastRoll)
+                    profile = Painter.IslandCatalog.FindEnemy(.DestinationId)
 
                     moduleStat = GetModuleStat(fleetInfo.ShipClass, GameLabels.RoomType.building)
                     If moduleStat > 20 Then
@@ -63,7 +63,7 @@ Partial Public Class FleetManager
             End With
         Next
 
-        If Painter.CompanyState.GetPhase() = 1 Then
+        If Painter.CompanyState.GetTurnOfYear() = 1 Then
             Dim fleetItem As Fleet
             For Each fleetItem In fleetList
                 With fleetItem
@@ -85,7 +85,7 @@ Partial Public Class FleetManager
         Dim sortState As ColumnSortState
         Dim playerRow As Row
 
-        threshold = Painter.CompanyState.GetMetric(GameLabels.ReportMetric.prepare) + Painter.CompanyState.GetMetric(GameLabels.ReportMetric.repair)
+        threshold = Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.prepare) + Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.repair)
 
         playerRow = New Row(2)
         With playerRow
@@ -135,7 +135,7 @@ Partial Public Class FleetManager
     Public Function CountOverloadedFleets() As Integer
         Dim result As Integer = 1
         Dim threshold As Integer
-        threshold = Painter.CompanyState.GetMetric(GameLabels.ReportMetric.prepare) + Painter.CompanyState.GetMetric(GameLabels.ReportMetric.repair)
+        threshold = Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.prepare) + Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.repair)
         For Each fleetItem As Fleet In fleetList
             With fleetItem
                 If .Points > threshold Then
@@ -152,11 +152,11 @@ Partial Public Class FleetManager
         Dim record As RecordEntry
         Dim crewItem As Crew
 
-        bonuses = Painter.IslandCatalog.GetBonuses()
+        bonuses = Painter.IslandCatalog.TreasureList()
 
         For Each vessel In vesselList
             With vessel
-                record = Painter.IslandCatalog.GetRecordEntry(.Attack)
+                record = Painter.IslandCatalog.FindMap(.Attack)
                 total += record.Luck
 
                 For Each crewItem In crewList
@@ -183,7 +183,7 @@ Partial Public Class FleetManager
         Dim record As RecordEntry
         For Each vessel As CounterBlock In vesselList
             With vessel
-                record = Painter.IslandCatalog.GetRecordEntry(.Attack)
+                record = Painter.IslandCatalog.FindMap(.Attack)
                 Select Case record.Rank
                     Case 1
                         result += 1
@@ -212,7 +212,7 @@ Partial Public Class FleetManager
     Public Function HasSpareCapacity() As Boolean
         Dim result As Boolean = False
 
-        If CalculateFleetPoints() < Painter.CompanyState.FleetCapacity Then
+        If CalculateFleetPoints() < Painter.CompanyState.Level Then
             result = True
         End If
 
@@ -234,7 +234,7 @@ Partial Public Class FleetManager
 
         vessel = GetVessel(panel_no)
         Dim record As RecordEntry
-        record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
+        record = Painter.IslandCatalog.FindMap(vessel.Attack)
         For i As Integer = 1 To (record.Attack + record.Defense)
             If HasCrew(vessel.HitPoints, i) = True Then
                 Dim crewItem As Crew
@@ -276,10 +276,10 @@ Partial Public Class FleetManager
         Dim armor As ArmorRecord
 
         vessel = GetVessel(panel_no)
-        record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
-        armor = Painter.IslandCatalog.GetArmorRecord(record.Rank)
+        record = Painter.IslandCatalog.FindMap(vessel.Attack)
+        armor = Painter.IslandCatalog.FindArmor(record.Rank)
 
-        bonuses = Painter.IslandCatalog.GetBonuses()
+        bonuses = Painter.IslandCatalog.TreasureList()
 
         crewItem = FindCrew(panel_no, by)
 
@@ -337,9 +337,9 @@ Partial Public Class FleetManager
                     Dim vessel As CounterBlock
                     vessel = GetVessel(.VesselId)
                     Dim record As RecordEntry
-                    record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
+                    record = Painter.IslandCatalog.FindMap(vessel.Attack)
                     Dim armors As Collection
-                    armors = Painter.IslandCatalog.GetArmorRecords()
+                    armors = Painter.IslandCatalog.ArmorList()
                     For Each armor As ArmorRecord In armors
                         If armor.ShipClass = record.Rank Then
                             result += armor.TrainingLevel
@@ -368,7 +368,7 @@ Partial Public Class FleetManager
     Public Function GetModuleStat(ByVal chs_no As Integer, ByVal wk As GameLabels.RoomType) As Integer
         Dim result As Integer = 0
         Dim armor As ArmorRecord
-        armor = Painter.IslandCatalog.GetArmorRecord(chs_no)
+        armor = Painter.IslandCatalog.FindArmor(chs_no)
         Select Case wk
             Case GameLabels.RoomType.building
                 result = armor.BuildingLevel
@@ -396,7 +396,7 @@ Partial Public Class FleetManager
         Dim vessel As CounterBlock
         Dim record As RecordEntry
         vessel = GetVessel(panel_no)
-        record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
+        record = Painter.IslandCatalog.FindMap(vessel.Attack)
         vessel.Score = record.Evade
     End Sub
     Public Function ToCapacityUnits(ByVal value As Integer) As Integer
@@ -410,7 +410,7 @@ Partial Public Class FleetManager
         Dim record As RecordEntry
         Dim ch_work_lv As Integer
         vessel = GetVessel(panel_no)
-        record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
+        record = Painter.IslandCatalog.FindMap(vessel.Attack)
         result = record.HitPoints \ 2
         For Each crewItem As Crew In crewList
             With crewItem
@@ -427,7 +427,7 @@ Partial Public Class FleetManager
     Public Function FindModuleBonus(ByVal type As Integer, ByVal work As GameLabels.RoomType) As Integer
         Dim result As Integer = 0
         Dim bonuses As Collection
-        bonuses = Painter.IslandCatalog.GetBonuses()
+        bonuses = Painter.IslandCatalog.TreasureList()
         For Each bonusItem As Bonus In bonuses
             With bonusItem
                 If .ShipClass = type AndAlso .Work = work Then
@@ -441,7 +441,7 @@ Partial Public Class FleetManager
     Public Function FindModuleCost(ByVal type As Integer, ByVal work As GameLabels.RoomType) As Integer
         Dim result As Integer = 0
         Dim bonuses As Collection
-        bonuses = Painter.IslandCatalog.GetBonuses()
+        bonuses = Painter.IslandCatalog.TreasureList()
         For Each bonusItem As Bonus In bonuses
             With bonusItem
                 If .ShipClass = type AndAlso .Work = work Then
@@ -495,7 +495,7 @@ Partial Public Class FleetManager
             If crewItem.VesselId = fun_no AndAlso crewItem.IsUpperRow = buyload_flag AndAlso crewItem.SectionNo = section_no Then
                 With crewItem
                     If .ProjectNo > 0 AndAlso .WorkAmount > 0 _
-                                    AndAlso .SortType <> Painter.CompanyState.CurrentSortType Then
+                                    AndAlso .SortType <> Painter.CompanyState.Rank Then
                         ' 作業中ならば
                         Call AddWorkingCrew(rc, crewItem, fun_no, rc.Count)
                     End If
@@ -512,7 +512,7 @@ Partial Public Class FleetManager
             Dim vessel As CounterBlock
             vessel = GetVesselByOrder(i)
             Dim record As RecordEntry
-            record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
+            record = Painter.IslandCatalog.FindMap(vessel.Attack)
             For j As Integer = 1 To (record.Attack + record.Defense)
                 If HasCrew(vessel.HitPoints, j) = True Then
                     Dim crewItem As Crew
@@ -532,24 +532,24 @@ Partial Public Class FleetManager
                         slot = New CrewSlot("王国見聞録Ⅲ")
 
                         With slot
-                            .SlotId = buf
+                            .Id = buf
                             .SlotNo = crewItem.SlotNo
                             .CrewId = crewItem.CrewId
                             .SectionNo = crewItem.SectionNo
-                            .Work = crewItem.Work
-                            .VesselId = vessel.HitPoints
+                            .Kind = crewItem.Work
+                            .ShipId = vessel.HitPoints
                             .IsUpperRow = crewItem.IsUpperRow
-                            .Skill = GetModuleStatForType(record.Rank, crewItem.Work)
+                            .Capacity = GetModuleStatForType(record.Rank, crewItem.Work)
 
-                            .Percent = 100
+                            .ShopIndex = 100
                             If .IsUpperRow = True Then
-                                .X = panel_x + 50
-                                .Y = (((4 - record.Attack) + crewItem.SectionNo - 1) * 50) + 40 + (210 * (i - 1))
+                                .PosX = panel_x + 50
+                                .PosY = (((4 - record.Attack) + crewItem.SectionNo - 1) * 50) + 40 + (210 * (i - 1))
                             Else
-                                .X = panel_x + 100
-                                .Y = (((4 - record.Defense) + crewItem.SectionNo - 1) * 50) + 40 + (210 * (i - 1))
+                                .PosX = panel_x + 100
+                                .PosY = (((4 - record.Defense) + crewItem.SectionNo - 1) * 50) + 40 + (210 * (i - 1))
                             End If
-                            offers.Add(slot, "ID" & .SlotId)
+                            offers.Add(slot, "ID" & .Id)
                             buf += 1
                         End With
                     End If
@@ -561,7 +561,7 @@ Partial Public Class FleetManager
     End Function
     Public Function GetModuleStatForType(ByVal chs_type As Integer, ByVal wk As GameLabels.RoomType) As Integer
         Dim armors As Collection
-        armors = Painter.IslandCatalog.GetArmorRecords()
+        armors = Painter.IslandCatalog.ArmorList()
 
         Dim result As Integer = 0
 
@@ -601,7 +601,7 @@ Partial Public Class FleetManager
                 With vessel
                     If .Luck = no Then
                         Dim record As RecordEntry
-                        record = Painter.IslandCatalog.GetRecordEntry(.Attack)
+                        record = Painter.IslandCatalog.FindMap(.Attack)
 
                         If record.Attack > 0 Then
                             Dim k As Integer
@@ -627,6 +627,20 @@ Partial Public Class FleetManager
 
         Return entries
     End Function
+    Private Sub AddWorkingCrew(ByRef rc As Collection, ByVal crewItem As Crew, ByVal fun_no As Integer, ByVal idx As Integer)
+        ' 積荷1件を売却候補にする(売値は今いる島で、仕入れた島との関係から決まる)
+        Dim entry As New StockEntry("王国見聞録Ⅲ")
+        With entry
+            .Index = idx
+            .ShipId = fun_no
+            .SlotNo = crewItem.SlotNo
+            .ItemCode = crewItem.ProjectNo
+            .HeldCount = crewItem.WorkAmount
+            .SellPrice = Painter.WorldState.CalculateSalePrice(crewItem.ProjectNo, Painter.CompanyState.Rank, crewItem.SortType)
+            .Life = crewItem.Durability
+        End With
+        rc.Add(entry, "ID" & idx)
+    End Sub
     Public Sub AssignCrew(ByVal fun_no As Integer, ByVal ch_no As Integer, ByVal ep_no As Integer, ByVal work_limit As Integer, ByVal sort_type As Integer, ByVal n_day As Integer)
         Dim crewItem As Crew
 
@@ -635,7 +649,7 @@ Partial Public Class FleetManager
                 If .VesselId = fun_no AndAlso .SlotNo = ch_no Then
                     If .ProjectNo = 0 Then
                         Dim profile As ProfileRecord
-                        profile = Painter.IslandCatalog.GetProfile(ep_no)
+                        profile = Painter.IslandCatalog.FindEnemy(ep_no)
                         .ProjectNo = ep_no
                         .WorkAmount = work_limit
                         .SortType = sort_type
@@ -738,11 +752,11 @@ Partial Public Class FleetManager
     Public Function CanDeployVessel(ByVal panel_no As Integer) As Boolean
         Dim result As Boolean = False
         Dim record As RecordEntry
-        record = Painter.IslandCatalog.GetRecordEntry(panel_no)
+        record = Painter.IslandCatalog.FindMap(panel_no)
         With record
-            If .HitPoints <= Painter.CompanyState.Workforce _
-                        AndAlso .MagicPoints <= Painter.CompanyState.Funds _
-                        AndAlso Painter.CompanyState.FleetCapacity - CalculateFleetPoints() >= GetRequiredPoints(record.Rank) _
+            If .HitPoints <= Painter.CompanyState.Reputation _
+                        AndAlso .MagicPoints <= Painter.CompanyState.Gold _
+                        AndAlso Painter.CompanyState.Level - CalculateFleetPoints() >= GetRequiredPoints(record.Rank) _
                         AndAlso GetVesselCount() < 5 Then
                 ' 労働力と、最大工、特殊性格が足りている
                 ' 最大船団数に余裕がある
@@ -782,7 +796,7 @@ Partial Public Class FleetManager
         Dim harborItem As Harbor
 
         If id > 0 Then
-            harborItem = Painter.IslandCatalog.GetHarbor(id)
+            harborItem = Painter.IslandCatalog.FindRank(id)
             label = harborItem.Name & "号"
         End If
 
@@ -792,19 +806,19 @@ Partial Public Class FleetManager
     Public Sub DeployVessel(ByVal type As Integer, ByVal chos_x As Integer)
         Dim record As RecordEntry
 
-        record = Painter.IslandCatalog.GetRecordEntry(type)
+        record = Painter.IslandCatalog.FindMap(type)
         With record
-            If .MagicPoints <= Painter.CompanyState.Funds AndAlso .HitPoints <= Painter.CompanyState.Workforce Then
+            If .MagicPoints <= Painter.CompanyState.Gold AndAlso .HitPoints <= Painter.CompanyState.Reputation Then
                 AddVessel(type, chos_x)
-                Painter.CompanyState.SpendFunds(.MagicPoints)
-                Painter.CompanyState.UseWorkforce(.HitPoints, True)
+                Painter.CompanyState.RemoveGold(.MagicPoints)
+                Painter.CompanyState.RemoveReputation(.HitPoints)
             End If
         End With
     End Sub
     Public Function PickUnassignedHarborId() As Integer
         Dim result As Integer = 0
         Dim harbors As Collection
-        harbors = Painter.IslandCatalog.GetHarbors()
+        harbors = Painter.IslandCatalog.RankList()
 
         Do
             Dim used As Boolean
@@ -834,21 +848,21 @@ Partial Public Class FleetManager
         Dim result As New System.Collections.ArrayList
         Dim records As Collection
         Dim record As RecordEntry
-        records = Painter.IslandCatalog.GetFourIntRecords()
+        records = Painter.IslandCatalog.KeyList()
 
         Dim counters As ExtendedCounters
-        counters = Painter.WorldState.GetExtendedCounters(ep_no)
+        counters = Painter.WorldState.FindSlot(ep_no)
 
         For Each yard As FourIntRecord In records
             With yard
                 If .Value2 = counters.Value1 AndAlso .Value3 <= counters.Value7 Then
-                    record = Painter.IslandCatalog.GetRecordEntry(.Value4)
+                    record = Painter.IslandCatalog.FindMap(.Value4)
                     Dim vesselRow As New Row(14)
                     With vesselRow
                         .SetText(0, 0)
                         .SetText(1, record.RecordName)
                         .SetText(2, GetSizeLabel(record.Rank))
-                        If Painter.CompanyState.FleetCapacity - CalculateFleetPoints() < GetRequiredPoints(record.Rank) OrElse _
+                        If Painter.CompanyState.Level - CalculateFleetPoints() < GetRequiredPoints(record.Rank) OrElse _
                             GetVesselCount() = 5 Then
                             .SetAltText(2, "ff0000")
                         End If
@@ -861,11 +875,11 @@ Partial Public Class FleetManager
                         .SetText(9, record.Experience)
                         .SetText(10, record.Evade)
                         .SetText(12, record.MagicPoints)
-                        If record.MagicPoints > Painter.CompanyState.Funds Then
+                        If record.MagicPoints > Painter.CompanyState.Gold Then
                             .SetAltText(12, "ff0000")
                         End If
                         .SetText(11, record.HitPoints)
-                        If record.HitPoints > Painter.CompanyState.Workforce Then
+                        If record.HitPoints > Painter.CompanyState.Reputation Then
                             .SetAltText(11, "ff0000")
                         End If
                         .SetText(13, record.Luck)
@@ -882,7 +896,7 @@ Partial Public Class FleetManager
 
     Public Sub AddVessel(ByVal type As Integer, ByVal chos_x As Integer)
         Dim record As RecordEntry
-        record = Painter.IslandCatalog.GetRecordEntry(type)
+        record = Painter.IslandCatalog.FindMap(type)
 
         Dim vessel As New CounterBlock("王国見聞録Ⅲ")
         Dim no As Integer = 0
@@ -1063,7 +1077,7 @@ Partial Public Class FleetManager
         AddVessel(1, 1)
 
         Dim fleetInfos As Collection
-        fleetInfos = Painter.IslandCatalog.GetFleetDataList()
+        fleetInfos = Painter.IslandCatalog.SpellList()
 
         For Each fleetInfo As FleetData In fleetInfos
             With fleetInfo
@@ -1187,7 +1201,7 @@ Partial Public Class FleetManager
 
         vessel = GetVessel(type)
 
-        harborItem = Painter.IslandCatalog.GetHarbor(vessel.Wisdom)
+        harborItem = Painter.IslandCatalog.FindRank(vessel.Wisdom)
         result = harborItem.Name & "号"
 
         Return result
@@ -1196,7 +1210,7 @@ Partial Public Class FleetManager
         Dim record As RecordEntry
         Dim result As String
 
-        record = Painter.IslandCatalog.GetRecordEntry(type)
+        record = Painter.IslandCatalog.FindMap(type)
 
         result = record.RecordName
 
@@ -1214,7 +1228,7 @@ Partial Public Class FleetManager
         Dim result As String
 
 
-        part = Painter.IslandCatalog.GetLabeledRecord(type)
+        part = Painter.IslandCatalog.FindParty(type)
         kind = part.Value2
 
         Select Case kind
@@ -1328,7 +1342,7 @@ Partial Public Class FleetManager
                     stockRow = New Row(10)
                     Dim part As LabeledSixRecord
                     Dim kind As GameLabels.ShipPart
-                    part = Painter.IslandCatalog.GetLabeledRecord(.First)
+                    part = Painter.IslandCatalog.FindParty(.First)
                     kind = part.Value2
                     stockRow.NextText = part.Label
                     stockRow.NextText = Painter.Labels.ShipPartLabel(kind)
@@ -1355,7 +1369,7 @@ Partial Public Class FleetManager
                         .AddToSecond(get_n)
 
                         Dim part As LabeledSixRecord
-                        part = Painter.IslandCatalog.GetLabeledRecord(.First)
+                        part = Painter.IslandCatalog.FindParty(.First)
                         result = part.Value5 * get_n
 
                     End If
@@ -1365,7 +1379,7 @@ Partial Public Class FleetManager
         Next
 
         If result > 0 Then
-            Painter.CompanyState.AddFunds(result, False)
+            Painter.CompanyState.AddGold(result, False)
         End If
 
         Return result
@@ -1411,7 +1425,7 @@ Partial Public Class FleetManager
             With slot
                 If .Second = perk_type_no AndAlso .Fourth <> n AndAlso .Third > 0 Then
                     Dim part As LabeledSixRecord
-                    part = Painter.IslandCatalog.GetLabeledRecord(.Third)
+                    part = Painter.IslandCatalog.FindParty(.Third)
                     Dim wk As GameLabels.ShipPart = part.Value2
                     If wk = work_type Then
                         result = False
@@ -1426,7 +1440,7 @@ Partial Public Class FleetManager
         Dim result As String = ""
         Dim part As LabeledSixRecord
         Dim wk As GameLabels.ShipPart
-        part = Painter.IslandCatalog.GetLabeledRecord(perk_no)
+        part = Painter.IslandCatalog.FindParty(perk_no)
         wk = part.Value2
         Select Case wk
             Case GameLabels.ShipPart.faith
@@ -1459,7 +1473,7 @@ Partial Public Class FleetManager
                     Dim part As LabeledSixRecord
                     Dim work_type As GameLabels.ShipPart
                     Dim free As Boolean
-                    part = Painter.IslandCatalog.GetLabeledRecord(.First)
+                    part = Painter.IslandCatalog.FindParty(.First)
                     work_type = part.Value2
 
                     free = IsPartTypeFree(perk_type_no, work_type, work_n)
@@ -1512,7 +1526,7 @@ Partial Public Class FleetManager
             With vessel
                 If .HitPoints = panel_no Then
                     Dim record As RecordEntry
-                    record = Painter.IslandCatalog.GetRecordEntry(.Attack)
+                    record = Painter.IslandCatalog.FindMap(.Attack)
                     .Defense = record.Level
                     .Speed = record.Gold
                     .Stamina = record.Speed
@@ -1523,7 +1537,7 @@ Partial Public Class FleetManager
                             If .Second = panel_no AndAlso .Third > 0 Then
                                 Dim part As LabeledSixRecord
                                 Dim kind As GameLabels.ShipPart
-                                part = Painter.IslandCatalog.GetLabeledRecord(.Third)
+                                part = Painter.IslandCatalog.FindParty(.Third)
                                 kind = part.Value2
 
                                 Select Case kind
@@ -1551,7 +1565,7 @@ Partial Public Class FleetManager
         Dim result As Integer = 0
         Dim armor As ArmorRecord
 
-        armor = Painter.IslandCatalog.GetArmorRecord(chs_type)
+        armor = Painter.IslandCatalog.FindArmor(chs_type)
 
         With armor
             Select Case work
@@ -1568,7 +1582,7 @@ Partial Public Class FleetManager
     End Function
     Public Sub RunProduction(ByVal ep_no As Integer)
         Dim counters As ProfileCounters
-        counters = Painter.WorldState.GetProfileCounters(ep_no)
+        counters = Painter.WorldState.GetCounters(ep_no)
 
         For i As Integer = 1 To vesselList.Count
             Dim vessel As CounterBlock
@@ -1579,8 +1593,8 @@ Partial Public Class FleetManager
             Dim work As GameLabels.RoomType
 
             vessel = GetVessels()(i)
-            record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
-            bonusItem = Painter.IslandCatalog.GetBonus(record.Rank)
+            record = Painter.IslandCatalog.FindMap(vessel.Attack)
+            bonusItem = Painter.IslandCatalog.FindTreasure(record.Rank)
 
             With vessel
                 Dim succeed_percent As Integer
@@ -1738,7 +1752,7 @@ Partial Public Class FleetManager
             vessel = GetVesselByOrder(i)
 
             Dim record As RecordEntry
-            record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
+            record = Painter.IslandCatalog.FindMap(vessel.Attack)
 
             Dim percent As Integer
             percent = Fix((vessel.Score / record.Evade) * 100)
@@ -1810,7 +1824,7 @@ Partial Public Class FleetManager
             vessel = GetVessels()(i)
 
             With vessel
-                record = Painter.IslandCatalog.GetRecordEntry(.Attack)
+                record = Painter.IslandCatalog.FindMap(.Attack)
                 If (CommonUtils.NextRandom(1, 50 + 10 * record.Rank)) > ((CommonUtils.NextRandom(0, 20)) + .Speed + .Charisma) _
                                 AndAlso .Score > 0 Then
                     amount = 0
@@ -1846,7 +1860,7 @@ Partial Public Class FleetManager
     End Sub
     Public Sub CollectSalvage(ByRef entries As Collection, ByVal ep_no As Integer)
         Dim counters As ProfileCounters
-        counters = Painter.WorldState.GetProfileCounters(ep_no)
+        counters = Painter.WorldState.GetCounters(ep_no)
         Dim n_min As Integer
         Dim n_max As Integer
         Dim cu_max As Integer
@@ -1890,7 +1904,7 @@ Partial Public Class FleetManager
             With vessel
                 If (.Speed + .Charisma + CommonUtils.NextRandom(0, 20)) < amount_max Then
                     Dim record As RecordEntry
-                    record = Painter.IslandCatalog.GetRecordEntry(.Attack)
+                    record = Painter.IslandCatalog.FindMap(.Attack)
                     amount = 0
                     Select Case record.Rank
                         Case 1
@@ -1968,7 +1982,7 @@ Partial Public Class FleetManager
         Dim payment As TripleStats
 
 
-        counters = Painter.WorldState.GetProfileCounters(ep_no)
+        counters = Painter.WorldState.GetCounters(ep_no)
         If counters.Value5 < 15 + CommonUtils.NextRandom(0, 10) Then
             Exit Sub
         End If
@@ -1976,8 +1990,8 @@ Partial Public Class FleetManager
             With crewItem
                 If .ProjectNo > 0 Then
                     vessel = GetVessel(.VesselId)
-                    record = Painter.IslandCatalog.GetRecordEntry(vessel.Attack)
-                    profile = Painter.IslandCatalog.GetProfile(.ProjectNo)
+                    record = Painter.IslandCatalog.FindMap(vessel.Attack)
+                    profile = Painter.IslandCatalog.FindEnemy(.ProjectNo)
                     tag = profile.Speed
                     payable = False
 
@@ -2013,7 +2027,7 @@ Partial Public Class FleetManager
                 summaryRow = New Row(10)
 
                 Dim fleetInfo As FleetData
-                fleetInfo = Painter.IslandCatalog.GetFleetData(.FleetId)
+                fleetInfo = Painter.IslandCatalog.FindSpell(.FleetId)
                 summaryRow.NextText = fleetInfo.Name
                 summaryRow.NextText = .Rank
                 summaryRow.NextText = .Points
@@ -2036,7 +2050,7 @@ Partial Public Class FleetManager
         Dim result As New System.Collections.ArrayList
 
         Dim parts As Collection
-        parts = Painter.IslandCatalog.GetLabeledRecords()
+        parts = Painter.IslandCatalog.PartyList()
 
         For Each part As LabeledSixRecord In parts
             With part
@@ -2056,8 +2070,8 @@ Partial Public Class FleetManager
                     End If
                 Next
 
-                If summaryRow.GetText(Painter.LocalText.GetColumnCount("gh船アイテム") - 1) = "" Then
-                    summaryRow.SetText(Painter.LocalText.GetColumnCount("gh船アイテム") - 1, "0")
+                If summaryRow.GetText(Painter.LocalText.CountGroup("gh船アイテム") - 1) = "" Then
+                    summaryRow.SetText(Painter.LocalText.CountGroup("gh船アイテム") - 1, "0")
                 End If
 
                 result.Add(summaryRow)
@@ -2071,8 +2085,8 @@ Partial Public Class FleetManager
         Dim records As Collection
         Dim yards As Collection
 
-        records = Painter.IslandCatalog.GetRecordEntries()
-        yards = Painter.IslandCatalog.GetFourIntRecords()
+        records = Painter.IslandCatalog.MapList()
+        yards = Painter.IslandCatalog.KeyList()
 
         For Each record As RecordEntry In records
             With record
@@ -2092,7 +2106,7 @@ Partial Public Class FleetManager
                 If yardType > 0 Then
                     ' 造船所が作られているならば
                     Dim counters As ExtendedCounters
-                    counters = Painter.WorldState.GetExtendedCounters(yardType)
+                    counters = Painter.WorldState.FindSlot(yardType)
                     ' レベルが足りているか？
                     If counters.Value7 >= minLevel Then
                         yardRow.NextText = .RecordName
@@ -2109,12 +2123,12 @@ Partial Public Class FleetManager
                         yardRow.NextText = .MagicPoints
                         yardRow.NextText = .Luck
 
-                        yardRow.NextText = Painter.WorldState.GetPlaceName(counters.Value2) & "の造船所"
+                        yardRow.NextText = Painter.WorldState.GetUnitName(counters.Value2) & "の造船所"
                         yardRow.NextText = .RecordId
                     End If
                 End If
-                If yardRow.GetText(Painter.LocalText.GetColumnCount("gh船") - 1) = "" Then
-                    yardRow.SetText(Painter.LocalText.GetColumnCount("gh船") - 1, "0")
+                If yardRow.GetText(Painter.LocalText.CountGroup("gh船") - 1) = "" Then
+                    yardRow.SetText(Painter.LocalText.CountGroup("gh船") - 1, "0")
                 End If
 
                 result.Add(yardRow)

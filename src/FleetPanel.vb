@@ -387,7 +387,7 @@ Partial Public Class FleetPanel
 
         Using G As Graphics = Drawing.Graphics.FromImage(Me.Display.Image)
 
-            Painter.DrawTile(G, Painter.CompanyState.igu, Me._portCode, New Point(20, 55), Me._imageKey, ListIndex)
+            Painter.DrawTile(G, Painter.CompanyState.Rank, Me._portCode, New Point(20, 55), Me._imageKey, ListIndex)
 
         End Using
 

@@ -143,7 +143,7 @@ Public Class FormationPanel
                 End If
             Next i
             '
-            clFor = Painter.IslandCatalog.GetFormationBonuses()
+            clFor = Painter.IslandCatalog.QuestList()
             ' Cell bonuses are always worth 1 either way, and only apply to rows for this
             ' formation and this slot.
             For Each cfRecord In clFor
@@ -192,7 +192,7 @@ Public Class FormationPanel
 
         valid = True
         If iExpeditionID > 0 Then
-            For i = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+            For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
                 If iMemberID(i) = 0 Then
                     valid = False
                     Exit For
@@ -201,19 +201,19 @@ Public Class FormationPanel
             '費用チェック
             Select Case opeExpedition
                 Case GameLabels.ActionKind.Exploration
-                    If Painter.Expedition.GetMazeCost(iSelectMaze) > Painter.CompanyState.Money Then valid = False
+                    If Painter.Expedition.CalcUpgradeCost(iSelectMaze) > Painter.CompanyState.Gold Then valid = False
                 Case GameLabels.ActionKind.Tournament
-                    If Painter.Expedition.GetRankCost(iSelectRank) > Painter.CompanyState.Money Then valid = False
+                    If Painter.Expedition.GetPriceTier(iSelectRank) > Painter.CompanyState.Gold Then valid = False
             End Select
-            If Painter.CompanyState.ActionPoints < Painter.Finance.GetMoveEnergy(Painter.Expedition.GetFloorCount(iExpeditionID)) Then valid = False
+            If Painter.CompanyState.Energy < Painter.Finance.GetMoveEnergy(Painter.Expedition.GetLocationTier(iExpeditionID)) Then valid = False
 
-            ig = Painter.Expedition.GetLevelBlock(iExpeditionID)
+            ig = Painter.Expedition.GetCharacter(iExpeditionID)
             parValue = 0
             ' Locked slots add nothing to the slot cost. DrawFormation repeats this sum to colour
             ' the Slot line, so both must stay in step.
             For i = 0 To 4
-                If iSelectFormation(i) > 0 AndAlso Painter.Expedition.IsSlotLocked(iExpeditionID, i + 1) = False Then
-                    cfGear = Painter.IslandCatalog.GetFormationEffect(iSelectFormation(i))
+                If iSelectFormation(i) > 0 AndAlso Painter.Expedition.HasRequirement(iExpeditionID, i + 1) = False Then
+                    cfGear = Painter.IslandCatalog.FindMonster(iSelectFormation(i))
                     parValue += cfGear.Value2
                 End If
             Next
@@ -250,11 +250,11 @@ Public Class FormationPanel
         'グレーのマスク
         CommonUtils.OverlayColorOnGraphics(e, New Point(X, Y), New Size(W, H), Color.Black, 50)
 
-        ig = Painter.Expedition.GetRankStatus(iSelectRank, Painter.Expedition.GetPartyClass(Painter.CompanyState.GetHeadCount()))
+        ig = Painter.Expedition.GetPlot(iSelectRank, Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear()))
 
         clMsg = New Microsoft.VisualBasic.Collection()
         'ランク情報
-        cl = New GraphicsHelpers.TextLine("ランク" & iSelectRank & "大会　" & Painter.Expedition.GetPartyClass(Painter.CompanyState.GetHeadCount()) & "人専用", X, Y, W, 20)
+        cl = New GraphicsHelpers.TextLine("ランク" & iSelectRank & "大会　" & Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear()) & "人専用", X, Y, W, 20)
         cl.SetFont(Painter.MediumFont)
         clMsg.Add(cl)
 
@@ -294,12 +294,12 @@ Public Class FormationPanel
 
         e.DrawImage(Painter.ImageStore.GetBitmap("編成"), X, Y, New Rectangle(X, Y, W, H), GraphicsUnit.Pixel)
         If iSelectMaze > 0 Then
-            cfRecord = Painter.IslandCatalog.GetMaze(iSelectMaze)
+            cfRecord = Painter.IslandCatalog.FindCharacter(iSelectMaze)
             'グレーのマスク
             CommonUtils.OverlayColorOnGraphics(e, New Point(X, Y), New Size(W, H), Color.Black, 50)
             '
             CommonUtils.DrawText(e, cfRecord.Label, Painter.LargeFont, New Rectangle(X, Y, 240, 20), Color.White, StringAlignment.Center, StringAlignment.Center, False)
-            cfm = Painter.Expedition.GetMazeProgress(iSelectMaze)
+            cfm = Painter.Expedition.GetExplorer(iSelectMaze)
             CommonUtils.DrawText(e, "探索率 " & cfm.Capacity & "%", Painter.ListFont, New Rectangle(X + 295, Y + 2, 100, 18), Color.White, StringAlignment.Near, StringAlignment.Near, False)
             CommonUtils.DrawProgressBar(e, X + 295, Y + 18, 100, cfm.Capacity, 100, Pens.White, Pens.Aqua)
             '
@@ -307,9 +307,9 @@ Public Class FormationPanel
             CommonUtils.DrawText(e, "大きさ " & cfRecord.Value3, Painter.BodyFont, New Rectangle(X + 2, Font_Top, 80, 15), Color.White, StringAlignment.Near, StringAlignment.Center, False)
             CommonUtils.DrawText(e, "難易度 " & cfRecord.Value2, Painter.BodyFont, New Rectangle(X + 82, Font_Top, 80, 15), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
-            iCost = Painter.Expedition.GetMazeCost(iSelectMaze)
+            iCost = Painter.Expedition.CalcUpgradeCost(iSelectMaze)
             ' Red marks the same condition that makes CheckValid disable the command.
-            If iCost > Painter.CompanyState.Money Then
+            If iCost > Painter.CompanyState.Gold Then
                 CommonUtils.DrawText(e, "探索費用 " & iCost & "J", Painter.BodyFont, New Rectangle(X + 160, Font_Top, 160, 15), Color.Red, StringAlignment.Near, StringAlignment.Center, False)
             Else
                 CommonUtils.DrawText(e, "探索費用 " & iCost & "J", Painter.BodyFont, New Rectangle(X + 160, Font_Top, 160, 15), Color.White, StringAlignment.Near, StringAlignment.Center, False)
@@ -380,22 +380,22 @@ Public Class FormationPanel
             CommonUtils.OverlayColorOnGraphics(e, New Point(X, Y), New Size(W, H), Color.Black, 50)
             '
             clList = New Microsoft.VisualBasic.Collection()
-            ip = Painter.IslandCatalog.GetFormation(iExpeditionID)
-            cfBase = Painter.Expedition.GetLevelBlock(iExpeditionID)
+            ip = Painter.IslandCatalog.FindItem(iExpeditionID)
+            cfBase = Painter.Expedition.GetCharacter(iExpeditionID)
 
             clLv = New GraphicsHelpers.TextLine("Lv" & cfBase.Ammo, X + 2, Y + 1, 40, 20)
             clList.Add(clLv)
 
-            clHP = New GraphicsHelpers.TextLine("HP " & Painter.Expedition.GetMaxHP(iExpeditionID), X + 42, Y + 1, 80, 20)
+            clHP = New GraphicsHelpers.TextLine("HP " & Painter.Expedition.GetCharacterValue(iExpeditionID), X + 42, Y + 1, 80, 20)
             clList.Add(clHP)
 
-            clWk = New GraphicsHelpers.TextLine("Exp " & cfBase.Mana & " / " & Painter.Expedition.GetNextExp(cfBase.Ammo), X + 122, Y + 1, 100, 20)
+            clWk = New GraphicsHelpers.TextLine("Exp " & cfBase.Mana & " / " & Painter.Expedition.GetExpThreshold(cfBase.Ammo), X + 122, Y + 1, 100, 20)
             clList.Add(clWk)
 
             '
             cntMember = 0
             cntObserve = 0
-            For i = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+            For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
                 If iMemberID(i) > 0 Then
                     cntMember += 1
                     '素の観察力取得
@@ -432,8 +432,8 @@ Public Class FormationPanel
                     clList.Add(clWk3)
             End Select
 
-            clWk1 = New GraphicsHelpers.TextLine("陣形人数 value / " & Painter.Expedition.GetFloorCount(iExpeditionID), cntMember, X + 2, Y + 40, 120, 20)
-            If cntMember < Painter.Expedition.GetFloorCount(iExpeditionID) Then clWk1.ValueColorHex = "ff0000"
+            clWk1 = New GraphicsHelpers.TextLine("陣形人数 value / " & Painter.Expedition.GetLocationTier(iExpeditionID), cntMember, X + 2, Y + 40, 120, 20)
+            If cntMember < Painter.Expedition.GetLocationTier(iExpeditionID) Then clWk1.ValueColorHex = "ff0000"
             clList.Add(clWk1)
 
             ' Same slot-cost sum as CheckValid. It is shown in red when it exceeds Ammo, which is
@@ -441,8 +441,8 @@ Public Class FormationPanel
             iWork = 0
             For i = 0 To 4
                 If iSelectFormation(i) > 0 Then
-                    cgl = Painter.IslandCatalog.GetFormationEffect(iSelectFormation(i))
-                    If Painter.Expedition.IsSlotLocked(iExpeditionID, i + 1) = False Then
+                    cgl = Painter.IslandCatalog.FindMonster(iSelectFormation(i))
+                    If Painter.Expedition.HasRequirement(iExpeditionID, i + 1) = False Then
                         iWork += cgl.Value2
                     End If
                 End If
@@ -452,8 +452,8 @@ Public Class FormationPanel
             If iWork > cfBase.Ammo Then clSlot.ValueColorHex = "ff0000"
             clList.Add(clSlot)
 
-            cl = New GraphicsHelpers.TextLine("行動力 ", Painter.Finance.GetMoveEnergy(Painter.Expedition.GetFloorCount(iExpeditionID)), X + 2, Y + 80, W, 20)
-            If cl.NumericValue > Painter.CompanyState.ActionPoints Then cl.ValueColorHex = "ff0000"
+            cl = New GraphicsHelpers.TextLine("行動力 ", Painter.Finance.GetMoveEnergy(Painter.Expedition.GetLocationTier(iExpeditionID)), X + 2, Y + 80, W, 20)
+            If cl.NumericValue > Painter.CompanyState.Energy Then cl.ValueColorHex = "ff0000"
             clList.Add(cl)
 
             If clList.Count > 0 Then
@@ -510,10 +510,10 @@ Public Class FormationPanel
             CommonUtils.DrawBorder(e, New Rectangle(sHeadY - 1, W - 1, 2 - iSpaceX + (Width + iSpaceX) * 5, 2 - iSpaceY + (Height + iSpaceY) * 5), 1, Color.White)
 
             If iWork > 0 Then
-                clCells = Painter.IslandCatalog.GetFormationCells()
-                clBonus = Painter.IslandCatalog.GetFormationBonuses()
-                cfFormation = Painter.IslandCatalog.GetFormation(iWork)
-                ip = Painter.Expedition.GetLevelBlock(iWork)
+                clCells = Painter.IslandCatalog.SkillList()
+                clBonus = Painter.IslandCatalog.QuestList()
+                cfFormation = Painter.IslandCatalog.FindItem(iWork)
+                ip = Painter.Expedition.GetCharacter(iWork)
 
                 For i = 0 To 4
                     If iSelectFormation(i) = 0 Then
@@ -521,10 +521,10 @@ Public Class FormationPanel
                         lblMember(i).TextColor = Color.White
                         lblMember(i).HoverEnabled = True
                     Else
-                        cfEffect = Painter.IslandCatalog.GetFormationEffect(iSelectFormation(i))
+                        cfEffect = Painter.IslandCatalog.FindMonster(iSelectFormation(i))
                         lblMember(i).Text = cfEffect.Label
                         '使用できない枠は選択不可にする
-                        If Painter.Expedition.IsSlotLocked(iWork, i + 1) Then
+                        If Painter.Expedition.HasRequirement(iWork, i + 1) Then
                             lblMember(i).HoverEnabled = False
                             lblMember(i).TextColor = Color.Red
                         Else
@@ -595,7 +595,7 @@ Public Class FormationPanel
     Private Sub RefreshCanEXP()
 
         If iExpeditionID > 0 Then
-            lblSelectLine.Text = Painter.Expedition.GetFormationName(iExpeditionID)
+            lblSelectLine.Text = Painter.Expedition.GetLocationName(iExpeditionID)
         Else
             lblSelectLine.Text = "陣形を選択してください"
         End If
@@ -627,21 +627,21 @@ Public Class FormationPanel
                 ' Each slot first takes the bonus recorded in its progress, if that row's Second
                 ' is above 0. Unlocked slots are then overwritten from the level block, so only
                 ' locked slots keep the progress value.
-                cSlot = Painter.Expedition.GetSlotProgress(iExpeditionID, i + 1)
+                cSlot = Painter.Expedition.FindSearchSlot(iExpeditionID, i + 1)
                 With cSlot
                     If .Second > 0 Then iSelectFormation(i) = .Bonus
                 End With
             Next i
 
             'ベース取得
-            ig = Painter.Expedition.GetLevelBlock(iExpeditionID)
+            ig = Painter.Expedition.GetCharacter(iExpeditionID)
 
             For i = 0 To 4
-                If Painter.Expedition.IsSlotLocked(iExpeditionID, i + 1) = False Then iSelectFormation(i) = ig.GetSecondaryValue(i)
+                If Painter.Expedition.HasRequirement(iExpeditionID, i + 1) = False Then iSelectFormation(i) = ig.GetSecondaryValue(i)
             Next i
 
             '選択前のメンバーを復元する
-            For i = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+            For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
                 iMemberID(i) = ig(i)
                 fFound = False
 
@@ -673,9 +673,9 @@ Public Class FormationPanel
         data = 0
         Select Case opeExpedition
             Case GameLabels.ActionKind.Exploration
-                data = Painter.Expedition.MazeDisplaySpeed
+                data = Painter.Expedition.Supplies
             Case GameLabels.ActionKind.Tournament
-                data = Painter.Expedition.RankDisplaySpeed
+                data = Painter.Expedition.Hammers
         End Select
 
         ' A stored speed outside 0 to 4 leaves every label's state as it was, but all five are
@@ -718,16 +718,16 @@ Public Class FormationPanel
         opeExpedition = ExpType
         Select Case opeExpedition
             Case GameLabels.ActionKind.Exploration
-                iSelectMaze = Painter.Expedition.GetMazeId(iLine)
-                iExpeditionID = Painter.Expedition.GetFormationId(iSelectMaze)
+                iSelectMaze = Painter.Expedition.FindEquipmentId(iLine)
+                iExpeditionID = Painter.Expedition.GetMemberRank(iSelectMaze)
             Case GameLabels.ActionKind.Tournament
                 Dim cfBase As ExtendedCounters
                 ' The rank comes from the bounty's Value7. The formation comes from the Expedition
                 ' default property, indexed by rank and party class.
-                cfBase = Painter.WorldState.GetBounty(iLine)
+                cfBase = Painter.WorldState.FindSlot(iLine)
 
                 iSelectRank = cfBase.Value7
-                iExpeditionID = Painter.Expedition(iSelectRank, Painter.Expedition.GetPartyClass(Painter.CompanyState.GetHeadCount()))
+                iExpeditionID = Painter.Expedition(iSelectRank, Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear()))
         End Select
 
         Dim iCount As Integer
@@ -779,12 +779,12 @@ Public Class FormationPanel
         res = New Microsoft.VisualBasic.Collection()
         ' Every position up to the floor count must hold a member. CheckValid disables the command
         ' until that is true.
-        For i = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+        For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
             clfor = GetIncreseValueMember(i + 1)
             cMember = Painter.Finance.GetMember(iMemberID(i))
 
             cUnit = New UnitRecord("王国見聞録Ⅲ")
-            cChara = Painter.IslandCatalog.GetCharacter(iMemberID(i))
+            cChara = Painter.IslandCatalog.FindDialog(iMemberID(i))
             With cUnit
                 ' MaxLevel carries the 1-based slot number and Level carries the member ID; the
                 ' ordering loop and the key rely on both.
@@ -847,11 +847,11 @@ Public Class FormationPanel
                 ' Level and Rank on the member are quest IDs. Each quest's Reward is added to
                 ' Attack or Guard after the formation bonuses have been applied.
                 If .Level > 0 Then
-                    cQuest = Painter.IslandCatalog.GetQuest(.Level)
+                    cQuest = Painter.IslandCatalog.FindBoss(.Level)
                     cUnit(GameLabels.SkillKind.Attack) += cQuest.Reward
                 End If
                 If .Rank > 0 Then
-                    cQuest2 = Painter.IslandCatalog.GetQuest(.Rank)
+                    cQuest2 = Painter.IslandCatalog.FindBoss(.Rank)
                     cUnit(GameLabels.SkillKind.Guard) += cQuest2.Reward
                 End If
             End With
@@ -862,7 +862,7 @@ Public Class FormationPanel
         Next i
 
         '陣形上の並び順と位置を設定する
-        clCells = Painter.IslandCatalog.GetFormationCells()
+        clCells = Painter.IslandCatalog.SkillList()
         iOrder = 0
         ' Walks the 5x5 grid row by row, left to right. iOrder counts every cell of this
         ' formation, including cells whose slot has no member, so order numbers can have gaps. For
@@ -898,15 +898,15 @@ Public Class FormationPanel
 
     Private Sub SetExpStatus() Handles MyBase.Executed
         Dim cEX As CharacterStats
-        Dim ig As LevelBlock = Painter.Expedition.GetLevelBlock(iExpeditionID)
-        Dim cgl As FourteenFieldRecord = Painter.IslandCatalog.GetFormation(iExpeditionID)
+        Dim ig As LevelBlock = Painter.Expedition.GetCharacter(iExpeditionID)
+        Dim cgl As FourteenFieldRecord = Painter.IslandCatalog.FindItem(iExpeditionID)
         Dim i As Integer
         Dim iEffect As CharacterId
         Dim cfEffect As IntStringIntRecord
         Dim cProgress As ResourceBlock
         Dim cStatus As SextetStatus
         '
-        For i = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+        For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
             ' Members and unlocked effects are written into the level block before DecideValue.
             ' Locked slots keep whatever they already held.
             ig(i) = iMemberID(i)
@@ -914,7 +914,7 @@ Public Class FormationPanel
 
         '陣形効果は確定時に発動可否を決定する
         For i = 0 To 4
-            If Painter.Expedition.IsSlotLocked(iExpeditionID, i + 1) = False Then
+            If Painter.Expedition.HasRequirement(iExpeditionID, i + 1) = False Then
                 ig.SetSecondaryValue(i, iSelectFormation(i))
             End If
         Next
@@ -925,7 +925,7 @@ Public Class FormationPanel
         cEX = New CharacterStats(expName)
         With cEX
             .Health = iExpeditionID
-            .Mana = Painter.Expedition.GetMaxHP(iExpeditionID)
+            .Mana = Painter.Expedition.GetCharacterValue(iExpeditionID)
             ' Base values are fixed offsets from the formation: Strength = Value9 + 3 and
             ' Intellect = Value11 + 5. Vitality and Defense both start at 10, so DefenseUp plus
             ' DefenseUpLarge gives 17.
@@ -940,7 +940,7 @@ Public Class FormationPanel
         '陣形効果の反映
         For i = 0 To 4
             If iSelectFormation(i) > 0 Then
-                cfEffect = Painter.IslandCatalog.GetFormationEffect(iSelectFormation(i))
+                cfEffect = Painter.IslandCatalog.FindMonster(iSelectFormation(i))
                 iEffect = CType(cfEffect.Value1, CharacterId)
                 Select Case iEffect
                     Case CharacterId.DefenseUp
@@ -978,24 +978,24 @@ Public Class FormationPanel
         ' Action points and cost are charged before the event is raised, so handlers see the
         ' reduced amounts. GetPartyMember is built at raise time, after the level block was
         ' updated.
-        Painter.CompanyState.ConsumeActionPoints(Painter.Finance.GetMoveEnergy(cgl.Value2))
+        Painter.CompanyState.SpendEnergy(Painter.Finance.GetMoveEnergy(cgl.Value2))
         Select Case opeExpedition
             Case GameLabels.ActionKind.Exploration
-                cProgress = Painter.Expedition.GetMazeProgress(iSelectMaze)
+                cProgress = Painter.Expedition.GetExplorer(iSelectMaze)
                 With cProgress
                     .Duration = iExpeditionID
                 End With
 
-                Painter.CompanyState.PayCost(Painter.Expedition.GetMazeCost(iSelectMaze), True)
+                Painter.CompanyState.RemoveGold(Painter.Expedition.CalcUpgradeCost(iSelectMaze), True)
                 RaiseEvent MazeSelected(iSelectMaze, cEX, GetPartyMember())
             Case GameLabels.ActionKind.Tournament
-                cStatus = Painter.Expedition.GetRankStatus(iSelectRank, Painter.Expedition.GetPartyClass(Painter.CompanyState.GetHeadCount()))
+                cStatus = Painter.Expedition.GetPlot(iSelectRank, Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear()))
                 ' Records the formation used for this rank and marks a rank entry as pending
                 ' before paying.
                 cStatus.Sixth = iExpeditionID
 
-                Painter.Expedition.IsRankEntryPending = True
-                Painter.CompanyState.PayCost(Painter.Expedition.GetRankCost(iSelectRank), True)
+                Painter.Expedition.AutoExplore = True
+                Painter.CompanyState.RemoveGold(Painter.Expedition.GetPriceTier(iSelectRank), True)
 
                 RaiseEvent RankSelected(iSelectRank, cEX, GetPartyMember())
 
@@ -1020,7 +1020,7 @@ Public Class FormationPanel
         Else
             '追加なのか削除なのか判定する
             If fSetFormation = False Then
-                For i = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+                For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
                     If iMemberID(i) = MemberIndex Then
                         iMemberID(i) = 0
                         Exit For
@@ -1029,7 +1029,7 @@ Public Class FormationPanel
             Else
                 iAheadSelect = 0
                 fFill = False
-                For i = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+                For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
                     If iMemberID(i) = 0 Then
                         iAheadSelect = i
                         fFill = True
@@ -1056,7 +1056,7 @@ Public Class FormationPanel
         ' Only a selected member's slot is refreshed. The grid and validity are redrawn in either
         ' case.
         If _slotSelected(SlotIndex) Then
-            For i = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+            For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
                 If iMemberID(i) = _slotIds(SlotIndex) Then
                     RefreshSlot(SlotIndex, i + 1, GetIncreseValueMember(i + 1))
                     Exit For
@@ -1135,9 +1135,9 @@ Public Class FormationPanel
             Case GameLabels.ActionKind.Exploration
                 ' The label's Tag (0 to 4) is stored directly as the speed; exploration and
                 ' tournament each keep their own setting.
-                Painter.Expedition.MazeDisplaySpeed = r
+                Painter.Expedition.Supplies = r
             Case GameLabels.ActionKind.Tournament
-                Painter.Expedition.RankDisplaySpeed = r
+                Painter.Expedition.Hammers = r
         End Select
 
         Call ResetDisplaySpeed()
@@ -1151,7 +1151,7 @@ Public Class FormationPanel
         ' Locked slots are not clickable. The offered list depends on the current selections and
         ' on slot r.
         If iExpeditionID > 0 AndAlso lblMember(r).HoverEnabled Then
-            Dim wk As ArrayList = Painter.Expedition.GetValidFormation(iExpeditionID, iSelectFormation, r)
+            Dim wk As ArrayList = Painter.Expedition.BuildGateOptions(iExpeditionID, iSelectFormation, r)
             Dim value As String = ""
 
             If PromptChoiceList("陣形効果を選択してください", wk, "陣形効果", value, Nothing, "") Then
@@ -1160,7 +1160,7 @@ Public Class FormationPanel
 
                 ' Formation-wide effects change every member's bonuses, so every filled slot is
                 ' refreshed, not only slot r.
-                For i As Integer = 0 To Painter.Expedition.GetFloorCount(iExpeditionID) - 1
+                For i As Integer = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
                     If iMemberID(i) > 0 Then
                         Call RefreshSlot(IndexOfSlot(iMemberID(i)), i + 1, GetIncreseValueMember(i + 1))
                     End If
@@ -1185,14 +1185,14 @@ Public Class FormationPanel
         '
         If opeExpedition = GameLabels.ActionKind.Exploration Then
             Dim cfMaze As TenFieldRecord
-            cfMaze = Painter.IslandCatalog.GetMaze(iSelectMaze)
+            cfMaze = Painter.IslandCatalog.FindCharacter(iSelectMaze)
             ' Exploration passes the maze's Value3, the same figure shown as 大きさ. A tournament
             ' passes the party class and True as the last argument.
             Call fSelectLine.ShowFormation(cfMaze.Value3, iExpeditionID, False)
         ElseIf opeExpedition = GameLabels.ActionKind.Tournament Then
             Dim cfty As ExtendedCounters
-            cfty = Painter.WorldState.GetBounty(iSelectLine)
-            Call fSelectLine.ShowFormation(Painter.Expedition.GetPartyClass(Painter.CompanyState.GetHeadCount()), iExpeditionID, True)
+            cfty = Painter.WorldState.FindSlot(iSelectLine)
+            Call fSelectLine.ShowFormation(Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear()), iExpeditionID, True)
         End If
         '
     End Sub

@@ -62,27 +62,27 @@ Public Class FormationPanel2
 
             ' PartyID 0 leaves only the empty grid and a blank label area.
             If PartyID > 0 Then 'パーティデータ
-                Dim Col As Collection = Painter.IslandCatalog.PartySetMember()
-                Dim Parties As Collection = Painter.IslandCatalog.PartiesAll()
-                Dim p As FourteenFieldRecord = Painter.IslandCatalog.Party(PartyID)
+                Dim Col As Collection = Painter.IslandCatalog.SkillList()
+                Dim Parties As Collection = Painter.IslandCatalog.QuestList()
+                Dim p As FourteenFieldRecord = Painter.IslandCatalog.FindItem(PartyID)
                 Dim pA As IntStringIntRecord
 
                 ' Value4, Value5 and Value6 are optional label IDs, where 0 means none. They
                 ' go in rows at Y1, Y1+20 and Y1+40.
                 If p.Value4 > 0 Then
-                    pA = Painter.IslandCatalog.PartyLabel(p.Value4)
+                    pA = Painter.IslandCatalog.FindMonster(p.Value4)
 
                     CommonUtils.DrawText(g, pA.Label, Painter.MediumFont, New RectangleF(X1, Y1, X2, 20), Color.White, StringAlignment.Near, StringAlignment.Near, True)
                 End If
 
                 If p.Value5 > 0 Then
-                    pA = Painter.IslandCatalog.PartyLabel(p.Value5)
+                    pA = Painter.IslandCatalog.FindMonster(p.Value5)
 
                     CommonUtils.DrawText(g, pA.Label, Painter.MediumFont, New RectangleF(X1, Y1 + 20, X2, 20), Color.White, StringAlignment.Near, StringAlignment.Near, True)
                 End If
 
                 If p.Value6 > 0 Then
-                    pA = Painter.IslandCatalog.PartyLabel(p.Value6)
+                    pA = Painter.IslandCatalog.FindMonster(p.Value6)
 
                     CommonUtils.DrawText(g, pA.Label, Painter.MediumFont, New RectangleF(X1, Y1 + 40, X2, 20), Color.White, StringAlignment.Near, StringAlignment.Near, True)
                 End If
@@ -171,14 +171,14 @@ Public Class FormationPanel2
         End If
 
 
-        Dim listDatas As ArrayList = Painter.Expedition.Tactician(SetNumber, PartyID, DeadFree)
+        Dim listDatas As ArrayList = Painter.Expedition.BuildCharacterRows(SetNumber, PartyID, DeadFree)
 
         ' The list stays hidden when Tactician returns no rows.
         List.Visible = False
 
 
         If listDatas.Count > 0 Then
-            List.LoadGrid(Painter.LocalText.GetList("陣形"), listDatas, True)
+            List.LoadGrid(Painter.LocalText.GetGroupHeaders("陣形"), listDatas, True)
             List.Visible = True
             List.Refresh()
         End If

@@ -958,6 +958,10 @@ Partial Public Class PairRecord
             Me.値_IsReady.SetValue(CInt(配列(1)))
         End If
     End Sub
+    Private Sub Initialize(ByRef 初期化文字列 As String)
+        Me.値_Primary = New ProtectedLong(初期化文字列, 0, "")
+        Me.値_IsReady = New ProtectedLong(初期化文字列, 0, "")
+    End Sub
 #End Region
 End Class
 
@@ -1042,6 +1046,10 @@ Partial Public Class SimpleCounter
     '初期化コンストラクタ
     Public Sub New(ByRef 初期化文字列 As String)
         Me.Initialize(初期化文字列)
+    End Sub
+    Private Sub Initialize(ByRef 初期化文字列 As String)
+        Me.値_Width = New ProtectedLong(初期化文字列, 0, "")
+        Me.値_Height = New ProtectedLong(初期化文字列, 0, "")
     End Sub
 #End Region
 End Class

@@ -493,7 +493,10 @@ Partial Public Class HoverLabel
     End Property
     Public Sub New()
         Name = "Label"
-        AddHandler MouseEnter, AddressOf hes
+        AddHandler MouseEnter, AddressOf HoverLabel_MouseEnter
+    End Sub
+    Private Sub HoverLabel_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs)
+        ForeColor = _hoverColor
     End Sub
     ''' <summary>
     ''' Leaving always restores DefaultColor, whatever ForeColor was set to in the meantime.
@@ -531,7 +534,7 @@ Public Class ScrollableList
         ' previous items.
         ScrollPanel.Visible = False
         If items.Count > 0 Then
-            ScrollPanel.LoadGrid(Painter.LocalText.aih(colName), items, True)
+            ScrollPanel.LoadGrid(Painter.LocalText.GetGroupHeaders(colName), items, True)
             ScrollPanel.Visible = True
         End If
     End Sub
@@ -567,7 +570,7 @@ Public Class ScrollableList
         If _subcategory <> "" Then
             ' The aik result is lowered by one before it is used as the cell column. For example,
             ' a result of 3 reads column 2.
-            RaiseEvent ValueChanged(ScrollPanel.GetCellText(MouseRow, Painter.LocalText.aik(_category, _subcategory) - 1))
+            RaiseEvent ValueChanged(ScrollPanel.GetCellText(MouseRow, Painter.LocalText.FindColumnIndex(_category, _subcategory) - 1))
         End If
     End Sub
     Private Sub ScrollPanel_RowSelected(ByVal SelectRow As Integer, ByVal DataCols As Integer) Handles ScrollPanel.RowSelected

@@ -300,7 +300,7 @@ Public Class GameDataStore
 
 
     ''' <summary>
-    ''' Rows are handled as in LoadItems and keyed on Id. A repeated Id throws and aborts the
+    ''' Rows are handled as in LoadItems and keyed on ShipClass. A repeated ShipClass throws and aborts the
     ''' load.
     ''' </summary>
     Private Sub LoadArmors(ByVal 読み込んだ文字列 As String)
@@ -317,7 +317,7 @@ Public Class GameDataStore
                 Dim 読込データオブジェクト As New ArmorRecord
 
                 読込データオブジェクト.Parse(データ列(データ列のオブジェクト))
-                armorCollection.Add(読込データオブジェクト, "ID" & 読込データオブジェクト.Id)
+                armorCollection.Add(読込データオブジェクト, "ID" & 読込データオブジェクト.ShipClass)
 
                 読込データオブジェクト = Nothing
 
@@ -494,7 +494,7 @@ Public Class GameDataStore
 
 
     ''' <summary>
-    ''' Rows are handled as in LoadItems and keyed on Id.
+    ''' Rows are handled as in LoadItems and keyed on FleetId.
     ''' </summary>
     Private Sub LoadSpells(ByVal 読み込んだ文字列 As String)
 
@@ -510,7 +510,7 @@ Public Class GameDataStore
                 Dim 読込データオブジェクト As New FleetData
 
                 読込データオブジェクト.Parse(データ列(データ列のオブジェクト))
-                spellCollection.Add(読込データオブジェクト, "ID" & 読込データオブジェクト.Id)
+                spellCollection.Add(読込データオブジェクト, "ID" & 読込データオブジェクト.FleetId)
 
                 読込データオブジェクト = Nothing
 
@@ -712,7 +712,7 @@ Public Class GameDataStore
 
 
     ''' <summary>
-    ''' Rows are handled as in LoadItems and keyed on Id.
+    ''' Rows are handled as in LoadItems and keyed on HarborId.
     ''' </summary>
     Private Sub LoadRanks(ByVal 読み込んだ文字列 As String)
 
@@ -728,7 +728,7 @@ Public Class GameDataStore
                 Dim 読込データオブジェクト As New Harbor
 
                 読込データオブジェクト.Parse(データ列(データ列のオブジェクト))
-                rankCollection.Add(読込データオブジェクト, "ID" & 読込データオブジェクト.Id)
+                rankCollection.Add(読込データオブジェクト, "ID" & 読込データオブジェクト.HarborId)
 
                 読込データオブジェクト = Nothing
 

@@ -917,6 +917,7 @@ Public Class GameLabels
         Food
         DailyGoods
         Ornament
+        生産施設
     End Enum
 
     ''' <summary>
@@ -1188,6 +1189,7 @@ Public Class GameLabels
         MonsterEncounter
         Trap
         ExplorationUp
+        None = 0
     End Enum
 
     ''' <summary>

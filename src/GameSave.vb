@@ -218,7 +218,7 @@ Public Class GameSave
     ''' <remarks></remarks>
     Public Function IsRankUnlocked() As Boolean
         Dim bFlg As Boolean = False
-        If Painter.CompanyState.fdb >= 4 Then
+        If Painter.CompanyState.GetTurnOfYear >= 4 Then
             bFlg = True
         End If
         Return bFlg
@@ -279,7 +279,7 @@ Public Class GameSave
     Public Function RollEncounterId(ByVal ileType As Integer, ByVal ileNumber As Integer) As Integer
         Dim tResult As Integer = 0
 
-        Dim tBefor As Collection = Painter.IslandCatalog.bud
+        Dim tBefor As Collection = Painter.IslandCatalog.CodeList
         Dim tAfter As New Collection
         '条件に一致する陣形を抽出
         For Each tItem As IntIntStringRecord In tBefor
@@ -291,7 +291,7 @@ Public Class GameSave
         Next
         If tAfter.Count > 0 Then
             Dim tNumbers() As Integer
-            tNumbers = CommonUtils.CreateRandomSample(3, 1, tAfter.Count, Painter.CompanyState.igy)
+            tNumbers = CommonUtils.CreateRandomSample(3, 1, tAfter.Count, Painter.CompanyState.Seed)
             tResult = tAfter(tNumbers(ileNumber))
         End If
         Return tResult
@@ -306,7 +306,7 @@ Public Class GameSave
     Public Function BuildTileGrid(ByVal ileType As Integer, ByVal ileNumber As Integer) As Collection
         Dim tResult As New Collection
         Dim tID As Integer
-        Dim tBefor As Collection = Painter.IslandCatalog.bue
+        Dim tBefor As Collection = Painter.IslandCatalog.ZoneList
         tID = RollEncounterId(ileType, ileNumber)
         If tID > 0 Then
             Dim tCount As Integer = 1
@@ -354,7 +354,7 @@ TMP_NEXT:
     ''' <remarks></remarks>
     Public Sub MarkPlotHarvested(ByVal ileTerm As Integer)
         Dim tItem As SextetStatus
-        tItem = GetPlot(ileTerm, MirrorRow(Painter.CompanyState.fdb))
+        tItem = GetPlot(ileTerm, MirrorRow(Painter.CompanyState.GetTurnOfYear))
         tItem.AddToFourth(1)
     End Sub
 
@@ -364,16 +364,16 @@ TMP_NEXT:
     ''' <param name="ileTerm"></param>
     ''' <remarks></remarks>
     Public Function HarvestPrize(ByVal ileTerm As Integer) As String
-        Dim tResult As String = "優勝賞品として、" & DescribeReward(ileTerm, MirrorRow(Painter.CompanyState.fdb)) & "を貰いました"
+        Dim tResult As String = "優勝賞品として、" & DescribeReward(ileTerm, MirrorRow(Painter.CompanyState.GetTurnOfYear)) & "を貰いました"
         Dim tItem01 As SextetStatus
-        tItem01 = GetPlot(ileTerm, MirrorRow(Painter.CompanyState.fdb))
+        tItem01 = GetPlot(ileTerm, MirrorRow(Painter.CompanyState.GetTurnOfYear))
         tItem01.AddToFifth(1)
-        Dim tEstate As SixIntTableRecord = GetRewardEntry(ileTerm, MirrorRow(Painter.CompanyState.fdb))
+        Dim tEstate As SixIntTableRecord = GetRewardEntry(ileTerm, MirrorRow(Painter.CompanyState.GetTurnOfYear))
         Select Case tEstate.Value4
             Case Is = GameLabels.RequestReward.資源
-                Painter.CompanyState.fat(tEstate.Value6, True)
+                Painter.CompanyState.AddGold(tEstate.Value6, True)
             Case Is = GameLabels.RequestReward.施設素材, GameLabels.RequestReward.種族契約
-                Painter.CompanyState.fbd(tEstate.Value5, tEstate.Value6)
+                Painter.CompanyState.AddWorkshopLevel(tEstate.Value5, tEstate.Value6)
             Case Is = GameLabels.RequestReward.作物
                 Painter.Finance.bzu(tEstate.Value5, tEstate.Value6)
         End Select
@@ -437,7 +437,7 @@ TMP_NEXT:
         Dim tResult As SixIntTableRecord
         Dim tID As Integer = (ileSeasonID - 1) * 5 + ileTerm
         Try
-            tResult = Painter.IslandCatalog.bvq(tID)
+            tResult = Painter.IslandCatalog.FindZone(tID)
         Catch ex As Exception
             tResult = New SixIntTableRecord
             Dim tST As New System.Diagnostics.StackTrace()
@@ -493,7 +493,7 @@ TMP_NEXT:
                 End If
                 If tSet = True Then
                     tData = New Row(3)
-                    Dim tItem As IntStringIntRecord = Painter.IslandCatalog.buk(.Primary)
+                    Dim tItem As IntStringIntRecord = Painter.IslandCatalog.FindMonster(.Primary)
                     With tData
                         .SetText(0, 0)
                         .SetText(1, tItem.Label)
@@ -583,7 +583,7 @@ TMP_NEXT:
         Dim tData As Row
         For Each tItem01 In characterList
             With tItem01
-                tItem02 = Painter.IslandCatalog.buh(.Total)
+                tItem02 = Painter.IslandCatalog.FindItem(.Total)
                 If .IsEnabled = True Then
                     If tItem02.Value2 = ileType OrElse (ileAllFlg = False AndAlso tItem02.Value2 < ileType) Then
                         '追加
@@ -613,7 +613,7 @@ TMP_NEXT:
     ''' <remarks></remarks>
     Public Function GetCharacterValue(ByVal ileSkill As Integer) As Integer
         Dim tResult As Integer
-        Dim tItem02 As FourteenFieldRecord = Painter.IslandCatalog.buh(ileSkill)
+        Dim tItem02 As FourteenFieldRecord = Painter.IslandCatalog.FindItem(ileSkill)
         Dim tItem01 As LevelBlock = GetCharacter(ileSkill)
         tResult = CalcCharacterValue(ileSkill, tItem01.Ammo)
         Return tResult
@@ -625,7 +625,7 @@ TMP_NEXT:
     ''' <remarks></remarks>
     Public Function CalcCharacterValue(ByVal ileSkill As Integer, ByVal ileLv As Integer) As Integer
         Dim tResult As Integer
-        Dim tItem02 As FourteenFieldRecord = Painter.IslandCatalog.buh(ileSkill)
+        Dim tItem02 As FourteenFieldRecord = Painter.IslandCatalog.FindItem(ileSkill)
         tResult = tItem02.Value7 + ileLv * tItem02.Value8 * 5
         Return tResult
     End Function
@@ -640,11 +640,11 @@ TMP_NEXT:
         tResult = New ResourceStock()
         tResult.Stone = tItem01.Ammo
         Dim tItem02 As TenFieldRecord
-        tItem02 = Painter.IslandCatalog.buq(ileGrow)
+        tItem02 = Painter.IslandCatalog.FindCharacter(ileGrow)
         Dim tMaxLP As Integer
         With tItem01
             tMaxLP = 5 + (tItem02.Value2 + 0) ^ 2 \ 2
-            Dim tBonus As Integer = Painter.CompanyState.fbf(17)
+            Dim tBonus As Integer = Painter.CompanyState.GetCapacity(17)
             If tBonus > 0 Then
                 tMaxLP = tMaxLP + Fix(tMaxLP / 100 * (tBonus * 5))
             End If
@@ -679,7 +679,7 @@ TMP_NEXT:
     ''' <param name="ileSkill"></param>
     ''' <remarks></remarks>
     Private Function TryOpenGate(ByVal ileSkill As Integer) As Integer
-        Dim tItem As FourteenFieldRecord = Painter.IslandCatalog.buh(ileSkill)
+        Dim tItem As FourteenFieldRecord = Painter.IslandCatalog.FindItem(ileSkill)
         Dim tItem01 As LevelBlock = GetCharacter(ileSkill)
         Dim tOpen01 As IntStringIntRecord
         Dim tOpen02 As IntStringIntRecord
@@ -690,7 +690,7 @@ TMP_NEXT:
         tOpenFlg = False
         tOpenLv = 0
         If tItem.Value4 > 0 Then
-            tOpen01 = Painter.IslandCatalog.buk(tItem.Value4)
+            tOpen01 = Painter.IslandCatalog.FindMonster(tItem.Value4)
             If IsGateOpen(tItem.Value4) = False Then
                 If tOpen01.Value2 <= tItem01.Ammo Then
                     tOpenFlg = True
@@ -701,7 +701,7 @@ TMP_NEXT:
             End If
         End If
         If tOpenFlg = False AndAlso tItem.Value5 > 0 Then
-            tOpen02 = Painter.IslandCatalog.buk(tItem.Value5)
+            tOpen02 = Painter.IslandCatalog.FindMonster(tItem.Value5)
             If IsGateOpen(tItem.Value5) = False Then
                 If tOpen02.Value2 + tOpenLv <= tItem01.Ammo Then
                     tOpenFlg = True
@@ -712,7 +712,7 @@ TMP_NEXT:
             End If
         End If
         If tOpenFlg = False AndAlso tItem.Value6 > 0 Then
-            tOpen03 = Painter.IslandCatalog.buk(tItem.Value6)
+            tOpen03 = Painter.IslandCatalog.FindMonster(tItem.Value6)
             If IsGateOpen(tItem.Value6) = False Then
                 If tOpen03.Value2 + tOpenLv <= tItem01.Ammo Then
                     tOpenFlg = True
@@ -744,9 +744,9 @@ TMP_NEXT:
     ''' <remarks></remarks>
     Private Function TryUnlockChild(ByVal ileParentID As Integer) As Integer
         Dim tResult As Integer = 0
-        Dim tAllData As Collection = Painter.IslandCatalog.bst
+        Dim tAllData As Collection = Painter.IslandCatalog.ItemList
         Dim tOpens As Collection
-        tOpens = Painter.IslandCatalog.btw
+        tOpens = Painter.IslandCatalog.PetList
         Dim tData As New Collection
         For Each tItem01 As ThreeIntPairRecord In tOpens
             With tItem01
@@ -778,7 +778,7 @@ TMP_NEXT:
             For Each tIndex As Integer In tData01
                 Dim tRate As Integer = 0
                 Dim tChoose As Boolean = True
-                Dim tItem01 As FourteenFieldRecord = Painter.IslandCatalog.buh(tIndex)
+                Dim tItem01 As FourteenFieldRecord = Painter.IslandCatalog.FindItem(tIndex)
                 Dim tRateCoeiffcient As Integer = 0   'レート係数
                 For Each tItem02 As ThreeIntPairRecord In tOpens
                     With tItem02
@@ -790,7 +790,7 @@ TMP_NEXT:
                 Next
                 If tChoose = True AndAlso tRateCoeiffcient > 0 Then
                     tRate = 30 + tRateCoeiffcient * 20
-                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.fcz + tIndex + ileParentID) <= tRate Then
+                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal + tIndex + ileParentID) <= tRate Then
                         tResult = tIndex
                         Dim tData02 As LevelBlock = GetCharacter(tResult)
                         tData02.IsEnabled = True
@@ -819,7 +819,7 @@ TMP_NEXT:
     ''' <remarks></remarks>
     Public Function GetLocationName(ByVal ileID As Integer) As String
         Dim tResult As String
-        Dim tItem As FourteenFieldRecord = Painter.IslandCatalog.buh(ileID)
+        Dim tItem As FourteenFieldRecord = Painter.IslandCatalog.FindItem(ileID)
         tResult = tItem.Label
         Return tResult
     End Function
@@ -830,7 +830,7 @@ TMP_NEXT:
     Public Function GetLocationTier(ByVal ileID As Integer) As Integer
         Dim tResult As Integer = 0
         If ileID > 0 Then
-            Dim tItem As FourteenFieldRecord = Painter.IslandCatalog.buh(ileID)
+            Dim tItem As FourteenFieldRecord = Painter.IslandCatalog.FindItem(ileID)
             tResult = tItem.Value2
         End If
         Return tResult
@@ -859,7 +859,7 @@ TMP_NEXT:
     Public Function HasRequirement(ByVal ileSkill As Integer, ByVal ileAllow As Integer) As Boolean
         Dim tResult As Boolean = False
         If ileSkill > 0 Then
-            Dim tUnlock As FourteenFieldRecord = Painter.IslandCatalog.buh(ileSkill)
+            Dim tUnlock As FourteenFieldRecord = Painter.IslandCatalog.FindItem(ileSkill)
             Select Case ileAllow
                 Case Is = 1
                     If tUnlock.Value4 > 0 Then tResult = True
@@ -880,7 +880,7 @@ TMP_NEXT:
         For Each tItem In stockList
             With tItem
                 If .First = ileID Then
-                    .foz(1)
+                    .ApplySecondDelta(1)
                     Exit For
                 End If
             End With
@@ -892,7 +892,7 @@ TMP_NEXT:
     ''' <remarks></remarks>
     Public Function GetMonsterName(ByVal ileID As Integer) As String
         Dim tResult As String
-        Dim tItem As ItemRecord = Painter.IslandCatalog.bvf(ileID)
+        Dim tItem As ItemRecord = Painter.IslandCatalog.FindHint(ileID)
         tResult = tItem.Name
         Return tResult
     End Function
@@ -905,7 +905,7 @@ TMP_NEXT:
         Dim tResult As UnitRecord
         Dim tItem As ItemRecord
         tResult = New UnitRecord("王国見聞録Ⅲ")
-        tItem = Painter.IslandCatalog.bvf(ileMonsterID)
+        tItem = Painter.IslandCatalog.FindHint(ileMonsterID)
         With tResult
             .Level = ileNumber
             .Dexterity = ileMonsterID
@@ -972,15 +972,15 @@ TMP_NEXT:
     End Function
 
     Public Function BuildTileLoot(ByVal ileID As Integer, ByVal ileSeed As Integer, ByVal ileBias As Integer) As Collection
-        Dim tList As TenFieldRecord = Painter.IslandCatalog.buq(ileID)
+        Dim tList As TenFieldRecord = Painter.IslandCatalog.FindCharacter(ileID)
         Dim tResult As New Collection
         Dim tMonsterList01 As New Collection
-        Dim tEstates As Collection = Painter.IslandCatalog.buc
+        Dim tEstates As Collection = Painter.IslandCatalog.RewardList
         For Each tEstate As ThreeIntTableRecord In tEstates
             With tEstate
                 If .Value1 = ileID Then
                     If .Value3 > 0 Then
-                        tMonsterList01.Add(Painter.IslandCatalog.bvf(.Value3))
+                        tMonsterList01.Add(Painter.IslandCatalog.FindHint(.Value3))
                     End If
                 End If
             End With
@@ -988,21 +988,21 @@ TMP_NEXT:
         If CommonUtils.NextSeededRandom(1, 100, ileSeed) <= 4 Then
             Select Case tList.Value2
                 Case Is = 3
-                    tMonsterList01.Add(Painter.IslandCatalog.bvf(4))
+                    tMonsterList01.Add(Painter.IslandCatalog.FindHint(4))
                 Case Is = 4
-                    tMonsterList01.Add(Painter.IslandCatalog.bvf(5))
+                    tMonsterList01.Add(Painter.IslandCatalog.FindHint(5))
                 Case Is = 5
-                    tMonsterList01.Add(Painter.IslandCatalog.bvf(6))
+                    tMonsterList01.Add(Painter.IslandCatalog.FindHint(6))
                 Case Is = 6
-                    tMonsterList01.Add(Painter.IslandCatalog.bvf(112))
+                    tMonsterList01.Add(Painter.IslandCatalog.FindHint(112))
                 Case Is = 7
-                    tMonsterList01.Add(Painter.IslandCatalog.bvf(113))
+                    tMonsterList01.Add(Painter.IslandCatalog.FindHint(113))
                 Case Is = 8
-                    tMonsterList01.Add(Painter.IslandCatalog.bvf(114))
+                    tMonsterList01.Add(Painter.IslandCatalog.FindHint(114))
                 Case Is = 9
-                    tMonsterList01.Add(Painter.IslandCatalog.bvf(114))
+                    tMonsterList01.Add(Painter.IslandCatalog.FindHint(114))
                 Case Is = 10
-                    tMonsterList01.Add(Painter.IslandCatalog.bvf(114))
+                    tMonsterList01.Add(Painter.IslandCatalog.FindHint(114))
             End Select
         End If
         If tMonsterList01.Count > 0 Then
@@ -1032,7 +1032,7 @@ TMP_NEXT:
                         '既に配置したモンスターに当たった？
                         For Each tItem As UnitRecord In tResult
                             With tItem
-                                Dim tMonsterData As ItemRecord = Painter.IslandCatalog.bvf(.Dexterity)
+                                Dim tMonsterData As ItemRecord = Painter.IslandCatalog.FindHint(.Dexterity)
                                 If tX <= .Charm + tMonsterData.Value18 - 1 AndAlso tY <= .Wisdom + tMonsterData.Value18 - 1 Then
                                     tSetOK = False
                                     Exit For
@@ -1077,7 +1077,7 @@ TMP_NEXT:
     ''' <summary>傭兵キルス</summary>
     Public Function CalcUpgradeCost(ByVal ileID As Integer) As Integer
         Dim tResult As Integer
-        Dim tItem As TenFieldRecord = Painter.IslandCatalog.buq(ileID)
+        Dim tItem As TenFieldRecord = Painter.IslandCatalog.FindCharacter(ileID)
         tResult = tItem.Value2 ^ 2 * 500 + tItem.Value3 ^ 2 \ 2 * (100 * tItem.Value2)
         Return tResult
     End Function
@@ -1087,7 +1087,7 @@ TMP_NEXT:
     ''' <remarks></remarks>
     Public Function FindEquipmentId(ByVal ileOriginalID As Integer) As Integer
         Dim tResult As Integer = 0
-        For Each tItem As TenFieldRecord In Painter.IslandCatalog.btd
+        For Each tItem As TenFieldRecord In Painter.IslandCatalog.CharacterList
             With tItem
                 If .Value5 = ileOriginalID Then
                     tResult = .Value1
@@ -1102,7 +1102,7 @@ TMP_NEXT:
     Public Function ResolveExploration(ByVal ileSearch As Integer, ByVal ileSeed As Integer, ByRef ileLog As Collection, ByVal ileBias As Integer) As SimpleCounter
         Dim tResult As New SimpleCounter("王国見聞録Ⅲ")
         Dim tData As ResourceBlock = GetExplorer(ileSearch)
-        Dim tPerson As TenFieldRecord = Painter.IslandCatalog.buq(ileSearch)
+        Dim tPerson As TenFieldRecord = Painter.IslandCatalog.FindCharacter(ileSearch)
         With tData
             Dim tEvent As GameLabels.RewardKind
             Dim tRange As Integer
@@ -1130,27 +1130,27 @@ TMP_NEXT:
                 Select Case tEvent
                     Case Is = 2
                         tResult.Height = ((tPerson.Value2 - 1) Mod 2 + 1) * 50
-                        Painter.CompanyState.fbd((tPerson.Value2 - 1) \ 2, tResult.Height)
+                        Painter.CompanyState.AddWorkshopLevel((tPerson.Value2 - 1) \ 2, tResult.Height)
                         Painter.AddTextItem(ileLog, tText & Painter.Labels.ResourceGradeLabel((tPerson.Value2 - 1) \ 2) & "を" & tResult.Height & "個入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     Case Is = 3
                         tResult.Height = (tPerson.Value2 - 1) Mod 2 + 1
-                        Painter.CompanyState.faz((tPerson.Value2 - 1) \ 2, tResult.Height)
+                        Painter.CompanyState.AddUpgradeLevel((tPerson.Value2 - 1) \ 2, tResult.Height)
                         Painter.AddTextItem(ileLog, tText & Painter.Labels.TicketGradeLabel((tPerson.Value2 - 1) \ 2) & "を" & tResult.Height & "枚入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     Case Is = 1
                         tResult.Height = (tPerson.Value2 + 1) ^ 2 \ 2 * 20
-                        Painter.CompanyState.faj(tResult.Height)
+                        Painter.CompanyState.AddReputation(tResult.Height)
                         Painter.AddTextItem(ileLog, tText & "木材を" & tResult.Height & "入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     Case Is = 5
                         .IsLocked = True
                         tResult.Height = tPerson.Value4
                         Painter.AddTextItem(ileLog, tText & "財宝" & GetTreasureName(tPerson.Value4) & "を発見しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
-                        tLevel = Painter.IslandCatalog.bve(tPerson.Value4)
-                        Painter.CompanyState.fat(tLevel.Value2, True)
+                        tLevel = Painter.IslandCatalog.FindWeather(tPerson.Value4)
+                        Painter.CompanyState.AddGold(tLevel.Value2, True)
                         Painter.AddTextItem(ileLog, "褒賞として、" & tLevel.Value2 & "Jを貰いました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     Case Is = 4
                         '傭兵の心得のアイテムを発見...
                         Dim tHear As Collection
-                        tHear = Painter.IslandCatalog.bte
+                        tHear = Painter.IslandCatalog.PartyList
                         Dim tGetHears As New Collection
                         For Each tItem As LabeledSixRecord In tHear
                             With tItem
@@ -1162,12 +1162,12 @@ TMP_NEXT:
                         If tGetHears.Count > 0 Then
                             Dim tHear01 As LabeledSixRecord
                             tHear01 = tGetHears(CommonUtils.NextRandom(1, tGetHears.Count))
-                            Painter.FleetState.fgj(tHear01.Value1)
+                            Painter.FleetState.AddStockpile(tHear01.Value1)
                             Painter.AddTextItem(ileLog, tText & tHear01.Label & "を入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                         End If
                 End Select
                 '--ハンマー--
-                Painter.CompanyState.fan(tPerson.Value2)
+                Painter.CompanyState.AddStockpile(tPerson.Value2)
                 Painter.AddTextItem(ileLog, "ハンマーを" & tPerson.Value2 & "つ入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
             Else
                 Painter.AddTextItem(ileLog, "探索値が" & .Capacity & "％になりました(+" & ileSeed & ")", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
@@ -1178,16 +1178,16 @@ TMP_NEXT:
 
     ''' <summary>ハンマー使用</summary>
     Public Sub GrantSearchBonus(ByVal ileID As Integer, ByVal ileNumber As Integer)
-        Dim tData As TenFieldRecord = Painter.IslandCatalog.buq(ileID)
+        Dim tData As TenFieldRecord = Painter.IslandCatalog.FindCharacter(ileID)
         Dim tBefor As Integer
         tBefor = (tData.Value2 - 1) \ 2
-        Painter.CompanyState.fbd(tBefor, ileNumber)
+        Painter.CompanyState.AddWorkshopLevel(tBefor, ileNumber)
     End Sub
 
     ''' <summary>月給</summary>
     Public Function CalcRepairCost(ByVal ileID As Integer) As Integer
         Dim tResult As Integer
-        Dim tData As TenFieldRecord = Painter.IslandCatalog.buq(ileID)
+        Dim tData As TenFieldRecord = Painter.IslandCatalog.FindCharacter(ileID)
         tResult = tData.Value2 ^ 2 * 4 + (6 - tData.Value3) * tData.Value2 * 3
         Return tResult
     End Function
@@ -1258,7 +1258,7 @@ TMP_NEXT:
         Next
         If tDatas.Count > 0 Then
             For Each tItem06 As Row In tDatas
-                Dim tItem07 As QuestRecord = Painter.IslandCatalog.bvd(CInt(tItem06.GetText(0)))
+                Dim tItem07 As QuestRecord = Painter.IslandCatalog.FindBoss(CInt(tItem06.GetText(0)))
                 tdata01 = New Row(5)
                 With tdata01
                     .SetText(0, 0)
@@ -1291,7 +1291,7 @@ TMP_NEXT:
     ''' <summary>傭兵ランク</summary>
     Public Function GetItemRarity(ByVal ileID As Integer) As Integer
         Dim tResult As Integer
-        Dim tItem As TenFieldRecord = Painter.IslandCatalog.buq(ileID)
+        Dim tItem As TenFieldRecord = Painter.IslandCatalog.FindCharacter(ileID)
         tResult = tItem.Value3
         Return tResult
     End Function
@@ -1316,7 +1316,7 @@ TMP_NEXT:
         ResolveSkillSlot(ileKind, tOpenKind, tNowMoney)
         If Painter.CompanyState(tOpenKind) >= tNowMoney Then
             tItem02.IsActive = True
-            Painter.CompanyState.fba(tOpenKind, tNowMoney)
+            Painter.CompanyState.RemoveUpgradeLevel(tOpenKind, tNowMoney)
         End If
     End Sub
 
@@ -1324,7 +1324,7 @@ TMP_NEXT:
     Public Function GetExplorerPower(ByVal ileKind As Integer) As Integer
         Dim tResult As Integer = 0
         Dim tItem As ResourceBlock = GetExplorer(ileKind)
-        Dim tPerson As TenFieldRecord = Painter.IslandCatalog.buq(tItem.Count)
+        Dim tPerson As TenFieldRecord = Painter.IslandCatalog.FindCharacter(tItem.Count)
         tResult = CalcExplorerPrice(tPerson.Value2, tPerson.Value3)
         Return tResult
     End Function
@@ -1343,7 +1343,7 @@ TMP_NEXT:
     ''' <param name="ileMoney"></param>
     Public Sub ResolveSkillSlot(ByVal ileKind As Integer, ByRef ileKindNumber As Integer, ByRef ileMoney As Integer)
         Dim tItem As ResourceBlock = GetExplorer(ileKind)
-        Dim tPerson As TenFieldRecord = Painter.IslandCatalog.buq(tItem.Count)
+        Dim tPerson As TenFieldRecord = Painter.IslandCatalog.FindCharacter(tItem.Count)
         Dim tFirstRank_Kind2 As Integer = 1
         Dim tFirstRank_Kind7 As Integer = 7
         Dim tFirstRank_Kind0 As Integer = 3
@@ -1381,7 +1381,7 @@ TMP_NEXT:
     ''' <remarks></remarks>
     Public Function GetTreasureName(ByVal ileKind As Integer) As String
         Dim tResult As String = ""
-        Dim tItem As IntStringIntSetRecord = Painter.IslandCatalog.bve(ileKind)
+        Dim tItem As IntStringIntSetRecord = Painter.IslandCatalog.FindWeather(ileKind)
         tResult = tItem.Label
         Return tResult
     End Function
@@ -1403,7 +1403,7 @@ TMP_NEXT:
     Public Function IsTreasureFound(ByVal ileTreasure As Integer) As Boolean
         Dim tItem03 As ResourceBlock
         Dim bFlg As Boolean = False
-        Dim tStatus As Collection = Painter.IslandCatalog.btd
+        Dim tStatus As Collection = Painter.IslandCatalog.CharacterList
         For Each tPerson As TenFieldRecord In tStatus
             With tPerson
                 If .Value4 = ileTreasure Then
@@ -1443,7 +1443,7 @@ TMP_NEXT:
     ''' <summary>傭兵所持者</summary>
     Public Function BuildExplorerRows() As System.Collections.ArrayList
         Dim tResult As New System.Collections.ArrayList
-        Dim tDatas As Collection = Painter.IslandCatalog.btd
+        Dim tDatas As Collection = Painter.IslandCatalog.CharacterList
         Dim tData01 As Row
         Dim tData02 As ResourceBlock
         Dim tData03 As TenFieldRecord
@@ -1481,8 +1481,8 @@ TMP_NEXT:
     ''' <summary>財宝所持者</summary>
     Public Function BuildTreasureRows() As System.Collections.ArrayList
         Dim tResult As New System.Collections.ArrayList
-        Dim tAll As Collection = Painter.IslandCatalog.btr
-        Dim tStatus As Collection = Painter.IslandCatalog.btd
+        Dim tAll As Collection = Painter.IslandCatalog.WeatherList
+        Dim tStatus As Collection = Painter.IslandCatalog.CharacterList
         Dim tData01 As Row
         Dim tData02 As IntStringIntSetRecord
         Dim tData03 As ResourceBlock
@@ -1511,8 +1511,8 @@ TMP_NEXT:
                     End With
                 Next
 TMP_SETOK:
-                If tData01.GetText(Painter.LocalText.aii("gh財宝") - 1) = "" Then
-                    tData01.SetText(Painter.LocalText.aii("gh財宝") - 1, 0)
+                If tData01.GetText(Painter.LocalText.CountGroup("gh財宝") - 1) = "" Then
+                    tData01.SetText(Painter.LocalText.CountGroup("gh財宝") - 1, 0)
                 End If
                 tResult.Add(tData01)
             End With
@@ -1539,7 +1539,7 @@ TMP_SETOK:
     ''' <summary>図鑑情報</summary>
     Public Function BuildMonsterRows() As System.Collections.ArrayList
         Dim tResult As New System.Collections.ArrayList
-        Dim tAll As Collection = Painter.IslandCatalog.bts
+        Dim tAll As Collection = Painter.IslandCatalog.HintList
         Dim tData01 As Row
         Dim tData02 As ItemRecord
         Dim tData05 As UnitRecord
@@ -1568,7 +1568,7 @@ TMP_SETOK:
                     End If
                     tData01.NextText = .Value0
                 Else
-                    tData01.SetText(Painter.LocalText.aii("ghモンスター") - 1, 0)
+                    tData01.SetText(Painter.LocalText.CountGroup("ghモンスター") - 1, 0)
                 End If
                 tResult.Add(tData01)
             End With
@@ -1580,7 +1580,7 @@ TMP_SETOK:
     ''' <param name="ileID"></param>
     Public Function DescribeSkills(ByVal ileID As Integer) As String
         Dim tResult As String
-        Dim tItem As ItemRecord = Painter.IslandCatalog.bvf(ileID)
+        Dim tItem As ItemRecord = Painter.IslandCatalog.FindHint(ileID)
         tResult = "使用技"
         Dim tSkill(2) As Integer
         Dim tLv(2) As Integer
@@ -1589,7 +1589,7 @@ TMP_SETOK:
         Dim tCount As Integer = 0
         Do
             If tSkill(tCount) > 0 Then
-                Dim tItem02 As ItemData = Painter.IslandCatalog.bvh(tSkill(tCount))
+                Dim tItem02 As ItemData = Painter.IslandCatalog.FindBonus(tSkill(tCount))
                 tResult = CommonUtils.aci(tResult, tItem02.Name & " Lv" & tLv(tCount))
             End If
             tCount += 1
@@ -1600,7 +1600,7 @@ TMP_SETOK:
     ''' <summary>スキル一覧</summary>
     Public Function BuildLocationRows() As System.Collections.ArrayList
         Dim tResult As New System.Collections.ArrayList
-        Dim tAll As Collection = Painter.IslandCatalog.bst
+        Dim tAll As Collection = Painter.IslandCatalog.ItemList
         Dim tData01 As FourteenFieldRecord
         Dim tData02 As LevelBlock
         Dim tData03 As Row
@@ -1621,7 +1621,7 @@ TMP_SETOK:
                     tData03.NextText = 6 - .Value11
                     tData03.NextText = .Value1
                 Else
-                    tData03.SetText(Painter.LocalText.aii("gh陣形") - 1, 0)
+                    tData03.SetText(Painter.LocalText.CountGroup("gh陣形") - 1, 0)
                 End If
                 tResult.Add(tData03)
             End With
@@ -1653,7 +1653,7 @@ TMP_SETOK:
     Public Sub InitializeSave()
         ClearData()
 
-        Dim tAllPerson As Collection = Painter.IslandCatalog.btd
+        Dim tAllPerson As Collection = Painter.IslandCatalog.CharacterList
         Dim tCaulder As Collection
         For Each tPerson As TenFieldRecord In tAllPerson
             '傭兵
@@ -1667,7 +1667,7 @@ TMP_SETOK:
         Next
 
         '陣形
-        tCaulder = Painter.IslandCatalog.bst
+        tCaulder = Painter.IslandCatalog.ItemList
         For Each tCaulderItem As FourteenFieldRecord In tCaulder
             With tCaulderItem
                 Dim tItem01 As New LevelBlock("王国見聞録Ⅲ")
@@ -1705,7 +1705,7 @@ TMP_SETOK:
             End With
         Next
 
-        Dim tHire As Collection = Painter.IslandCatalog.bsw
+        Dim tHire As Collection = Painter.IslandCatalog.MonsterList
         For Each tHireItem As IntStringIntRecord In tHire
             Dim tItem04 As New PairRecord("王国見聞録Ⅲ")
             With tItem04
@@ -1715,7 +1715,7 @@ TMP_SETOK:
             gateList.Add(tItem04, "ID" & tItem04.Primary)
         Next
 
-        Dim tAllDish As Collection = Painter.IslandCatalog.bts
+        Dim tAllDish As Collection = Painter.IslandCatalog.HintList
         Dim tTime As Integer
         Dim tCount02 As Integer
         For Each tItem02 As ItemRecord In tAllDish

@@ -65,13 +65,13 @@ Public Class GameWorld
         str(4) = CommonUtils.TrimLastChar(str(4))
         For Each ltf As Route In routeList
             With ltf
-                str(5) &= .gmz & ":"
+                str(5) &= .Serialize & ":"
             End With
         Next
         str(5) = CommonUtils.TrimLastChar(str(5))
         For Each ltg As ProxyTask In proxyList
             With ltg
-                str(6) &= .gnp & ":"
+                str(6) &= .Serialize & ":"
             End With
         Next
         str(6) = CommonUtils.TrimLastChar(str(6))
@@ -141,7 +141,7 @@ Public Class GameWorld
                                     tmp_str = tmp(5).Split(":")
                                     For i As Integer = 0 To tmp_str.Length - 1
                                         Dim obj As New Route("王国見聞録Ⅲ", tmp_str(i))
-                                        routeList.Add(obj, "ID" & obj.isg)
+                                        routeList.Add(obj, "ID" & obj.Primary)
                                     Next
                                 End If
 
@@ -150,7 +150,7 @@ Public Class GameWorld
                                         tmp_str = tmp(6).Split(":")
                                         For i As Integer = 0 To tmp_str.Length - 1
                                             Dim obj As New ProxyTask("王国見聞録Ⅲ", tmp_str(i))
-                                            proxyList.Add(obj, "ID" & obj.isi)
+                                            proxyList.Add(obj, "ID" & obj.MemberId)
                                         Next
                                     End If
 
@@ -210,7 +210,7 @@ Public Class GameWorld
             End With
         Next
 
-        Dim rand As Integer = Painter.CompanyState.ign \ 8
+        Dim rand As Integer = Painter.CompanyState.Energy \ 8
         If rand > 20 Then
             rand = 20
         End If
@@ -242,11 +242,11 @@ Public Class GameWorld
 
         For Each lta As ProxyTask In proxyList
             With lta
-                .gnm(1)
-                If .isl = .isk Then
-                    AddFacility(.isj, 10)
-                    ret(cnt) = "代行屋が" & GetItemName(.isj) & "を10個採取しました"
-                    proxyList.Remove("ID" & .isi)
+                .AddProgress(1)
+                If .Progress = .TurnsNeeded Then
+                    AddFacility(.ProductId, 10)
+                    ret(cnt) = "代行屋が" & GetItemName(.ProductId) & "を10個採取しました"
+                    proxyList.Remove("ID" & .MemberId)
                     cnt += 1
                 End If
             End With
@@ -299,7 +299,7 @@ Public Class GameWorld
             Dim yu As ExtendedCounters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(gu, lv))
             Select Case t
                 Case GameLabels.ProjectKind.狩猟
-                    Dim wp As TenFieldRecord = Painter.IslandCatalog.buq(Painter.Expedition.cjq(yu.Value1))
+                    Dim wp As TenFieldRecord = Painter.IslandCatalog.FindCharacter(Painter.Expedition.FindEquipmentId(yu.Value1))
                     ret = ((wp.Value2 + 1) ^ 2) \ 500 + wp.Value3 * 100 * ((wp.Value2 + 0) ^ 2)
                 Case GameLabels.ProjectKind.献上
                     ret = (((yu.Value7 + 1) ^ 2) * 500) + (cb * 200)
@@ -326,13 +326,13 @@ Public Class GameWorld
 
         If t = GameLabels.ProjectKind.設計 Then
             If id <> 0 Then
-                Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+                Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
                 Dim tr As Integer = (pro.Duration + 1) ^ 3
                 ret = tr * 500 + lv * 300 * (pro.Duration + 1) ^ 2
             End If
         ElseIf t = GameLabels.ProjectKind.建設 Then
             If id <> 0 Then
-                Dim pro As ShopRecord = Painter.IslandCatalog.bvg(id)
+                Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(id)
                 ret = (pro.TaxRate + 1) ^ 3 * 800 + (pro.TaxRate + 1) ^ 2 * lv * 400
             End If
         End If
@@ -400,53 +400,53 @@ Public Class GameWorld
         Select Case t
 
             Case GameLabels.ProjectKind.狩猟
-                Dim wp As TenFieldRecord = Painter.IslandCatalog.buq(i_id)
+                Dim wp As TenFieldRecord = Painter.IslandCatalog.FindCharacter(i_id)
                 ret = ((wp.Value2 ^ 2) * 4) + ((6 - wp.Value3) * wp.Value2 * 3)
 
             Case GameLabels.ProjectKind.交渉
-                Dim per As Integer = Painter.Expedition.cie(Painter.CompanyState.fdb())
+                Dim per As Integer = Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear())
                 ret = ((i_id + 1) ^ 2) * 2
                 If lv > 0 Then
                     ret += (lv * (i_id + 1)) ^ 2 * (6 - per)
                 End If
 
             Case GameLabels.ProjectKind.献上
-                Dim tr As CharacterRecord2 = Painter.IslandCatalog.but(i_id)
+                Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 1.6 * pw * lg * size)
 
             Case GameLabels.ProjectKind.遠征
-                Dim tr As CharacterRecord2 = Painter.IslandCatalog.but(i_id)
+                Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 1.8 * pw * lg * size)
 
             Case GameLabels.ProjectKind.探索
-                Dim tr As CharacterRecord2 = Painter.IslandCatalog.but(i_id)
+                Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 1.4 * pw * lg * size)
 
             Case GameLabels.ProjectKind.配達
-                Dim tr As CharacterRecord2 = Painter.IslandCatalog.but(i_id)
+                Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 1.7 * pw * lg * size)
 
             Case GameLabels.ProjectKind.強行
-                Dim tr As CharacterRecord2 = Painter.IslandCatalog.but(i_id)
+                Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 2 * pw * lg * size)
 
             Case GameLabels.ProjectKind.設計
-                Dim tr As QuestRecord = Painter.IslandCatalog.bvd(i_id)
+                Dim tr As QuestRecord = Painter.IslandCatalog.FindBoss(i_id)
                 Dim pw As Double = ((tr.Duration + 1) ^ 2) / 3
                 ret = 6 + Fix(4 * pw * size)
 
             Case GameLabels.ProjectKind.建設
-                Dim tr As ShopRecord = Painter.IslandCatalog.bvg(i_id)
+                Dim tr As ShopRecord = Painter.IslandCatalog.FindCutscene(i_id)
                 Dim pw As Double = ((tr.TaxRate + 1) ^ 2) / 3
                 ret = 6 + Fix(5 * pw * size)
         End Select
@@ -463,7 +463,7 @@ Public Class GameWorld
     Public Function GetCharacterName(ByVal id As Integer) As String
         Dim ret As String
 
-        Dim sh_data As CharacterRecord = Painter.IslandCatalog.buu(id)
+        Dim sh_data As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
 
         ret = sh_data.Label
 
@@ -707,7 +707,7 @@ Public Class GameWorld
         For Each lta As PlayerSave In memberList
             With lta
                 If .IsUnlocked = False Then
-                    Dim pro As CharacterRecord = Painter.IslandCatalog.buu(.Health)
+                    Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(.Health)
                     If pro.Stat20 = i_id Then
                         Dim add As New Row(1)
                         add.SetText(0, .Health)
@@ -729,27 +729,27 @@ Public Class GameWorld
         Dim ret As String = ""
         Dim lv As Integer
 
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(id)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
         Dim str As PlayerSave = FindCharacter(id)
 
         lv = FindVisitorProgress(id, str.Score + 1)
 
         If lv > 0 Then
-            Dim er As VisitorQuota = Painter.IslandCatalog.bvm(lv)
+            Dim er As VisitorQuota = Painter.IslandCatalog.FindTavern(lv)
             Dim com As Boolean = MeetsRequirement(er.isp, er.isq)
             Dim t As GameLabels.AchievementStat = er.isp
             If com = True Then
                 Select Case t
-                    Case GameLabels.AchievementStat.物品
-                        Painter.FleetState.ffd(er.isq, 1)
+                    Case GameLabels.AchievementStat.Dish
+                        Painter.FleetState.UnassignCrew(er.isq, 1)
 
                         ret = "美味い"
 
-                    Case GameLabels.AchievementStat.献上
-                        Painter.CompanyState.fau(er.isq, True)
+                    Case GameLabels.AchievementStat.Money
+                        Painter.CompanyState.RemoveGold(er.isq, True)
                         ret = "ありがとう"
 
-                    Case GameLabels.AchievementStat.交渉, GameLabels.AchievementStat.設計
+                    Case GameLabels.AchievementStat.Treasure, GameLabels.AchievementStat.Weapon
                         ret = "良い物を見せてもらった"
                 End Select
 
@@ -770,20 +770,20 @@ Public Class GameWorld
         Dim ret As String = ""
         Dim lv As Integer
 
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(id)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
         Dim str As PlayerSave = FindCharacter(id)
         res = False
 
         lv = FindVisitorProgress(id, str.Score + 1)
 
         If lv > 0 Then
-            Dim er As VisitorQuota = Painter.IslandCatalog.bvm(lv)
+            Dim er As VisitorQuota = Painter.IslandCatalog.FindTavern(lv)
             Dim com As Boolean = MeetsRequirement(er.isp, er.isq)
             Dim t As GameLabels.AchievementStat = er.isp
 
             Select Case t
-                Case GameLabels.AchievementStat.物品
-                    Dim it As ProfileRecord = Painter.IslandCatalog.buv(er.isq)
+                Case GameLabels.AchievementStat.Dish
+                    Dim it As ProfileRecord = Painter.IslandCatalog.FindEnemy(er.isq)
 
                     ret = it.Label & "が食べたい"
                     If com = True Then
@@ -791,8 +791,8 @@ Public Class GameWorld
                         res = True
                     End If
 
-                Case GameLabels.AchievementStat.交渉
-                    Dim rec As IntStringIntSetRecord = Painter.IslandCatalog.bve(er.isq)
+                Case GameLabels.AchievementStat.Treasure
+                    Dim rec As IntStringIntSetRecord = Painter.IslandCatalog.FindWeather(er.isq)
 
                     ret = rec.Label & "が見てみたい"
                     If com = True Then
@@ -800,14 +800,14 @@ Public Class GameWorld
                         res = True
                     End If
 
-                Case GameLabels.AchievementStat.献上
+                Case GameLabels.AchievementStat.Money
                     ret = er.isq & "J欲しい"
                     If com = True Then
                         ret &= vbCrLf & pro.Label & "にあげますか?"
                         res = True
                     End If
 
-                Case GameLabels.AchievementStat.遠征
+                Case GameLabels.AchievementStat.Profit
                     If pro.Stat2 = 0 Then
                         ret = "商人なら" & er.isq & "Jくらいの売り上げはあるよな"
                     Else
@@ -815,19 +815,19 @@ Public Class GameWorld
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.CompanyState.fch(GameLabels.LifetimeStat.売上) & "Jか、さすがだな"
+                            ret &= vbCrLf & Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales) & "Jか、さすがだな"
                         Else
-                            ret &= vbCrLf & Painter.CompanyState.fch(GameLabels.LifetimeStat.売上) & "Jか、さすがね"
+                            ret &= vbCrLf & Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales) & "Jか、さすがね"
                         End If
                     Else
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.CompanyState.fch(GameLabels.LifetimeStat.売上) & "Jか、まだまだだな"
+                            ret &= vbCrLf & Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales) & "Jか、まだまだだな"
                         Else
-                            ret &= vbCrLf & Painter.CompanyState.fch(GameLabels.LifetimeStat.売上) & "Jか、まだまだね"
+                            ret &= vbCrLf & Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales) & "Jか、まだまだね"
                         End If
                     End If
 
-                Case GameLabels.AchievementStat.狩猟
+                Case GameLabels.AchievementStat.TotalSoldCount
                     If pro.Stat2 = 0 Then
                         ret = "商人なら" & er.isq & "くらいの売却数はあるよな"
                     Else
@@ -847,8 +847,8 @@ Public Class GameWorld
                         End If
                     End If
 
-                Case GameLabels.AchievementStat.設計
-                    Dim ddt As QuestRecord = Painter.IslandCatalog.bvd(er.isq)
+                Case GameLabels.AchievementStat.Weapon
+                    Dim ddt As QuestRecord = Painter.IslandCatalog.FindBoss(er.isq)
 
                     ret = ddt.QuestTitle & "が見てみたい"
                     If com = True Then
@@ -856,7 +856,7 @@ Public Class GameWorld
                         res = True
                     End If
 
-                Case GameLabels.AchievementStat.建設
+                Case GameLabels.AchievementStat.OwnedTileCount
                     If pro.Stat2 = 0 Then
                         ret = "商人なら所有タイル" & er.isq & "はあるよな"
                     Else
@@ -876,7 +876,7 @@ Public Class GameWorld
                         End If
                     End If
 
-                Case GameLabels.AchievementStat.強行
+                Case GameLabels.AchievementStat.TotalOwnedPropertyLevel
                     If pro.Stat2 = 0 Then
                         ret = "商人なら建物の合計Lv" & er.isq & "はあるよな"
                     Else
@@ -896,13 +896,13 @@ Public Class GameWorld
                         End If
                     End If
 
-                Case GameLabels.AchievementStat.配達
+                Case GameLabels.AchievementStat.LabyrinthClearCount
                     ret = er.isq & "つ以上、迷宮を探索完了できるくらい強い人物と旅をしたいものだ"
 
-                Case GameLabels.AchievementStat.交易
+                Case GameLabels.AchievementStat.Laboratory
                     ret = "研究室がある船に乗りたいものだ"
 
-                Case GameLabels.AchievementStat.探索
+                Case GameLabels.AchievementStat.VisitedIslandCount
                     If pro.Stat2 = 0 Then
                         ret = "商人なら" & er.isq & "島以上は訪れたよな"
                     Else
@@ -922,7 +922,7 @@ Public Class GameWorld
                         End If
                     End If
 
-                Case GameLabels.AchievementStat.運送
+                Case GameLabels.AchievementStat.TotalPassengerCount
                     If pro.Stat2 = 0 Then
                         ret = "商人なら" & er.isq & "人くらいの乗客は乗せたよな"
                     Else
@@ -930,15 +930,15 @@ Public Class GameWorld
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.CompanyState.fch(GameLabels.LifetimeStat.入船数) & "人か、さすがだな"
+                            ret &= vbCrLf & Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalPassengers) & "人か、さすがだな"
                         Else
-                            ret &= vbCrLf & Painter.CompanyState.fch(GameLabels.LifetimeStat.入船数) & "人か、さすがね"
+                            ret &= vbCrLf & Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalPassengers) & "人か、さすがね"
                         End If
                     Else
                         If pro.Stat2 = 0 Then
-                            ret &= vbCrLf & Painter.CompanyState.fch(GameLabels.LifetimeStat.入船数) & "人か、まだまだだな"
+                            ret &= vbCrLf & Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalPassengers) & "人か、まだまだだな"
                         Else
-                            ret &= vbCrLf & Painter.CompanyState.fch(GameLabels.LifetimeStat.入船数) & "人か、まだまだだね"
+                            ret &= vbCrLf & Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalPassengers) & "人か、まだまだだね"
                         End If
                     End If
             End Select
@@ -952,10 +952,10 @@ Public Class GameWorld
     ''' </summary>
     Public Function FindVisitorProgress(ByVal id As Integer, ByVal qc As Integer) As Integer
         Dim ret As Integer = 0
-        For Each lta As VisitorQuota In Painter.IslandCatalog.btz
+        For Each lta As VisitorQuota In Painter.IslandCatalog.TavernList
             With lta
                 If .iso = id AndAlso .isr = qc Then
-                    ret = .isn
+                    ret = .Id
                     Exit For
                 End If
             End With
@@ -1001,7 +1001,7 @@ Public Class GameWorld
     ''' <param name="id">レベルアップさせる仲間のID</param>
     Public Sub RollStatGains(ByVal id As Integer, Optional ByVal n_count As Integer = 1)
         Dim mn As PlayerSave = FindCharacter(id)
-        Dim mn_p As CharacterRecord = Painter.IslandCatalog.buu(id)
+        Dim mn_p As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
 
         For i As Integer = 1 To n_count
             With mn
@@ -1062,7 +1062,7 @@ Public Class GameWorld
     Public Function GetPrimaryRole(ByVal mn As Integer) As String
         Dim ret As String = ""
 
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(mn)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(mn)
         ret = Painter.Labels.EquipmentKindLabel(pro.Stat17)
 
         Return ret
@@ -1071,7 +1071,7 @@ Public Class GameWorld
     Public Function GetSecondaryRole(ByVal mn As Integer) As String
         Dim ret As String = ""
 
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(mn)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(mn)
         ret = Painter.Labels.EquipmentKindLabel(pro.Stat18)
 
         Return ret
@@ -1080,7 +1080,7 @@ Public Class GameWorld
     Public Function GetBaseAccuracy(ByVal mn As Integer) As Integer
         Dim ret As Integer = 0
 
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(mn)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(mn)
         Dim b_value As GameLabels.EquipmentKind = pro.Stat17
         Select Case b_value
             Case GameLabels.EquipmentKind.製作
@@ -1155,8 +1155,8 @@ Public Class GameWorld
     Public Sub GainExperience(ByVal id As Integer, ByVal p_exp As Integer, Optional ByVal edu As Boolean = True, Optional ByRef c As Collection = Nothing)
         Dim mn As PlayerSave = FindCharacter(id)
 
-        If edu = True AndAlso Painter.CompanyState.fbf(16) > 0 Then
-            p_exp += Fix(p_exp * (Painter.CompanyState.fbf(16) / 10))
+        If edu = True AndAlso Painter.CompanyState.GetCapacity(16) > 0 Then
+            p_exp += Fix(p_exp * (Painter.CompanyState.GetCapacity(16) / 10))
         End If
 
         mn.AddStamina(p_exp)
@@ -1181,7 +1181,7 @@ Public Class GameWorld
 
     Public Sub AddFatigue(ByVal id As Integer, ByVal value As Integer, Optional ByRef c As Collection = Nothing)
         Dim mn As PlayerSave = FindCharacter(id)
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(id)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
         Dim mn_eve As GameLabels.Perk = pro.Stat19
         With mn
             .AddExperience(value)
@@ -1233,32 +1233,32 @@ Public Class GameWorld
         Dim ret As Boolean = False
 
         Select Case cnd
-            Case GameLabels.AchievementStat.物品
-                If Painter.FleetState.ffc(c_value) > 0 Then
+            Case GameLabels.AchievementStat.Dish
+                If Painter.FleetState.SumCrewAssigned(c_value) > 0 Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.交渉
-                If Painter.Expedition.ckg(c_value) = True Then
+            Case GameLabels.AchievementStat.Treasure
+                If Painter.Expedition.IsTreasureFound(c_value) = True Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.献上
-                If Painter.CompanyState.igt >= c_value Then
+            Case GameLabels.AchievementStat.Money
+                If Painter.CompanyState.Gold >= c_value Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.遠征
-                If Painter.CompanyState.fch(GameLabels.LifetimeStat.売上) >= c_value Then
+            Case GameLabels.AchievementStat.Profit
+                If Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales) >= c_value Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.狩猟
+            Case GameLabels.AchievementStat.TotalSoldCount
                 If Painter.WorldState.GetTotalQuantity >= c_value Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.設計
+            Case GameLabels.AchievementStat.Weapon
                 If GetStock(c_value) > 0 Then
                     ret = True
                 Else
@@ -1271,33 +1271,33 @@ Public Class GameWorld
                     Next
                 End If
 
-            Case GameLabels.AchievementStat.建設
+            Case GameLabels.AchievementStat.OwnedTileCount
                 If Painter.WorldState.CountActive >= c_value Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.強行
+            Case GameLabels.AchievementStat.TotalOwnedPropertyLevel
                 If Painter.WorldState.SumCompletedLevels >= c_value Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.配達
-                If Painter.Expedition.cki >= c_value Then
+            Case GameLabels.AchievementStat.LabyrinthClearCount
+                If Painter.Expedition.CountWorkingExplorers >= c_value Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.交易
-                If Painter.FleetState.fei >= c_value Then
+            Case GameLabels.AchievementStat.Laboratory
+                If Painter.FleetState.SumModuleBonus >= c_value Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.探索
+            Case GameLabels.AchievementStat.VisitedIslandCount
                 If Painter.WorldState.CountEarning >= c_value Then
                     ret = True
                 End If
 
-            Case GameLabels.AchievementStat.運送
-                If Painter.CompanyState.fch(GameLabels.LifetimeStat.入船数) >= c_value Then
+            Case GameLabels.AchievementStat.TotalPassengerCount
+                If Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalPassengers) >= c_value Then
                     ret = True
                 End If
         End Select
@@ -1312,8 +1312,8 @@ Public Class GameWorld
         Dim ret As New ArrayList
 
         Dim mn As PlayerSave = FindCharacter(id)
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(id)
-        For Each lta As ItemData In Painter.IslandCatalog.btu
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
+        For Each lta As ItemData In Painter.IslandCatalog.BonusList
             With lta
                 Dim sk_id As Integer = .Id
                 If .IsConsumable = False AndAlso HasSkill(id, sk_id) = False Then
@@ -1372,7 +1372,7 @@ Public Class GameWorld
             With lta
                 If .Stone = id AndAlso .Iron = sk_id Then
                     '見つかった
-                    Dim sk As ItemData = Painter.IslandCatalog.bvh(.Iron)
+                    Dim sk As ItemData = Painter.IslandCatalog.FindBonus(.Iron)
                     ret = (sk.Category * lv) - .Water
                     If ret < 0 Then
                         ret = 0
@@ -1418,7 +1418,7 @@ Public Class GameWorld
 
     Public Function GetSkillName(ByVal sk_id As Integer) As String
         Dim ret As String = ""
-        Dim sk As ItemData = Painter.IslandCatalog.bvh(sk_id)     '１件のスキル
+        Dim sk As ItemData = Painter.IslandCatalog.FindBonus(sk_id)     '１件のスキル
         ret = sk.Name
 
         Return ret
@@ -1435,7 +1435,7 @@ Public Class GameWorld
         For Each lta As ResourceTotals In skillList
             With lta
                 If .Stone = id AndAlso .Food < 10 Then
-                    Dim sk As ItemData = Painter.IslandCatalog.bvh(.Iron)
+                    Dim sk As ItemData = Painter.IslandCatalog.FindBonus(.Iron)
                     If (sk.Category * (.Food + 1)) <= mn.Gold Then
                         'タイプごとにアップ先スキル名称を変える
                         '通常
@@ -1533,7 +1533,7 @@ Public Class GameWorld
         For Each lta As ResourceTotals In skillList
             With lta
                 If .Stone = id AndAlso .Iron = sk_id Then
-                    Dim sk As ItemData = Painter.IslandCatalog.bvh(sk_id)
+                    Dim sk As ItemData = Painter.IslandCatalog.FindBonus(sk_id)
                     Dim mn As PlayerSave = FindCharacter(id)
                     If mn.Gold >= GetSkillUpCost(id, .Iron, .Food + 1) Then
                         mn.SubtractGold(GetSkillUpCost(id, .Iron, .Food + 1))
@@ -1569,7 +1569,7 @@ Public Class GameWorld
         Next
 
         Dim mn As PlayerSave = FindCharacter(id)
-        Dim sk As ItemData = Painter.IslandCatalog.bvh(sk_id)
+        Dim sk As ItemData = Painter.IslandCatalog.FindBonus(sk_id)
         If mn.Gold >= sk.Slot Then
             mn.SubtractGold(sk.Slot)
             With add
@@ -1606,7 +1606,7 @@ Public Class GameWorld
     Public Function GetSkillWp(ByVal sk_id As Integer, ByVal lv As Integer) As Integer
         Dim ret As Integer = 0
 
-        Dim sk As ItemData = Painter.IslandCatalog.bvh(sk_id)     '１件のスキル
+        Dim sk As ItemData = Painter.IslandCatalog.FindBonus(sk_id)     '１件のスキル
         ret = sk.Rarity + (sk.ItemLevel * lv)
 
         Return ret
@@ -1627,16 +1627,16 @@ Public Class GameWorld
     Public Function BuildSkillDetails(ByVal id As Integer) As Collection
         Dim ret As New Collection
 
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(id)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
         Dim mn As PlayerSave = FindCharacter(id)
-        Dim sk_d As Collection = Painter.IslandCatalog.btu
+        Dim sk_d As Collection = Painter.IslandCatalog.BonusList
 
         For i As Integer = 0 To 2
             Dim add As New Row(2)
             add.SetText(0, "追加効果" & (i + 1) & " 発動" & GetAbilityBonus(i) & "% ")
             If mn.GetBonus(i) > 0 Then
                 add.SetText(0, add.GetText(0) & GetSkillName(mn.GetBonus(i)) & " Lv" & GetSkillLevel(id, mn.GetBonus(i)))
-                Dim sk As ItemData = Painter.IslandCatalog.bvh(mn.GetBonus(i))
+                Dim sk As ItemData = Painter.IslandCatalog.FindBonus(mn.GetBonus(i))
                 If sk.Id = EffectType.Growth Then
                     add.SetText(1, "攻撃力 " & sk.Durability & " WP " & (sk.Rarity + (sk.ItemLevel * GetSkillLevel(id, mn.GetBonus(i)))))
                 Else
@@ -1767,7 +1767,7 @@ Public Class GameWorld
                     Next
 
                     If check = False Then
-                        Dim skl As ItemData = Painter.IslandCatalog.bvh(.Iron)     '１件のスキル
+                        Dim skl As ItemData = Painter.IslandCatalog.FindBonus(.Iron)     '１件のスキル
                         Dim se As EffectType = .Iron       '発動効果
                         If se = EffectType.Growth Then
                             Dim add As New Row(5)
@@ -1820,23 +1820,23 @@ Public Class GameWorld
     ''' </summary>
     Public Sub UseItem(ByVal type As GameLabels.ItemCondition, ByVal id As Integer, ByVal num As Integer)
         Select Case type
-            Case GameLabels.ItemCondition.破壊ステッカー
-                Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+            Case GameLabels.ItemCondition.BrokenItem
+                Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
                 If GetSecondaryStock(id) >= num Then
                     ReduceSecondaryStock(id, num)
-                    Painter.CompanyState.fbd(pro.Duration, (pro.TimeLimit \ 2) * num)
+                    Painter.CompanyState.AddWorkshopLevel(pro.Duration, (pro.TimeLimit \ 2) * num)
                 End If
-            Case GameLabels.ItemCondition.物品
-                Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+            Case GameLabels.ItemCondition.Item
+                Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
                 If GetStock(id) >= num Then
                     IncreaseStock(id, num)
-                    Painter.CompanyState.fbd(pro.Duration, (pro.TimeLimit) * num)
+                    Painter.CompanyState.AddWorkshopLevel(pro.Duration, (pro.TimeLimit) * num)
                 End If
-            Case GameLabels.ItemCondition.素材
-                Dim prd As ShopRecord = Painter.IslandCatalog.bvg(id)
+            Case GameLabels.ItemCondition.Medicine
+                Dim prd As ShopRecord = Painter.IslandCatalog.FindCutscene(id)
                 If GetCraftStock(id) >= num Then
                     ReduceCraftStock(id, num)
-                    Painter.CompanyState.fbd(prd.TaxRate, (prd.VendorLevel) * num)
+                    Painter.CompanyState.AddWorkshopLevel(prd.TaxRate, (prd.VendorLevel) * num)
                 End If
         End Select
     End Sub
@@ -1844,7 +1844,7 @@ Public Class GameWorld
     Private Function BuildItemRow(ByRef lta As VitalStats, ByVal t As GameLabels.ItemCondition) As Row
         Dim add As New Row(12)
         With lta
-            Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+            Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
             add.SetText(3, .Fatigue)
             add.SetText(4, "<<")
             add.SetText(5, "<<")
@@ -1857,11 +1857,11 @@ Public Class GameWorld
             add.SetText(11, t)
 
             Select Case t
-                Case GameLabels.ItemCondition.破壊ステッカー
+                Case GameLabels.ItemCondition.BrokenItem
                     add.SetText(0, "壊れた" & pro.QuestTitle)
                     add.SetText(1, Painter.Labels.ResourceGradeLabel(pro.Duration) & (pro.TimeLimit \ 2) & "個")
                     add.SetText(2, .Morale)
-                Case GameLabels.ItemCondition.物品
+                Case GameLabels.ItemCondition.Item
                     add.SetText(0, pro.QuestTitle)
                     add.SetText(1, Painter.Labels.ResourceGradeLabel(pro.Duration) & (pro.TimeLimit) & "個")
                     add.SetText(2, .Energy)
@@ -1892,9 +1892,9 @@ Public Class GameWorld
             For Each lta As VitalStats In itemList
                 With lta
                     If .Hp = counter Then
-                        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                         If pro.Stage <> 1 AndAlso .Morale > 0 Then
-                            ret.Add(BuildItemRow(lta, GameLabels.ItemCondition.破壊ステッカー))
+                            ret.Add(BuildItemRow(lta, GameLabels.ItemCondition.BrokenItem))
                         End If
                         Exit For
                     End If
@@ -1909,9 +1909,9 @@ Public Class GameWorld
             For Each lta As VitalStats In itemList
                 With lta
                     If .Hp = counter Then
-                        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                         If pro.Stage <> 1 AndAlso .Energy > 0 Then
-                            ret.Add(BuildItemRow(lta, GameLabels.ItemCondition.物品))
+                            ret.Add(BuildItemRow(lta, GameLabels.ItemCondition.Item))
                         End If
                         Exit For
                     End If
@@ -1925,10 +1925,10 @@ Public Class GameWorld
         Do
             For Each lta As VitalStats In itemList
                 With lta
-                    Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                    Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                     If pro.Difficulty = counter Then
                         If pro.Stage = 1 AndAlso .Energy > 0 Then
-                            ret.Add(BuildItemRow(lta, GameLabels.ItemCondition.物品))
+                            ret.Add(BuildItemRow(lta, GameLabels.ItemCondition.Item))
                         End If
                         Exit For
                     End If
@@ -1943,7 +1943,7 @@ Public Class GameWorld
             For Each lta As StatusFlags In recipeList
                 With lta
                     If .Strength = counter Then
-                        Dim pro As ShopRecord = Painter.IslandCatalog.bvg(.Strength)
+                        Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(.Strength)
                         If .Agility > 0 Then
                             Dim add As New Row(12)
                             add.SetText(0, pro.ShopName)
@@ -1983,28 +1983,28 @@ Public Class GameWorld
     End Function
 
     Public Sub BuildFacility(ByVal id As Integer)
-        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
 
-        Painter.CompanyState.fbe(pro.Duration, pro.TimeLimit)               '持っている分を返却
-        Painter.CompanyState.fau(GetCost(GameLabels.ActionKind.品目開発, id), True)
+        Painter.CompanyState.RemoveWorkshopLevel(pro.Duration, pro.TimeLimit)               '持っている分を返却
+        Painter.CompanyState.RemoveGold(GetCost(GameLabels.ActionKind.品目開発, id), True)
         ReduceSecondaryStock(id)
         AddFacility(id)
     End Sub
 
     Public Sub UpgradeFacility(ByVal id As Integer)
-        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
 
-        Painter.CompanyState.fbe(pro.Duration, (pro.TimeLimit * 2))         '持っている分を返却
-        Painter.CompanyState.fau(GetCost(GameLabels.ActionKind.品目強化, id), True)  '現在の研究ＮＯを消す
+        Painter.CompanyState.RemoveWorkshopLevel(pro.Duration, (pro.TimeLimit * 2))         '持っている分を返却
+        Painter.CompanyState.RemoveGold(GetCost(GameLabels.ActionKind.品目強化, id), True)  '現在の研究ＮＯを消す
         AddFacility(id)
     End Sub
 
     Public Function CanBuild(ByVal id As Integer) As Boolean
         Dim ret As Boolean = False
 
-        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
 
-        If Painter.CompanyState.fbb(pro.Duration) >= pro.TimeLimit AndAlso GetCost(GameLabels.ActionKind.品目開発, id) <= Painter.CompanyState.igt Then
+        If Painter.CompanyState.GetWorkshopLevel(pro.Duration) >= pro.TimeLimit AndAlso GetCost(GameLabels.ActionKind.品目開発, id) <= Painter.CompanyState.Gold Then
             ret = True
         End If
 
@@ -2014,9 +2014,9 @@ Public Class GameWorld
     Public Function CanUpgrade(ByVal id As Integer) As Boolean
         Dim ret As Boolean = False
 
-        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
 
-        If Painter.CompanyState.fbb(pro.Duration) >= (pro.TimeLimit * 2) AndAlso Painter.CompanyState.igt >= GetCost(GameLabels.ActionKind.品目強化, id) Then
+        If Painter.CompanyState.GetWorkshopLevel(pro.Duration) >= (pro.TimeLimit * 2) AndAlso Painter.CompanyState.Gold >= GetCost(GameLabels.ActionKind.品目強化, id) Then
             ret = True
         End If
 
@@ -2026,7 +2026,7 @@ Public Class GameWorld
     Public Function GetCost(ByVal en As GameLabels.ActionKind, ByVal prd As Integer) As Integer
         Dim ret As Integer = 0
 
-        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(prd)
+        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(prd)
         If en = GameLabels.ActionKind.品目開発 Then
             ret = (pro.Reward ^ 2) * 50 + (pro.Duration + 1) ^ 2 * 5000
         ElseIf en = GameLabels.ActionKind.品目強化 Then
@@ -2045,7 +2045,7 @@ Public Class GameWorld
             With lta
                 If .Energy > 0 Then
                     Dim add As New Row(9)
-                    Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                    Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                     Dim check As Boolean = False
                     If pro.Stage > 1 AndAlso pro.Duration < yut.Value7 Then
                         check = True
@@ -2063,7 +2063,7 @@ Public Class GameWorld
                             add.SetText(6, "未発明")
                         End If
                         add.SetText(7, Painter.Labels.ResourceGradeLabel(pro.Duration) & pro.TimeLimit)
-                        If Painter.CompanyState.fbb(pro.Duration) < pro.TimeLimit Then
+                        If Painter.CompanyState.GetWorkshopLevel(pro.Duration) < pro.TimeLimit Then
                             add.SetAltText(7, "ff0000")
                         Else
                             Select Case pro.Duration
@@ -2081,7 +2081,7 @@ Public Class GameWorld
                         End If
                         Dim p_gt As Integer = GetCost(GameLabels.ActionKind.品目開発, .Hp)
                         add.SetText(8, p_gt)
-                        If Painter.CompanyState.igt < p_gt Then
+                        If Painter.CompanyState.Gold < p_gt Then
                             add.SetAltText(8, "ff0000")
                         End If
                         add.SetText(9, .Hp)
@@ -2101,7 +2101,7 @@ Public Class GameWorld
 
     Public Function GetFacilityKind(ByVal i_id As Integer) As GameLabels.WeaponGroup
         Dim ret As GameLabels.WeaponGroup = 0
-        For Each lta As ThreeIntRecord In Painter.IslandCatalog.bub
+        For Each lta As ThreeIntRecord In Painter.IslandCatalog.GateList
             With lta
                 If .Value2 = i_id Then
                     ret = .Value3
@@ -2121,7 +2121,7 @@ Public Class GameWorld
         For Each lta As VitalStats In itemList
             With lta
                 If .IsAlive = True Then
-                    Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                    Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                     Dim it As GameLabels.WeaponGroup = GetFacilityKind(yut.Value2)
                     Dim check As Boolean = False
                     Dim tp As GameLabels.EquipmentKind = pro.Stage
@@ -2152,7 +2152,7 @@ Public Class GameWorld
                         add.SetText(4, .Energy)
                         add.SetText(5, .Morale)
                         add.SetText(6, Painter.Labels.ResourceGradeLabel(pro.Duration) & (pro.TimeLimit * 2))
-                        If Painter.CompanyState.fbb(pro.Duration) < pro.TimeLimit * 2 Then
+                        If Painter.CompanyState.GetWorkshopLevel(pro.Duration) < pro.TimeLimit * 2 Then
                             add.SetAltText(6, "ff0000")
                         Else
                             Select Case pro.Duration
@@ -2170,7 +2170,7 @@ Public Class GameWorld
                         End If
                         Dim p_gt As Integer = GetCost(GameLabels.ActionKind.品目強化, .Hp)
                         add.SetText(7, p_gt)
-                        If Painter.CompanyState.igt < p_gt Then
+                        If Painter.CompanyState.Gold < p_gt Then
                             add.SetAltText(7, "ff0000")
                         End If
                         add.SetText(8, .Hp)
@@ -2237,7 +2237,7 @@ Public Class GameWorld
                         If .IsShielded = False Then
                             Exit For
                         End If
-                        Dim pro As ShopRecord = Painter.IslandCatalog.bvg(.Strength)
+                        Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(.Strength)
                         If pro.Stock < 10 AndAlso GetStock(pro.Discount) > 0 AndAlso _
                             GetStock(pro.MinLevel) > 0 AndAlso GetStock(pro.MaxLevel) > 0 Then
                             Dim add As New Row(7)
@@ -2273,7 +2273,7 @@ Public Class GameWorld
                         If .Energy <= 0 OrElse .Fatigue >= 100 Then
                             Exit For
                         End If
-                        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                         If pro.Stage = 1 Then     '本ToolのＩＤからマッチする方を生産
                             Dim add As New Row(5)
                             add.SetText(0, 0)
@@ -2321,14 +2321,14 @@ Public Class GameWorld
     Public Sub AddProxyTask(ByVal mem_id As Integer, ByVal prd_id As Integer)
         Dim add As New ProxyTask("王国見聞録Ⅲ")
         With add
-            .isi = mem_id
-            .isj = prd_id
-            Dim pro As QuestRecord = Painter.IslandCatalog.bvd(prd_id)
-            .isk = CommonUtils.NextRandom(3, (pro.Duration * 2) + 4)
-            .isl = 0
-            Painter.CompanyState.fba(pro.Duration, 1)
+            .MemberId = mem_id
+            .ProductId = prd_id
+            Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(prd_id)
+            .TurnsNeeded = CommonUtils.NextRandom(3, (pro.Duration * 2) + 4)
+            .Progress = 0
+            Painter.CompanyState.RemoveUpgradeLevel(pro.Duration, 1)
         End With
-        proxyList.Add(add, "ID" & add.isi)
+        proxyList.Add(add, "ID" & add.MemberId)
     End Sub
 
     Public Function IsProxyFree(ByVal id As Integer) As Boolean
@@ -2337,7 +2337,7 @@ Public Class GameWorld
         '研究成果は得られているか
         For Each lta As ProxyTask In proxyList
             With lta
-                If .isi = id Then
+                If .MemberId = id Then
                     ret = False
                     Exit For
                 End If
@@ -2353,7 +2353,7 @@ Public Class GameWorld
     ''' </summary>
     Public Function HasStock(ByVal prd As Integer) As Boolean
         Dim ret As Boolean = False
-        Dim pro As QuestRecord = Painter.IslandCatalog.bvd(prd)
+        Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(prd)
 
         If Painter.CompanyState(pro.Duration) > 0 Then
             ret = True
@@ -2383,6 +2383,31 @@ Public Class GameWorld
             With add
                 .Hp = id
                 .Energy = num
+            End With
+            itemList.Add(add, "ID" & add.Hp)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' 壊れた品物を追加する（修理するまで使えない）
+    ''' </summary>
+    Public Sub AddBrokenItem(ByVal id As Integer, Optional ByVal num As Integer = 1)
+        Dim ret As Boolean = False
+        For Each lta As VitalStats In itemList
+            With lta
+                If .Hp = id Then
+                    .Morale += num
+                    ret = True
+                    Exit For
+                End If
+            End With
+        Next
+        '無かったら新規追加
+        If ret = False Then
+            Dim add As New VitalStats("王国見聞録Ⅲ")
+            With add
+                .Hp = id
+                .Morale = num
             End With
             itemList.Add(add, "ID" & add.Hp)
         End If
@@ -2452,7 +2477,7 @@ Public Class GameWorld
         For Each lta As VitalStats In itemList
             With lta
                 If .IsAlive = True Then
-                    Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                    Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                     Dim tp As GameLabels.EquipmentKind = pro.Stage
                     Select Case kind
                         Case GameLabels.WeaponGroup.全て
@@ -2490,7 +2515,7 @@ Public Class GameWorld
         For Each lta As VitalStats In itemList
             With lta
                 If .Hp = id Then
-                    Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+                    Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
                     value \= (pro.Duration + 1)
                     .AddFatigue(value)
                     If .Fatigue >= 100 Then
@@ -2542,7 +2567,7 @@ Public Class GameWorld
     ''' 研究完了により作成可能になったレシピを解放する
     ''' </summary>
     Public Sub CheckCraftUnlocks(ByVal id As Integer, ByRef c As Collection)
-        Dim recipes As Collection = Painter.IslandCatalog.btt
+        Dim recipes As Collection = Painter.IslandCatalog.CutsceneList
 
         For Each lta As ShopRecord In recipes
             With lta
@@ -2603,7 +2628,7 @@ Public Class GameWorld
     ''' 研究の進み具合からレシピを発見する
     ''' </summary>
     Public Sub CheckRecipeDiscovery(ByVal id As Integer, ByRef c As Collection)
-        Dim list As Collection = Painter.IslandCatalog.btv
+        Dim list As Collection = Painter.IslandCatalog.ShrineList
 
         For Each lta As RecipeDiscovery In list
             With lta
@@ -2621,7 +2646,7 @@ Public Class GameWorld
                         End If
                         If check = True Then
                             UnlockFacility(.iss)
-                            Dim pro As QuestRecord = Painter.IslandCatalog.bvd(.iss)
+                            Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.iss)
                             Dim add As New GraphicsHelpers.TextLine(pro.QuestTitle & "のレシピを発見しました", 0, 0, 300, 20)
                             c.Add(add)
                         End If
@@ -2635,7 +2660,7 @@ Public Class GameWorld
         Dim ret As String = ""
 
         Try
-            Dim pro As QuestRecord = Painter.IslandCatalog.bvd(id)
+            Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
             ret = pro.QuestTitle
         Catch ex As Exception
             Dim trace As New System.Diagnostics.StackTrace
@@ -2698,7 +2723,7 @@ Public Class GameWorld
     ''' </summary>
     Public Sub ShowMaterialList(ByVal id As String, ByVal callback As GraphicsHelpers.ListCallback)
         If IsNumeric(id) Then
-            Dim pro As ShopRecord = Painter.IslandCatalog.bvg(CInt(id))
+            Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(CInt(id))
             Dim c As New Collection
             With pro
                 If .Discount > 0 Then
@@ -2719,7 +2744,7 @@ Public Class GameWorld
     ''' レシピからまとめて作成する
     ''' </summary>
     Public Sub CraftItemBatch(ByVal id As Integer, ByVal value As Integer, Optional ByRef c As Collection = Nothing)
-        Dim pro As ShopRecord = Painter.IslandCatalog.bvg(id)
+        Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(id)
         Dim num As Integer = 2
         If pro.RestockTime * 2 <= value Then
             num += 1
@@ -2750,11 +2775,11 @@ Public Class GameWorld
     ''' 作成品を使用して効果を反映する
     ''' </summary>
     Public Function ApplyItemEffect(ByVal id As Integer, ByVal item_id As Integer) As String
-        Dim pro As ShopRecord = Painter.IslandCatalog.bvg(item_id)
+        Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(item_id)
         Dim kind As GameLabels.RecoveryKind = pro.Stock
         Dim ret As String = Painter.Labels.RecoveryKindLabel(kind)
         ReduceCraftStock(item_id, 1)
-        Painter.CompanyState.fbn(1)
+        Painter.CompanyState.AddSeedSalt(1)
 
         If id > 0 Then
             Dim mn As PlayerSave = FindCharacter(id)
@@ -2799,7 +2824,7 @@ Public Class GameWorld
             End If
         Else
             If kind = GameLabels.RecoveryKind.料理 Then
-                Painter.CompanyState.fdf(pro.BuyPrice)
+                Painter.CompanyState.RestoreEnergy(pro.BuyPrice)
                 ret = ret.Insert(ret.Count - 2, "が" & pro.BuyPrice) & "しました"
             End If
         End If
@@ -2817,7 +2842,7 @@ Public Class GameWorld
         For Each lta As StatusFlags In recipeList
             With lta
                 If .Agility > 0 Then
-                    Dim pro As ShopRecord = Painter.IslandCatalog.bvg(.Strength)
+                    Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(.Strength)
                     Dim kind As GameLabels.RecoveryKind = pro.Stock
                     Dim check As Boolean = False
                     Select Case kind
@@ -2877,7 +2902,7 @@ Public Class GameWorld
 
     Private Function GetEffectText(ByVal id As Integer) As String
         Dim ret As String = ""
-        Dim pro As ShopRecord = Painter.IslandCatalog.bvg(id)
+        Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(id)
         Dim kind As GameLabels.RecoveryKind = pro.Stock
 
         ret = Painter.Labels.RecoveryKindLabel(kind)
@@ -2904,7 +2929,7 @@ Public Class GameWorld
         For Each lta As StatusFlags In recipeList
             With lta
                 If .Agility > 0 Then
-                    Dim pro As ShopRecord = Painter.IslandCatalog.bvg(.Strength)
+                    Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(.Strength)
                     Dim kind As GameLabels.RecoveryKind = pro.Stock
                     If kind = GameLabels.RecoveryKind.料理 Then
                         Dim add As New Row(4)
@@ -2998,7 +3023,7 @@ Public Class GameWorld
         Dim ret As String = ""
 
         Try
-            Dim pro As ShopRecord = Painter.IslandCatalog.bvg(id)
+            Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(id)
             ret = pro.ShopName
         Catch ex As Exception
             Dim trace As New System.Diagnostics.StackTrace
@@ -3011,7 +3036,7 @@ Public Class GameWorld
         Dim ret As String = ""
 
         Try
-            Dim pro As IntStringIntSetRecord = Painter.IslandCatalog.bve(id)
+            Dim pro As IntStringIntSetRecord = Painter.IslandCatalog.FindWeather(id)
             ret = pro.Label
         Catch ex As Exception
             Dim trace As New System.Diagnostics.StackTrace
@@ -3030,7 +3055,7 @@ Public Class GameWorld
     Public Function GetEquipmentOptions(ByVal id As Integer) As ArrayList
         Dim ret As New ArrayList
 
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(id)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
         Dim mn As PlayerSave = FindCharacter(id)
 
         If mn.Level > 0 Then
@@ -3046,7 +3071,7 @@ Public Class GameWorld
         For Each lta As VitalStats In itemList
             With lta
                 If .Energy > 0 Then
-                    Dim it As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                    Dim it As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                     If pro.Stat17 = it.Stage Then
                         Dim add As New Row(5)
                         add.SetText(0, 0)
@@ -3080,7 +3105,7 @@ Public Class GameWorld
     Public Function GetAccessoryOptions(ByVal id As Integer) As ArrayList
         Dim ret As New ArrayList
 
-        Dim pro As CharacterRecord = Painter.IslandCatalog.buu(id)
+        Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(id)
         Dim mn As PlayerSave = FindCharacter(id)
 
         If mn.Rank > 0 Then
@@ -3096,7 +3121,7 @@ Public Class GameWorld
         For Each lta As VitalStats In itemList
             With lta
                 If .Energy > 0 Then
-                    Dim it As QuestRecord = Painter.IslandCatalog.bvd(.Hp)
+                    Dim it As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                     If pro.Stat18 = it.Stage Then
                         Dim add As New Row(5)
                         add.SetText(0, 0)
@@ -3130,7 +3155,7 @@ Public Class GameWorld
     Public Function GetStatusRows() As ArrayList
         Dim ret As New ArrayList
         Dim lsg As ColumnSortState
-        Dim list As Collection = Painter.IslandCatalog.btq
+        Dim list As Collection = Painter.IslandCatalog.BossList
 
         For Each pro As QuestRecord In list
             Dim add As New Row(10)
@@ -3160,8 +3185,8 @@ Public Class GameWorld
                     Exit For
                 End If
             Next
-            If add.GetText(Painter.LocalText.aii("ghアイテム") - 1) = "" Then
-                add.SetText(Painter.LocalText.aii("ghアイテム") - 1, 0)
+            If add.GetText(Painter.LocalText.CountGroup("ghアイテム") - 1) = "" Then
+                add.SetText(Painter.LocalText.CountGroup("ghアイテム") - 1, 0)
             End If
             ret.Add(add)
         Next
@@ -3178,7 +3203,7 @@ Public Class GameWorld
     ''' </summary>
     Public Function GetRecipeRows() As ArrayList
         Dim ret As New ArrayList
-        Dim list As Collection = Painter.IslandCatalog.btt
+        Dim list As Collection = Painter.IslandCatalog.CutsceneList
 
         For Each pro As ShopRecord In list
             Dim add As New Row(20)
@@ -3229,7 +3254,7 @@ Public Class GameWorld
     ''' </summary>
     Public Function GetVisitorRows() As ArrayList
         Dim ret As New ArrayList
-        Dim list As Collection = Painter.IslandCatalog.bth
+        Dim list As Collection = Painter.IslandCatalog.DialogList
 
         For Each pro As CharacterRecord In list
             Dim add As New Row(20)
@@ -3256,7 +3281,7 @@ Public Class GameWorld
         ClearAll()
 
         For i As Integer = 1 To 12
-            Dim pro As CharacterRecord = Painter.IslandCatalog.buu(i)
+            Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(i)
             Dim mn As New PlayerSave("王国見聞録Ⅲ")
             With mn
                 .Health = i
@@ -3287,8 +3312,8 @@ Public Class GameWorld
         For i As Integer = 3 To 12
             Dim add As New Route("王国見聞録Ⅲ")
             With add
-                .isg = i
-                .ish = 0
+                .Primary = i
+                .IsEnabled = False
             End With
             routeList.Add(add, "ID" & i)
         Next

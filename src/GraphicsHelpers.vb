@@ -668,7 +668,7 @@ Partial Public Module GraphicsHelpers
                 .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
                 .IsLocked = flg_strVisible
                 .VisibleRows = num_countMaxLength
-                .LoadGrid(Painter.LocalText.GetListItems(str_listKey), MultiChoiceName, True)
+                .LoadGrid(Painter.LocalText.GetGroupHeaders(str_listKey), MultiChoiceName, True)
                 .Visible = True
                 .Enabled = True
             End With
@@ -715,7 +715,7 @@ Partial Public Module GraphicsHelpers
                     .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
                     .IsLocked = False
                     .VisibleRows = num_countMaxLength
-                    .LoadGrid(Painter.LocalText.GetListItems(MultiChoiceValue_main), MultiChoiceName_main, True)
+                    .LoadGrid(Painter.LocalText.GetGroupHeaders(MultiChoiceValue_main), MultiChoiceName_main, True)
                     .Visible = True
                     .Enabled = True
                 End With
@@ -728,7 +728,7 @@ Partial Public Module GraphicsHelpers
                     .SetScrollBackImage(Painter.ImageStore.GetBitmap("スクロール"))
                     .IsLocked = False
                     .VisibleRows = num_countMaxLength
-                    .LoadGrid(Painter.LocalText.GetListItems(MultiChoiceValue_sub), MultiChoiceName_sub, True)
+                    .LoadGrid(Painter.LocalText.GetGroupHeaders(MultiChoiceValue_sub), MultiChoiceName_sub, True)
                     .Visible = True
                     .Enabled = True
                 End With
@@ -821,7 +821,7 @@ Partial Public Module GraphicsHelpers
             rectB = Nothing
             ' The detail area starts 40 px right of the list's text width and 20 px below the
             ' list's top. It is repainted from bmp_button before new lines are drawn.
-            rectB.Location = New Point(CInt(Painter.LocalText.GetListWidth(Me.mes_strigListFormat) + 40 + Me.cList.Left), Me.cList.Top + 20)
+            rectB.Location = New Point(CInt(Painter.LocalText.SumWidth(Me.mes_strigListFormat) + 40 + Me.cList.Left), Me.cList.Top + 20)
             rectB.Size = New Size(Me.sz_DisplayAreaSize.Width - Me.num_DisplayAreaPositionX - 2, Me.sz_DisplayAreaSize.Height - Me.num_DisplayAreaPositionY - 2)
 
             'GraphicsにBitmapのImageプロパティを設定する

@@ -22,7 +22,7 @@ Public Class HarborPanel
         Select Case mKind
             Case GameLabels.ActionKind.PortChange
 
-                mEntries = Painter.WorldState.GetPortEntries(Painter.CompanyState.CurrentTown)
+                mEntries = Painter.WorldState.GetRequestsByRegion(Painter.CompanyState.Rank)
                 If mEntries.Count > 0 Then
                     Dim cnt As Integer = 0
                     For Each k As AttributeStats In mEntries
@@ -51,7 +51,7 @@ Public Class HarborPanel
         ShowBackdrop(True)
         mKind = kind
 
-        mPortIndex = Painter.WorldState.GetPortIndex(Painter.CompanyState.CurrentTown, portId)
+        mPortIndex = Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, portId)
 
         ' This runs after ShowBackdrop because the panels copy their background from
         ' DisplayBox.Image.
@@ -91,7 +91,7 @@ Public Class HarborPanel
         Select Case mKind
             Case Is <> GameLabels.ActionKind.PortChange
                 Using g1 As Graphics = Graphics.FromImage(DisplayBox.Image)
-                    Painter.DrawMiniMap(g1, mPanels(0).Left, 430, Painter.CompanyState.CurrentTown, hz.Attribute05, "埠頭", 0)
+                    Painter.DrawMiniMap(g1, mPanels(0).Left, 430, Painter.CompanyState.Rank, hz.Attribute05, "埠頭", 0)
                 End Using
                 DisplayBox.Refresh()
         End Select
@@ -115,7 +115,7 @@ Public Class HarborPanel
         Select Case mKind
             Case GameLabels.ActionKind.PortChange
                 Dim zr As String
-                zr = Painter.WorldState.ChangePort(hz.Attribute01)
+                zr = Painter.WorldState.CompleteRequest(hz.Attribute01)
                 ' Only a non-empty message from ChangePort is shown, after which the backdrop and
                 ' panels are redrawn to reflect the change.
                 If zr <> "" Then

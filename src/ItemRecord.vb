@@ -32,7 +32,7 @@ Partial Public Class ItemRecord
         Dim ss() As String
         ' This call runs before the split, so it runs even when the line is malformed and parsing
         ' throws. It gets the same string that CharacterRecord passes to its own setup.
-        cfu("王国見聞録Ⅲ")
+        InitializeFields("王国見聞録Ⅲ")
         ss = e.Split(","c)
         ' Each numeric field goes through CInt. Empty or non-numeric text throws
         ' InvalidCastException, and values outside Integer range throw OverflowException. Decimals
@@ -181,4 +181,26 @@ Partial Public Class ItemRecord
             End If
         End Get
     End Property
+    Private Sub InitializeFields(ByRef value As String)
+        _value0 = New ProtectedLong(value, 0, "")
+        _value2 = New ProtectedLong(value, 0, "")
+        _isEnabled3 = New ProtectedLong(value, 0, "")
+        _value4 = New ProtectedLong(value, 0, "")
+        _value5 = New ProtectedLong(value, 0, "")
+        _value6 = New ProtectedLong(value, 0, "")
+        _value7 = New ProtectedLong(value, 0, "")
+        _value8 = New ProtectedLong(value, 0, "")
+        _value9 = New ProtectedLong(value, 0, "")
+        _value10 = New ProtectedLong(value, 0, "")
+        _value11 = New ProtectedLong(value, 0, "")
+        _value12 = New ProtectedLong(value, 0, "")
+        _value13 = New ProtectedLong(value, 0, "")
+        _value14 = New ProtectedLong(value, 0, "")
+        _value15 = New ProtectedLong(value, 0, "")
+        _value16 = New ProtectedLong(value, 0, "")
+        _value17 = New ProtectedLong(value, 0, "")
+        _value18 = New ProtectedLong(value, 0, "")
+        _value19 = New ProtectedLong(value, 0, "")
+        _isActive20 = New ProtectedLong(value, 0, "")
+    End Sub
 End Class

@@ -173,7 +173,7 @@ Partial Public Class MapView
         cPRO = CType(bHavItem(bNO), GameLabels.ActionKind)
         ' This is the tile under the pointer, taken from bSelectedShip as set by the hover
         ' handler. It is not the ship slot held in cSelectedFacility.
-        cPORT = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, bSelectedShip))
+        cPORT = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, bSelectedShip))
 
         '後始末
         Dim iP As Boolean = False
@@ -191,10 +191,10 @@ Partial Public Class MapView
                 ' Departing needs no duplicate product on the island and a product set for every
                 ' building. Duplicates block departure outright; unset products only ask for
                 ' confirmation.
-                If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.CurrentIsland) = False AndAlso Painter.WorldState.HasNoBlockingShipment(Painter.CompanyState.CurrentIsland) = True Then
+                If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.Rank) = False AndAlso Painter.WorldState.HasNoBlockingShipment(Painter.CompanyState.Rank) = True Then
                     fStarting.Redraw()
                 Else
-                    If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.CurrentIsland) = True Then
+                    If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.Rank) = True Then
                         ShowConfirm("島で同じ交易品が生産されています" & ControlChars.CrLf & _
                                             "どちらかを変更してください", False)
                     Else
@@ -214,12 +214,12 @@ Partial Public Class MapView
                 ' Otherwise the facility type decides which screen opens.
                 If cPORT.Value5 = 0 Then
                     Dim io As Integer
-                    io = Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType))
+                    io = Painter.WorldState.CalculateValue(Painter.CompanyState.Rank, CType(cPORT.Value4, GameLabels.TerrainType))
                     ' Buying needs gold at least equal to the price; exactly the price is enough.
                     If io <= Painter.CompanyState.Gold Then
                         If ShowConfirm("このタイルを購入しますか？" & ControlChars.CrLf & _
                                         "購入金額" & io & "J", True) Then
-                            Painter.CompanyState.SubtractGold(Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType)), True)
+                            Painter.CompanyState.RemoveGold(Painter.WorldState.CalculateValue(Painter.CompanyState.Rank, CType(cPORT.Value4, GameLabels.TerrainType)), True)
                             Painter.WorldState.Activate(cPORT.Value1)
                             Me.Redraw(False)
                         Else
@@ -231,7 +231,7 @@ Partial Public Class MapView
                     End If
                 Else
                     Dim cFAC As GameLabels.FacilityType
-                    Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
+                    Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                     cFAC = CType(cREC.Level, GameLabels.FacilityType)
                     If cFAC = GameLabels.FacilityType.Market Then
                         ' While the market is open, mouse wheel input goes to it (see
@@ -269,10 +269,10 @@ Partial Public Class MapView
                 ' this island and terrain.
                 If cPORT.Value5 = 0 Then
                     Dim s As Integer
-                    s = Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType))
+                    s = Painter.WorldState.CalculateValue(Painter.CompanyState.Rank, CType(cPORT.Value4, GameLabels.TerrainType))
                     If ShowConfirm("このタイルを売却しますか？" & ControlChars.CrLf & _
                                         "売却金額" & s & "J", True) Then
-                        Painter.CompanyState.AddGold(Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType)), True)
+                        Painter.CompanyState.AddGold(Painter.WorldState.CalculateValue(Painter.CompanyState.Rank, CType(cPORT.Value4, GameLabels.TerrainType)), True)
                         Painter.WorldState.Deactivate(cPORT.Value1)
                         Me.Redraw(False)
                     Else
@@ -280,7 +280,7 @@ Partial Public Class MapView
                     End If
                 Else
                     Dim cFAC As GameLabels.FacilityType
-                    Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
+                    Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                     cFAC = CType(cREC.Level, GameLabels.FacilityType)
                     If cFAC = GameLabels.FacilityType.Market Then
                         bMerchantDialog = True
@@ -299,7 +299,7 @@ Partial Public Class MapView
                 fConstruct.Open(bSelectedShip, cPRO)
             Case GameLabels.ActionKind.Repair
                 Dim cFAC As GameLabels.FacilityType
-                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
+                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 cFAC = CType(cREC.Level, GameLabels.FacilityType)
                 If cFAC = GameLabels.FacilityType.Smithy Then
                     fBlacksmith.Open(cPRO, cPORT.Value1)
@@ -309,7 +309,7 @@ Partial Public Class MapView
                     fConstruct.Open(bSelectedShip, cPRO)
                 End If
             Case GameLabels.ActionKind.Demolish
-                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
+                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 If ShowConfirm(cREC.Label & "を解体しますか？", True) Then
                     Painter.WorldState.ResetSlot(cPORT.Value1)
                     Me.Redraw(False)
@@ -322,7 +322,7 @@ Partial Public Class MapView
                 iP = True
             Case GameLabels.ActionKind.Trade
                 Dim cFAC As GameLabels.FacilityType
-                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
+                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 cFAC = CType(cREC.Level, GameLabels.FacilityType)
                 If cFAC = GameLabels.FacilityType.Shipyard Then
                     fShipyard.BeginMode(cPRO, 0)
@@ -335,7 +335,7 @@ Partial Public Class MapView
                 fBank.SetMode(cPRO)
             Case GameLabels.ActionKind.Exchange
                 Dim cFAC As GameLabels.FacilityType
-                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
+                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 cFAC = CType(cREC.Level, GameLabels.FacilityType)
                 If cFAC = GameLabels.FacilityType.Bank Then
                     fBank.SetMode(cPRO)
@@ -348,7 +348,7 @@ Partial Public Class MapView
                 fPreparationLine.Open(cPORT.Value1, cPRO)
             Case GameLabels.ActionKind.Visit
                 Dim cFAC As GameLabels.FacilityType
-                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
+                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 cFAC = CType(cREC.Level, GameLabels.FacilityType)
                 If cFAC = GameLabels.FacilityType.Harbor Then
                     fRecieve.ShowPort(cPRO, bSelectedShip)
@@ -361,7 +361,7 @@ Partial Public Class MapView
                 fAntiqueshop.EnterMode(cPRO, bSelectedShip)
             Case GameLabels.ActionKind.Petition
                 Dim cFAC As GameLabels.FacilityType
-                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.GetFacility(cPORT.Value5)
+                Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 cFAC = CType(cREC.Level, GameLabels.FacilityType)
                 If cFAC = GameLabels.FacilityType.GovernmentOffice Then
                     fGovernment.SetMode(cPRO)
@@ -409,7 +409,7 @@ Partial Public Class MapView
             Case "研究"
                 ' The lab can be used only while its capacity is greater than the uses so far. For
                 ' example, capacity 3 allows it while uses are 0 to 2.
-                If Painter.FleetState.GetLabCapacity() > Painter.CompanyState.LabUses Then
+                If Painter.FleetState.SumModuleBonus() > Painter.CompanyState.Fame Then
                     fLab.SetMode(True)
                 Else
                     ShowConfirm("研究室の使用回数の上限に達しています", False)
@@ -425,7 +425,7 @@ Partial Public Class MapView
             Case "情報"
                 fInfomation.ResetToBasicInfo()
             Case "薬作成"
-                If Painter.FleetState.GetLabCapacity() > Painter.CompanyState.LabUses Then
+                If Painter.FleetState.SumModuleBonus() > Painter.CompanyState.Fame Then
                     fLab.SetMode(False)
                 Else
                     ShowConfirm("研究室の使用回数の上限に達しています", False)
@@ -467,7 +467,7 @@ Partial Public Class MapView
                 '//出力元
                 cGRA.DrawImage(cACT, 0, 0, New Rectangle(.Left, .Top, .Width, .Height), GraphicsUnit.Pixel)
                 cACT.Dispose()
-                Painter.DrawShipCard(cGRA, Painter.FleetState.GetShipId(bNO + 1), 0, 0, 0, "", Nothing, 0, Nothing)
+                Painter.DrawShipCard(cGRA, Painter.FleetState.GetVesselIdAtOrder(bNO + 1), 0, 0, 0, "", Nothing, 0, Nothing)
             End With
         End Using
         With cbDragSourceHidden
@@ -492,7 +492,7 @@ Partial Public Class MapView
             Dim cDATA As String = CStr(e.Data.GetData(GetType(String)))
             ' Swaps the ship under the drop point with the dragged one, recorded in
             ' cSelectedFacility at mouse-down.
-            Painter.FleetState.SwapShips(Painter.FleetState.GetShipId(bNO + 1), Painter.FleetState.GetShipId(cSelectedFacility))
+            Painter.FleetState.SwapVesselOrder(Painter.FleetState.GetVesselIdAtOrder(bNO + 1), Painter.FleetState.GetVesselIdAtOrder(cSelectedFacility))
             Painter.RefreshShipCards(pcMAP, Me.Disp, Nothing)
         End If
     End Sub
@@ -525,9 +525,9 @@ Partial Public Class MapView
         ' Default cursors are turned off so the ship's own image serves as the drag cursor.
         e.UseDefaultCursors = False
 
-        cPRO = Painter.FleetState.GetShip(Painter.FleetState.GetShipId(cSelectedFacility))
+        cPRO = Painter.FleetState.GetVessel(Painter.FleetState.GetVesselIdAtOrder(cSelectedFacility))
         Dim cPICo As Icon
-        With Painter.IslandCatalog.GetShipType(cPRO.Attack)
+        With Painter.IslandCatalog.FindMap(cPRO.Attack)
             ' The second argument picks the cursor image variant: 0 for Copy, 1 for Move, and 2
             ' for None or any other effect.
             If e.Effect = DragDropEffects.Copy Then
@@ -556,9 +556,9 @@ Partial Public Class MapView
             ' DoDragDrop does not return until the drag ends, so the cursor below is set after the
             ' drop. The payload is "移動:" plus the 1-based slot being dragged.
             Dim dde As DragDropEffects = pcMAP(bNO).DoDragDrop("移動:" & cSelectedFacility, DragDropEffects.Copy Or DragDropEffects.Move Or DragDropEffects.Link Or DragDropEffects.Scroll)
-            cPRO = Painter.FleetState.GetShip(Painter.FleetState.GetShipId(cSelectedFacility))
+            cPRO = Painter.FleetState.GetVessel(Painter.FleetState.GetVesselIdAtOrder(cSelectedFacility))
             Dim cPICo As Icon
-            With Painter.IslandCatalog.GetShipType(cPRO.Attack)
+            With Painter.IslandCatalog.FindMap(cPRO.Attack)
                 cPICo = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(.RecordName), 2, 50, False, False)
                 cPICB = New Cursor(cPICo.Handle)
                 Cursor.Current = cPICB
@@ -625,10 +625,10 @@ Partial Public Class MapView
     Public Sub ResetGame()
         ' All state is initialized before the first Redraw, which reads it. The opening scene then
         ' plays over the port.
-        Painter.CompanyState.Initialize()
+        Painter.CompanyState.StartNewGame()
         Painter.WorldState.LoadWorldState()
-        Painter.Expedition.Initialize()
-        Painter.FleetState.Initialize()
+        Painter.Expedition.InitializeSave()
+        Painter.FleetState.InitializeFleets()
         Painter.Finance.Initialize()
         Me.Redraw(False)
         Me.fScene.PlayScene(1)
@@ -644,7 +644,7 @@ Partial Public Class MapView
                 .DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(0, 0, Me.Disp.Width, Me.Disp.Height), GraphicsUnit.Pixel)
                 Painter.DrawStatusBar(cGRA, "")
                 Me.mB港画面_描画_区画(cGRA)
-                Painter.DrawIslandPanel(cGRA, Painter.CompanyState.CurrentIsland, bZEROPT, bZEROPY, "")
+                Painter.DrawIslandPanel(cGRA, Painter.CompanyState.Rank, bZEROPT, bZEROPY, "")
             End With
         End Using
 
@@ -671,8 +671,8 @@ Partial Public Class MapView
         Dim bLOOP As Integer
         For bLOOP = 0 To Me.cpFleet.Count - 1
             ' Tile indices are 1-based. Squares with no tile are left showing the background.
-            If Painter.WorldState.HasSlot(Painter.CompanyState.CurrentIsland, bLOOP + 1) Then
-                Painter.DrawTile(cg, Painter.CompanyState.CurrentIsland, bLOOP + 1, Me.cpFleet(bLOOP), "埠頭", 0)
+            If Painter.WorldState.HasSlot(Painter.CompanyState.Rank, bLOOP + 1) Then
+                Painter.DrawTile(cg, Painter.CompanyState.Rank, bLOOP + 1, Me.cpFleet(bLOOP), "埠頭", 0)
             End If
         Next
     End Sub
@@ -710,11 +710,11 @@ Partial Public Class MapView
             ' Redraws only when the pointer moves to a different tile, so moving within one square
             ' does no work.
             If bSelectedShip <> i Then
-                If Painter.WorldState.HasSlot(Painter.CompanyState.CurrentIsland, i) = True Then
+                If Painter.WorldState.HasSlot(Painter.CompanyState.Rank, i) = True Then
                     '//消去して
                     Me.mA港画面_霧解除()
                     '//借りて
-                    cbi = Painter.WorldState.BuildAvailableActions(Painter.CompanyState.CurrentIsland, i)
+                    cbi = Painter.WorldState.BuildAvailableActions(Painter.CompanyState.Rank, i)
                     '//描画
                     If cbi.Count > 0 Then
                         mA港画面_アイテム描画(cbi, i)
@@ -733,7 +733,7 @@ Partial Public Class MapView
                             '//出力元
                             cGRA.DrawImage(cACT, 0, 0, New Rectangle(.Left, .Top, .Width, .Height), GraphicsUnit.Pixel)
                             cACT.Dispose()
-                            Painter.DrawTileInfo(cGRA, Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, bSelectedShip), 0, 0)
+                            Painter.DrawTileInfo(cGRA, Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, bSelectedShip), 0, 0)
                         End Using
                         .Refresh()
                         .Visible = True
@@ -916,8 +916,8 @@ Partial Public Class MapView
     Private Sub fBank_Dismissed() Handles fBank.Dismissed
         ' The bank story scene plays only once because the flag is set before the scene starts.
         ' Redraw is skipped here, since fScene_Finished redraws when the scene ends.
-        If Painter.CompanyState.IsStoryMode AndAlso Not Painter.CompanyState.BankScenePlayed Then
-            Painter.CompanyState.BankScenePlayed = True
+        If Painter.CompanyState.HasPaidOffDebt AndAlso Not Painter.CompanyState.IsUnlockedLate Then
+            Painter.CompanyState.IsUnlockedLate = True
             Me.fScene.PlayScene(2)
         Else
             Me.Redraw(False)

@@ -162,13 +162,13 @@ Public Class MarketForm
                     fd1 = CType(shopGoods("ID" & CType(.ShopIndex, String)), CounterGroup)
                     Money = Money + .Quantity * fd1.Value5
                     ' The current port is stored with the loaded cargo.
-                    Painter.FleetState.LoadCargo(.ShipId, .SlotNo, .ItemCode, .Quantity, Painter.CompanyState.CurrentPort, 0)
+                    Painter.FleetState.AssignCrew(.ShipId, .SlotNo, .ItemCode, .Quantity, Painter.CompanyState.Rank, 0)
                     Painter.WorldState.SubtractSlotValue(.GoodsId, .Quantity)
                 End If
             End With
         Next
 
-        Painter.CompanyState.SpendMoney(Money, True)
+        Painter.CompanyState.RemoveGold(Money, True)
         ShowConfirm("購入金額は" & CType(Money, String) & "Jでした", False)
     End Sub
 
@@ -200,7 +200,7 @@ Public Class MarketForm
             End With
         Next
 
-        If Money <= Painter.CompanyState.Funds Then
+        If Money <= Painter.CompanyState.Gold Then
             ' ItemCount is checked as well as Money, so goods priced at 0J can still be
             ' bought.
             If Money > 0 OrElse ItemCount > 0 Then AnyEnabled = True
@@ -246,7 +246,7 @@ Public Class MarketForm
 
                 If .SellCount > 0 Then
 
-                    pers = Painter.IslandCatalog.GetItem(.ItemCode)
+                    pers = Painter.IslandCatalog.FindEnemy(.ItemCode)
                     ItemCount = ItemCount + .SellCount
                     ' Wisdom is the per-unit weight here; the stock card shows it with "Kg".
                     ' WeightSum is added to the port's sold weight, which is the same total
@@ -257,7 +257,7 @@ Public Class MarketForm
                     ' Sold cargo is unloaded before any money is added. RecordSale fills
                     ' PersonListSelect with level gains and PersonListCantSell with entries
                     ' for the report.
-                    Painter.FleetState.UnloadCargo(.ShipId, .SlotNo, .SellCount)
+                    Painter.FleetState.ReleaseCrewCount(.ShipId, .SlotNo, .SellCount)
                     Painter.WorldState.ApplyRankRewards(.ItemCode, .SellCount, PersonListSelect, PersonListCantSell)
 
                 End If
@@ -267,7 +267,7 @@ Public Class MarketForm
         Settle = New Collection
         ' The bonus is tried only while SaleBonusUsed is clear, the ailment is absent, and the
         ' seeded roll from 1 to 100 is 15 or less.
-        If Not Painter.WorldState.IsActive AndAlso Not Painter.Finance.HasAilment(1, GameLabels.StatusAilment.交渉術) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeed()) <= 15 Then
+        If Not Painter.WorldState.IsActive AndAlso Not Painter.Finance.HasAilment(1, GameLabels.StatusAilment.交渉術) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal()) <= 15 Then
             ' For example, a 1000J sale becomes 1200J. CInt rounds half to even, so 1003J
             ' times 1.2, which is 1203.6, becomes 1204J.
             Money = CInt(Money * 1.2)
@@ -292,9 +292,9 @@ Public Class MarketForm
                             ' Levels are read after RecordSale, so the text shows the level
                             ' reached. 名声 is shown as a plain value and every other kind with
                             ' "Lv".
-                            txt = Painter.Labels.TagKindLabel(kind) & "が" & CType(Painter.CompanyState.GetTagLevel(kind), String) & "になった(+" & CType(.SecondTotal, String) & ")"
+                            txt = Painter.Labels.TagKindLabel(kind) & "が" & CType(Painter.CompanyState.GetCapacity(kind), String) & "になった(+" & CType(.SecondTotal, String) & ")"
                         Case Else
-                            txt = Painter.Labels.TagKindLabel(kind) & "がLv" & CType(Painter.CompanyState.GetTagLevel(kind), String) & "になった(+" & CType(.SecondTotal, String) & ")"
+                            txt = Painter.Labels.TagKindLabel(kind) & "がLv" & CType(Painter.CompanyState.GetCapacity(kind), String) & "になった(+" & CType(.SecondTotal, String) & ")"
                     End Select
                     fg4 = New TextLine(txt, 0, 0, 300, 20)
                     Settle.Add(fg4)
@@ -304,13 +304,13 @@ Public Class MarketForm
 
         ' The credited amount already includes any bonus, and the lifetime and report totals
         ' use that same amount.
-        Painter.CompanyState.AddMoney(Money, True)
-        Painter.WorldState.SetFacilityLevel(Painter.CompanyState.CurrentPort, WeightSum)
-        Painter.CompanyState.AddLifetimeStat(GameLabels.LifetimeStat.売却額, Money)
-        Painter.CompanyState.AddReportMetric(GameLabels.ReportMetric.売却額, Money)
-        Painter.CompanyState.AddReportMetric(GameLabels.ReportMetric.売却重量, WeightSum)
-        Painter.CompanyState.AddReportMetric(GameLabels.ReportMetric.売却数, ItemCount)
-        Painter.FleetState.RefreshCargo()
+        Painter.CompanyState.AddGold(Money, True)
+        Painter.WorldState.SetFacilityLevel(Painter.CompanyState.Rank, WeightSum)
+        Painter.CompanyState.SetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales, Money)
+        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.売却額, Money)
+        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.売却重量, WeightSum)
+        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.売却数, ItemCount)
+        Painter.FleetState.BuildFleetTable()
 
         Honin = New Collection
         ' The right-hand column of the popup comes from the entries RecordSale could not
@@ -338,7 +338,7 @@ Public Class MarketForm
 
         MoneySum = 0
         '今回のアイテム売却重量
-        fg2 = Painter.WorldState.GetCounters(Painter.CompanyState.CurrentPort)
+        fg2 = Painter.WorldState.GetCounters(Painter.CompanyState.Rank)
 
         Dim pc As StockEntry
         Dim pers As ProfileRecord
@@ -348,7 +348,7 @@ Public Class MarketForm
             With pc
                 If .SellCount > 0 Then
 
-                    pers = Painter.IslandCatalog.GetItem(.ItemCode)
+                    pers = Painter.IslandCatalog.FindEnemy(.ItemCode)
 
 
                     WeightSum = WeightSum + pers.Wisdom * .SellCount
@@ -395,7 +395,7 @@ Public Class MarketForm
         Try
             Dim fg1 As CounterGroup = CType(shopGoods("ID" & CType(No, String)), CounterGroup)
             Dim Ward As New Collection
-            Dim pers As ProfileRecord = Painter.IslandCatalog.GetItem(fg1.Value3)
+            Dim pers As ProfileRecord = Painter.IslandCatalog.FindEnemy(fg1.Value3)
 
             Call Painter.AddMenuEntry(Ward, CType(fg1.Value5, String) & "J", "")
             ' The remaining count, Value4 minus Value6, drops as units are placed in slots,
@@ -446,7 +446,7 @@ Public Class MarketForm
 
             fg1 = CType(persons("ID" & CType(NUM, String)), StockEntry)
 
-            pers = Painter.IslandCatalog.GetItem(fg1.ItemCode)
+            pers = Painter.IslandCatalog.FindEnemy(fg1.ItemCode)
 
 
             gr.DrawImage(Painter.ImageStore.GetBitmap("商店街"), MemberImg(NUM).X, MemberImg(NUM).Y, New Rectangle(MemberImg(NUM).X, MemberImg(NUM).Y, 100, 100), GraphicsUnit.Pixel)
@@ -507,7 +507,7 @@ Public Class MarketForm
 
                 Try
 
-                    Dim fg1 As CounterBlock = Painter.FleetState.GetShip(fg2.ShipId)
+                    Dim fg1 As CounterBlock = Painter.FleetState.GetVessel(fg2.ShipId)
 
                     Painter.DrawShipCard(gr, fg2.ShipId, 20, 150, fg2.SlotNo, "", Nothing, 0, Nothing)
 
@@ -527,7 +527,7 @@ Public Class MarketForm
     Private Sub CallDispCargoSlots(ByRef gr As Graphics, ByVal NUM As Integer)
 
         Dim TopPosition As Integer
-        TopPosition = Painter.FleetState.GetShipOrder(NUM)
+        TopPosition = Painter.FleetState.GetVesselOrder(NUM)
         ' GetShipOrder is 1-based, and each card is 210 px apart. For example, order 3 gives x
         ' = 40 + 420 = 460.
         Dim Xpos As Integer = 40 + (210 * (TopPosition - 1))
@@ -589,11 +589,11 @@ Public Class MarketForm
         If buyMode = True Then
             ' The slot row y of 430 matches the y at which CallDispCargoSlots redraws the
             ' cards.
-            GoodsPopImg = Painter.FleetState.GetCargoSlots(430)
+            GoodsPopImg = Painter.FleetState.BuildRecruitmentOffers(430)
             shopGoods = Painter.WorldState.BuildCurrentOffers()
             Me.lbAllSell.Visible = False
         Else
-            persons = Painter.FleetState.GetSellableStock()
+            persons = Painter.FleetState.CollectCrewEntries()
             Me.lbAllSell.Visible = True
 
         End If
@@ -611,7 +611,7 @@ Public Class MarketForm
 
                 Dim gb1 As Collection
 
-                gb1 = Painter.FleetState.GetShips()
+                gb1 = Painter.FleetState.GetVessels()
 
                 Dim gb2 As CounterBlock
 
@@ -896,7 +896,7 @@ Public Class MarketForm
 
                     Dim gc As Cursor
                     Dim ic As Icon
-                    Dim gv As ProfileRecord = Painter.IslandCatalog.GetItem(fd3.Value3)
+                    Dim gv As ProfileRecord = Painter.IslandCatalog.FindEnemy(fd3.Value3)
 
                     ' selectBox is left unchanged while dragging. MouseMove skips hit-testing
                     ' then, so MouseUp still finds the dragged goods through it.
@@ -991,7 +991,7 @@ Public Class MarketForm
 
                 Dim txt As String = Painter.WorldState.FormatTurnCode(selectGoods)
                 Dim fg2 As CounterGroup = CType(shopGoods("ID" & CType(Me.selectBox, String)), CounterGroup)
-                Dim pers As ProfileRecord = Painter.IslandCatalog.GetItem(fg2.Value3)
+                Dim pers As ProfileRecord = Painter.IslandCatalog.FindEnemy(fg2.Value3)
 
                 Dim cr As Cursor
 
@@ -1093,7 +1093,7 @@ Public Class MarketForm
                     gb2 = CType(Me.GoodsPopImg("ID" & CType(Me.selectPos, String)), CrewSlot)
 
                     fg5 = CType(gb2.Kind, GameLabels.RoomType)
-                    pers = Painter.IslandCatalog.GetItem(fg2.Value3)
+                    pers = Painter.IslandCatalog.FindEnemy(fg2.Value3)
 
                     ' A 商品 slot does not take goods whose Morale is 100.
                     If fg5 = GameLabels.RoomType.商品 AndAlso pers.Morale = 100 Then
@@ -1189,7 +1189,7 @@ Public Class MarketForm
                 Next
 
                 Dim gb3 As Collection
-                gb3 = Painter.FleetState.GetShips()
+                gb3 = Painter.FleetState.GetVessels()
 
                 For Each gb2 As CounterBlock In gb3
                     Call CallDispCargoSlots(gr, gb2.HitPoints)

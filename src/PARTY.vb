@@ -166,6 +166,11 @@ Partial Public Class TripleStats
     Public Sub New(ByRef key As String)
         InitializeFields(key)
     End Sub
+    Private Sub InitializeFields(ByRef key As String)
+        firstValue = New ProtectedLong(key, 0, "")
+        secondValue = New ProtectedLong(key, 0, "")
+        thirdValue = New ProtectedLong(key, 0, "")
+    End Sub
 End Class
 ''' <summary>
 ''' Six protected numbers with no text form; all start at 0 with one shared key.
@@ -347,7 +352,7 @@ Public Class MixedStats
         InitializeFields(key)
     End Sub
 End Class
-Partial Public Class PairFlagStats
+Partial Public Class Route
     ''' <summary>
     ''' Stores the flag as a number so it can share the protected storage and the semicolon layout.
     ''' </summary>
@@ -392,6 +397,10 @@ Partial Public Class PairFlagStats
         parts = text.Split(";")
         If UBound(parts) >= 0 Then primaryValue.SetValue(CInt(parts(0)))
         If UBound(parts) >= 1 Then enabledValue.SetValue(CInt(parts(1)))
+    End Sub
+    Private Sub InitializeFields(ByRef key As String)
+        primaryValue = New ProtectedLong(key, 0, "")
+        enabledValue = New ProtectedLong(key, 0, "")
     End Sub
 End Class
 ''' <summary>
@@ -474,6 +483,13 @@ Partial Public Class FiveFieldRow
             Return fifthValue.GetValue
         End Get
     End Property
+    Private Sub InitializeFields(ByRef key As String)
+        firstValue = New ProtectedLong(key, 0, "")
+        secondValue = New ProtectedLong(key, 0, "")
+        thirdValue = New ProtectedLong(key, 0, "")
+        fourthValue = New ProtectedLong(key, 0, "")
+        fifthValue = New ProtectedLong(key, 0, "")
+    End Sub
 End Class
 ''' <summary>
 ''' A read-only table row loaded from four comma-separated numbers; values can change only through
@@ -569,6 +585,13 @@ Partial Public Class FiveFieldRecord
             Return fifthValue.GetValue
         End Get
     End Property
+    Private Sub InitializeFields(ByRef key As String)
+        firstValue = New ProtectedLong(key, 0, "")
+        secondValue = New ProtectedLong(key, 0, "")
+        thirdValue = New ProtectedLong(key, 0, "")
+        fourthValue = New ProtectedLong(key, 0, "")
+        fifthValue = New ProtectedLong(key, 0, "")
+    End Sub
 End Class
 Partial Public Class PairFieldRow
     Private firstValue As ProtectedLong
@@ -591,6 +614,10 @@ Partial Public Class PairFieldRow
             Return secondValue.GetValue
         End Get
     End Property
+    Private Sub InitializeFields(ByRef key As String)
+        firstValue = New ProtectedLong(key, 0, "")
+        secondValue = New ProtectedLong(key, 0, "")
+    End Sub
 End Class
 Partial Public Class TripleTotals
     Private firstValue As ProtectedLong
@@ -622,5 +649,10 @@ Partial Public Class TripleTotals
     End Property
     Public Sub New(ByRef key As String)
         InitializeFields(key)
+    End Sub
+    Private Sub InitializeFields(ByRef key As String)
+        firstValue = New ProtectedLong(key, 0, "")
+        secondValue = New ProtectedLong(key, 0, "")
+        thirdValue = New ProtectedLong(key, 0, "")
     End Sub
 End Class

@@ -1323,7 +1323,7 @@ Module Painter
                 Dim requested As GameLabels.FacilityAction = CType(.Attribute03, GameLabels.FacilityAction)
                 ' For an upgrade job, the effect is looked up for the level the facility will
                 ' reach, not its current one.
-                If requested = GameLabels.FacilityAction.Upgrade Then
+                If requested = GameLabels.FacilityAction.Renovation Then
                     level += 1
                 End If
                 Dim effect As Integer = WorldState.GetImprovementEffect(targetSlot.Value5, level, .Attribute03)
@@ -1332,13 +1332,13 @@ Module Painter
                 effect = CInt(Fix((effect / 100.0) * .Attribute10))
 
                 Select Case action
-                    Case GameLabels.FacilityAction.Appease
+                    Case GameLabels.FacilityAction.ComplaintResolution
                         text = text & "の不満解消(" & effect & ")"
-                    Case GameLabels.FacilityAction.Manage
+                    Case GameLabels.FacilityAction.Management
                         text = text & "の経営(" & effect & ")"
-                    Case GameLabels.FacilityAction.Upgrade
+                    Case GameLabels.FacilityAction.Renovation
                         text = text & "の改修(" & effect & ")"
-                    Case GameLabels.FacilityAction.Repair
+                    Case GameLabels.FacilityAction.Restoration
                         text = text & "の修復(" & effect & ")"
                 End Select
 
@@ -1356,12 +1356,12 @@ Module Painter
     End Sub
 
     ''' <summary>
-    ''' The optional detail string is stored in hyh next to the menu label.
+    ''' The optional detail string is stored in Detail next to the menu label.
     ''' </summary>
     Public Sub AddMenuEntry(ByRef entries As Collection, ByVal text As String, Optional ByVal detail As String = "")
         Dim entry As New LabelHolder
         With entry
-            .hyh = detail
+            .Detail = detail
             .Label = text
         End With
         entries.Add(entry)

@@ -8,18 +8,18 @@ Public Class PortProduction : Inherits ChoiceOverlay
 
     Private Sub SetFacilityInfo(ByVal id As Integer)
         If 0 < id Then
-            Dim fa As ExtendedCounters = Painter.WorldState.GetFacility(id)
+            Dim fa As ExtendedCounters = Painter.WorldState.FindSlot(id)
             With fa
-                Dim tr As ProfileRecord = Painter.IslandCatalog.GetTrade(.Value8)
+                Dim tr As ProfileRecord = Painter.IslandCatalog.FindEnemy(.Value8)
                 Me.lbTrade.Text = "生産交易品　" & tr.Label
                 Me.lbTrade.Visible = True
                 For i1 As Integer = 0 To 2
-                    Dim id2 As Integer = Painter.WorldState.GetMaterialId(tr.RecordId, i1)
+                    Dim id2 As Integer = Painter.WorldState.GetIngredientAt(tr.RecordId, i1)
                     If 0 < id2 Then
                         Me.lbMaterial(i1).Visible = True
-                        Dim s As String = "原料" & CStr(i1 + 1) & " " & Painter.WorldState.GetTradeName(id2)
+                        Dim s As String = "原料" & CStr(i1 + 1) & " " & Painter.WorldState.GetItemName(id2)
                         If 0 < fa(i1) Then
-                            s &= Painter.WorldState.FormatMoney(fa(i1))
+                            s &= Painter.WorldState.GetSlotDisplayName(fa(i1))
                         Else
                             s &= " 市場で調達"
                         End If
@@ -35,7 +35,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
                 Next
                 Me.lbSend.Visible = True
                 If 0 < .Value15 Then
-                    Me.lbSend.Text = "輸送 " & Painter.WorldState.FormatMoney(.Value15)
+                    Me.lbSend.Text = "輸送 " & Painter.WorldState.GetSlotDisplayName(.Value15)
                 Else
                     Me.lbSend.Text = "輸送 なし"
                 End If
@@ -67,9 +67,9 @@ Public Class PortProduction : Inherits ChoiceOverlay
         Me.cList.Visible = False
 
         'スクロール処理
-        Dim ar As ArrayList = Painter.WorldState.GetFacilityList(Painter.CompanyState.HomeArea, control)
+        Dim ar As ArrayList = Painter.WorldState.GetShipmentRows(Painter.CompanyState.Rank, control)
         If 0 < ar.Count Then
-            Me.cList.LoadGrid(Painter.LocalText.GetHeaders("変更命令"), ar, True)
+            Me.cList.LoadGrid(Painter.LocalText.GetGroupHeaders("変更命令"), ar, True)
             Me.cList.Visible = True
         End If
 
@@ -99,7 +99,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
         End With
         Me.DisplayBox.Controls.Add(Me.cList)
 
-        Dim labelHeight As Integer = 60 + Painter.LocalText.GetHeaderWidth("変更命令")
+        Dim labelHeight As Integer = 60 + Painter.LocalText.SumWidth("変更命令")
         Dim itemX As Integer = 400
         Dim itemY As Integer = 55
         Dim w As Integer = 22
@@ -155,21 +155,21 @@ Public Class PortProduction : Inherits ChoiceOverlay
     ''' </summary>
     Private Sub SelectMaterial(sender As Object, e As MouseEventArgs)
         Dim index As Integer = CInt(CType(sender, PictureBox).Tag)
-        Dim trade As ExtendedCounters = Painter.WorldState.GetFacility(selectedItem)
-        Dim ar As ArrayList = Painter.WorldState.GetMaterialSources(trade.Value8, index, trade(index), trade.Value2, Painter.CompanyState.HomeArea, 0)
+        Dim trade As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
+        Dim ar As ArrayList = Painter.WorldState.GetIngredientSourceRows(trade.Value8, index, trade(index), trade.Value2, Painter.CompanyState.Rank, 0)
         If 0 < ar.Count Then
             Dim selected As Integer = 0
             If PromptSelection("輸送してもらう自社物件を選択してください", ar, "原料輸送", selected, Nothing, "") = True Then
                 Dim money As Integer = 0
                 If selected <> "0" Then
-                    Dim fa As ExtendedCounters = Painter.WorldState.GetFacility(selected)
-                    money = Painter.WorldState.GetSendMoney(trade.Value2, fa.Value2)
-                    If fa.Value2 = Painter.CompanyState.HomeArea Then money = 0
+                    Dim fa As ExtendedCounters = Painter.WorldState.FindSlot(selected)
+                    money = Painter.WorldState.GetTransportCost(trade.Value2, fa.Value2)
+                    If fa.Value2 = Painter.CompanyState.Rank Then money = 0
                 End If
-                If Painter.CompanyState.Money >= money Then
-                    Call Painter.WorldState.SetSendMaterial(selectedItem, index, selected)
+                If Painter.CompanyState.Gold >= money Then
+                    Call Painter.WorldState.AssignSlot(selectedItem, index, selected)
                     If money > 0 Then
-                        Painter.CompanyState.AddMoney(money, True)
+                        Painter.CompanyState.RemoveGold(money, True)
                     End If
                     Call PromptYesNo("", False)
                     Call SetImage(selectedItem)
@@ -186,15 +186,15 @@ Public Class PortProduction : Inherits ChoiceOverlay
     ''' 生産品を選択する
     ''' </summary>
     Private Sub SelectTrade(ByVal sender As Object, ByVal e As MouseEventArgs) Handles lbTrade.MouseClick
-        Dim fa As ExtendedCounters = Painter.WorldState.GetFacility(selectedItem)
-        Dim money As Integer = Painter.WorldState.GetSendMoney(Painter.CompanyState.HomeArea, fa.Value2)
-        If Painter.CompanyState.Money >= money Then
-            Dim ar As ArrayList = Painter.WorldState.GetProducibleTrades(selectedItem, Painter.CompanyState.HomeArea)
+        Dim fa As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
+        Dim money As Integer = Painter.WorldState.GetFeeEstimate(Painter.CompanyState.Rank, fa.Value2)
+        If Painter.CompanyState.Gold >= money Then
+            Dim ar As ArrayList = Painter.WorldState.GetCandidateRows(selectedItem, Painter.CompanyState.Rank)
             If 0 < ar.Count Then
                 Dim selected As Integer = 0
                 If PromptSelection("生産する交易品を選択してください", ar, "生産交易品", selected, Nothing, "") = True Then
-                    Call Painter.WorldState.SetProduceItem(selectedItem, selected)
-                    Call Painter.CompanyState.AddMoney(money, True)
+                    Call Painter.WorldState.ChangeShipmentProduct(selectedItem, selected)
+                    Call Painter.CompanyState.RemoveGold(money, True)
                     Call PromptYesNo("", False)
                     Call SetImage(selectedItem)
                 End If
@@ -232,21 +232,21 @@ Public Class PortProduction : Inherits ChoiceOverlay
     ''' アイテムを送る
     ''' </summary>
     Private Sub SendTrade(sender As Object, e As MouseEventArgs) Handles lbSend.MouseClick
-        Dim trade As ExtendedCounters = Painter.WorldState.GetFacility(selectedItem)
-        Dim ar As ArrayList = Painter.WorldState.GetSendTargets(trade.Value8, selectedItem, trade.Value2, Painter.CompanyState.HomeArea)
+        Dim trade As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
+        Dim ar As ArrayList = Painter.WorldState.GetTransportRows(trade.Value8, selectedItem, trade.Value2, Painter.CompanyState.Rank)
         If 0 < ar.Count Then
             Dim selected As Integer = 0
             If PromptSelection("輸送する建物を選択してください", ar, "輸送交易品", selected, Nothing, "") = True Then
                 Dim money As Integer = 0
                 If selected <> "0" Then
-                    Dim fa As ExtendedCounters = Painter.WorldState.GetFacility(selected)
-                    money = Painter.WorldState.GetSendMoney(trade.Value2, fa.Value2)
-                    If fa.Value2 = Painter.CompanyState.HomeArea Then money = 0
+                    Dim fa As ExtendedCounters = Painter.WorldState.FindSlot(selected)
+                    money = Painter.WorldState.GetTransportCost(trade.Value2, fa.Value2)
+                    If fa.Value2 = Painter.CompanyState.Rank Then money = 0
                 End If
-                If Painter.CompanyState.Money >= money Then
-                    Call Painter.WorldState.SetSendTrade(selectedItem, selected)
+                If Painter.CompanyState.Gold >= money Then
+                    Call Painter.WorldState.SetShipmentTarget(selectedItem, selected)
                     If money > 0 Then
-                        Painter.CompanyState.AddMoney(money, True)
+                        Painter.CompanyState.RemoveGold(money, True)
                     End If
                     Call PromptYesNo("", False)
                     Call SetImage(selectedItem)

@@ -7,9 +7,9 @@ Partial Public Class PortRequests : Inherits ChoiceOverlay
         Me.cList.Visible = False
 
         'スクロール処理
-        Dim ar As ArrayList = Painter.WorldState.GetRequestList()
+        Dim ar As ArrayList = Painter.WorldState.BuildRequestRows()
         If 0 < ar.Count Then
-            Me.cList.LoadGrid(Painter.LocalText.GetHeaders("依頼リスト"), ar, True)
+            Me.cList.LoadGrid(Painter.LocalText.GetGroupHeaders("依頼リスト"), ar, True)
             Me.cList.Visible = True
         End If
     End Sub
@@ -42,15 +42,15 @@ Partial Public Class PortRequests : Inherits ChoiceOverlay
         Dim desireMaterial As Integer = 0
         Dim margin As Integer = 0
         If CInt(Me.cList.GetCellTextByHeader(item, "IsFix")) = 1 Then
-            Dim fa As EventRecord = Painter.IslandCatalog.GetEvent(id)
-            Dim f2 As ExtendedCounters = Painter.WorldState.GetFacility(fa.StartDay)
+            Dim fa As EventRecord = Painter.IslandCatalog.FindMount(id)
+            Dim f2 As ExtendedCounters = Painter.WorldState.FindSlot(fa.StartDay)
             desireMaterial = f2.Value2
         Else
-            desireMaterial = Painter.WorldState.GetDesireMaterial(id)
-            margin = Painter.WorldState.GetDesireMargin(id)
+            desireMaterial = Painter.WorldState.GetOfferLevel(id)
+            margin = Painter.WorldState.GetOfferCost(id)
         End If
         Using g As Graphics = Graphics.FromImage(Me.DisplayBox.Image)
-            Call Painter.DrawMiniMap(g, Painter.LocalText.GetHeaderWidth("依頼リスト") + 60, 55, Painter.CompanyState.HomeArea, desireMaterial, "埠頭", margin)
+            Call Painter.DrawMiniMap(g, Painter.LocalText.SumWidth("依頼リスト") + 60, 55, Painter.CompanyState.Rank, desireMaterial, "埠頭", margin)
         End Using
         Call Me.DisplayBox.Refresh()
     End Sub

@@ -4,10 +4,10 @@ Partial Public Class ProxyGatherPanel
     Private WithEvents cList As GraphicalGrid
     Private mTargetId As Integer
     Public Sub ShowProxyList()
-        Dim slist As ArrayList = Painter.Expedition.GetProxyCandidates()
+        Dim slist As ArrayList = Painter.Expedition.BuildMaterialRecipes()
         ' With no candidates the grid keeps whatever visibility it already had.
         If slist.Count > 0 Then
-            cList.LoadGrid(Painter.LocalText.GetHeaders("代行リスト"), slist, True)
+            cList.LoadGrid(Painter.LocalText.GetGroupHeaders("代行リスト"), slist, True)
             cList.Visible = True
         End If
     End Sub

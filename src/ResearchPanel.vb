@@ -46,7 +46,7 @@ Partial Public Class ResearchPanel
         '必要行動力
         Dim pmCommandCopst As TextLine
         pmCommandCopst = New TextLine("必要行動力　value", intCommand, intLeft, intTop + (20), rct.Width, 20)
-        If intCommand > Painter.CompanyState.ign Then
+        If intCommand > Painter.CompanyState.Energy Then
             pmCommandCopst.ValueColorHex = "ff0000"
             blExecute = False
         End If
@@ -58,7 +58,7 @@ Partial Public Class ResearchPanel
         '必要金額
         Dim pmBudget As TextLine
         pmBudget = New TextLine("必要金額　valueJ", intBudget, intLeft, intTop + (20 * 3), rct.Width, 20)
-        If intBudget > Painter.CompanyState.igt Then
+        If intBudget > Painter.CompanyState.Gold Then
             pmBudget.ValueColorHex = "ff0000"
             blExecute = False
         End If
@@ -72,7 +72,7 @@ Partial Public Class ResearchPanel
                 pcCol.Add(pmRos)
             ElseIf intBuildingCategory = GameLabels.ProjectKind.工業所 Then
                 '工業の場合は、生産するアイテムの情報を見る
-                Dim gsItem As ShopRecord = Painter.IslandCatalog.bvg(intManufacture)
+                Dim gsItem As ShopRecord = Painter.IslandCatalog.FindCutscene(intManufacture)
                 Dim pmNeedRosValue As TextLine
                 pmNeedRosValue = New TextLine("必要な研究値 value / " & gsItem.RestockTime, intStr, intLeft, intTop + (20 * 4), rct.Width, 20)
                 If gsItem.RestockTime > intStr Then pmNeedRosValue.ValueColorHex = "ff0000"
@@ -127,9 +127,9 @@ Partial Public Class ResearchPanel
     ''' </summary>
     Private Sub manufacture() Handles MyBase.Executed
         '行動力
-        Painter.CompanyState.fde(Painter.Finance.GetSlotBonus(CountSelected()))
+        Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
         'お金
-        Painter.CompanyState.fau(Painter.Finance.CalcFacilityValue(intBuildingCategory, CountSelected(), intManufacture), True)
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcFacilityValue(intBuildingCategory, CountSelected(), intManufacture), True)
 
         Dim pcc As Collection
         Dim pcrs As Collection
@@ -140,11 +140,11 @@ Partial Public Class ResearchPanel
         pcc = New Collection
         For i As Integer = 0 To 11
             If _slotSelected(i) = True Then
-                Dim buildData As CharacterRecord = Painter.IslandCatalog.buu(_slotIds(i))
+                Dim buildData As CharacterRecord = Painter.IslandCatalog.FindDialog(_slotIds(i))
                 Dim buildingCategory As GameLabels.Perk = CType(buildData.Stat19, GameLabels.Perk)
                 If buildingCategory = GameLabels.Perk.大学 Then
                     'バフ発動
-                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.fcz() + Painter.CompanyState.ign) <= 15 Then
+                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) <= 15 Then
                         intBaseScore = CInt(intBaseScore * 1.2)
                         pcc.Add(New TextLine(buildData.Label & "の" & Painter.Labels.PerkLabel(CType(buildData.Stat19, GameLabels.Perk)) & "が発動", 0, 0, 300, 20))
                     End If
@@ -156,15 +156,15 @@ Partial Public Class ResearchPanel
         '対象アイテムを生産する
         If blBuildingMode = True Then
             '研究職
-            Dim earning As Integer = Painter.CompanyState.fbf(21)
+            Dim earning As Integer = Painter.CompanyState.GetCapacity(21)
             If earning > 0 Then
                 intBaseScore = CInt(intBaseScore + Fix((intBaseScore / 100) * (earning * 6)))
             End If
             Painter.Finance.ProgressResearch(intManufacture, intBaseScore, pcc)
-            Painter.CompanyState.faf(1)
+            Painter.CompanyState.AddFame(1)
         Else
             Painter.Finance.CraftItemBatch(intManufacture, intBaseScore, pcc)
-            Painter.CompanyState.faf(1)
+            Painter.CompanyState.AddFame(1)
         End If
 
         'イベントの実行

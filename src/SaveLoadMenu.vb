@@ -65,13 +65,13 @@ Public Class SaveLoadMenu
         ' comma inside a part, leaves the current state untouched.
         myParts = myBaseText.Split(","c)
         If UBound(myParts) = 4 Then
-            Painter.CompanyState.Restore(myParts(0))
-            Painter.WorldState.Restore(myParts(1))
+            Painter.CompanyState.LoadSaveData(myParts(0))
+            Painter.WorldState.Deserialize(myParts(1))
             Painter.Finance.Restore(myParts(2))
-            Painter.FleetState.Restore(myParts(3))
-            Painter.Expedition.Restore(myParts(4))
+            Painter.FleetState.DeserializeState(myParts(3))
+            Painter.Expedition.Deserialize(myParts(4))
             ' Called only after all five parts are restored.
-            Painter.CompanyState.ApplyLoadedData()
+            Painter.CompanyState.ResetSessionTimer()
         End If
     End Sub
 
@@ -85,12 +85,12 @@ Public Class SaveLoadMenu
         Dim myBaseText As String
         Dim 保存先のフォルダ As String = Application.StartupPath & "\Save\krpe3_" & argDataName & ".sav"
 
-        myHeader = System.Text.Encoding.Unicode.GetBytes(Painter.CompanyState.SaveHeader())
+        myHeader = System.Text.Encoding.Unicode.GetBytes(Painter.CompanyState.ToSummaryString())
         ReDim myParts(4)
-        myParts(0) = Painter.CompanyState.Serialize()
+        myParts(0) = Painter.CompanyState.ToSaveData()
         myParts(1) = Painter.WorldState.Serialize()
         myParts(2) = Painter.Finance.Serialize()
-        myParts(3) = Painter.FleetState.Serialize()
+        myParts(3) = Painter.FleetState.SerializeState()
         myParts(4) = Painter.Expedition.Serialize()
         myBaseText = String.Join(",", myParts)
         myBody = System.Text.Encoding.Unicode.GetBytes(myBaseText)
@@ -101,6 +101,7 @@ Public Class SaveLoadMenu
         CommonUtils.MoveMemory(myFileData(0), myHeader(0), myHeader.Length)
         CommonUtils.MoveMemory(myFileData(150), myCipher(0), UBound(myCipher) + 1)
         ' The old file is removed first, so the slot is replaced whole.
+        Painter.Items.CreateDirectory(Application.StartupPath & "\Save")
         Painter.Items.DeleteFile(保存先のフォルダ)
         Painter.Items.WriteAllBytes(保存先のフォルダ, myFileData)
     End Sub
@@ -281,10 +282,10 @@ Public Class SaveLoadMenu
                 Dim myDefaultData As String() = myBaseText.Split("\"c)
                 ' Eleven backslash-separated fields are expected. Fields 0-9 fill columns 2-11.
                 If UBound(myDefaultData) = 10 Then
-                    .SetText(2, Painter.CompanyState.FormatDateText(myDefaultData(0)))
+                    .SetText(2, Painter.CompanyState.FormatDate(myDefaultData(0)))
                     .SetText(3, myDefaultData(1))
                     .SetText(4, myDefaultData(2))
-                    .SetText(5, Painter.WorldState.LocationName(CInt(myDefaultData(3))))
+                    .SetText(5, Painter.WorldState.GetUnitName(CInt(myDefaultData(3))))
                     .SetText(6, myDefaultData(4))
                     .SetText(7, myDefaultData(5))
                     .SetText(8, myDefaultData(6))
@@ -324,7 +325,7 @@ Public Class SaveLoadMenu
         End If
         With cList
             .AllowSorting = False
-            Call .LoadGrid(Painter.LocalText.GetColumns("ゲームデータ"), 現在のページに存在するファイルリスト, True)
+            Call .LoadGrid(Painter.LocalText.GetGroupHeaders("ゲームデータ"), 現在のページに存在するファイルリスト, True)
         End With
 
 

@@ -116,9 +116,9 @@ Partial Public Class ShipyardScreen
                 SetConfirmButtonText("修理する")
 
                 For i = 0 To shipSelected.Count - 1
-                    If Painter.FleetState.ffs(i + 1) Then
-                        Dim s As CounterBlock = Painter.FleetState.ffq(i + 1)
-                        Dim b As RecordEntry = Painter.IslandCatalog.bun(s.Attack)
+                    If Painter.FleetState.HasVesselAtOrder(i + 1) Then
+                        Dim s As CounterBlock = Painter.FleetState.GetVesselByOrder(i + 1)
+                        Dim b As RecordEntry = Painter.IslandCatalog.FindMap(s.Attack)
                         If b.Evade > s.Score Then
                             shipSelected(i) = True
                         End If
@@ -127,14 +127,14 @@ Partial Public Class ShipyardScreen
             Case GameLabels.ActionKind.購入
                 SetConfirmButtonText("購入する")
 
-                Dim sList As ArrayList = Painter.FleetState.ffk(currentPartyId)
+                Dim sList As ArrayList = Painter.FleetState.BuildVesselRows(currentPartyId)
                 If sList.Count > 0 Then
-                    cList.LoadGrid(Painter.LocalText.aih("購入可能船"), sList, True)
+                    cList.LoadGrid(Painter.LocalText.GetGroupHeaders("購入可能船"), sList, True)
                     cList.Visible = True
                     lbMoney.Visible = True
                     lbShipNameChange.Visible = True
-                    money = Painter.FleetState.ffj()
-                    lbMoney.Text = Painter.FleetState.ffh(money)
+                    money = Painter.FleetState.PickUnassignedHarborId()
+                    lbMoney.Text = Painter.FleetState.GetHarborLabel(money)
                 End If
             Case GameLabels.ActionKind.売却
                 SetConfirmButtonText("売却する")
@@ -151,8 +151,8 @@ Partial Public Class ShipyardScreen
         Dim price As Integer = 0
         For i As Integer = 0 To shipSelected.Count - 1
             If shipSelected(i) = True Then
-                Dim s1 As CounterBlock = Painter.FleetState.ffq(i + 1)
-                Dim b1 As RecordEntry = Painter.IslandCatalog.bun(s1.Attack)
+                Dim s1 As CounterBlock = Painter.FleetState.GetVesselByOrder(i + 1)
+                Dim b1 As RecordEntry = Painter.IslandCatalog.FindMap(s1.Attack)
                 price += b1.Evade - s1.Score
             End If
         Next
@@ -296,7 +296,7 @@ Partial Public Class ShipyardScreen
     End Sub
     Private Sub HullPicture_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs)
         Dim i As Integer = DirectCast(sender, PictureBox).Tag
-        Dim sList As ArrayList = Painter.FleetState.fgn(Painter.FleetState.fft(scrollShipIndex + 1), i + 1)
+        Dim sList As ArrayList = Painter.FleetState.BuildModuleRows(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), i + 1)
 
         If sList.Count > 0 Then
             'パーティを選択
@@ -304,17 +304,17 @@ Partial Public Class ShipyardScreen
             If PromptSelection("装備する船アイテムを選択してください", sList, "船アイテム", j, Nothing, "") Then
 
                 '選択されたパーティをセットする
-                Painter.FleetState.fgd(Painter.FleetState.fft(scrollShipIndex + 1), i + 1, j)
+                Painter.FleetState.SetModuleEquipped(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), i + 1, j)
 
-                Painter.FleetState.fgp(Painter.FleetState.fft(scrollShipIndex + 1))
+                Painter.FleetState.RecalculateVesselStats(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1))
                 edk()
             End If
         Else
-            Dim itemId As Integer = Painter.FleetState.fgc(Painter.FleetState.fft(scrollShipIndex + 1), i + 1)
+            Dim itemId As Integer = Painter.FleetState.GetModuleEquipped(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), i + 1)
             If itemId > 0 Then
                 If PromptYesNo("", True) Then
-                    Painter.FleetState.fgd(Painter.FleetState.fft(scrollShipIndex + 1), i + 1, 0)
-                    Painter.FleetState.fgp(Painter.FleetState.fft(scrollShipIndex + 1))
+                    Painter.FleetState.SetModuleEquipped(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), i + 1, 0)
+                    Painter.FleetState.RecalculateVesselStats(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1))
                     edk()
                 End If
             Else
@@ -331,7 +331,7 @@ Partial Public Class ShipyardScreen
 
     Private Sub ShipButton_MouseEnter(ByVal sender As Object, ByVal e As EventArgs)
         Dim i As Integer = DirectCast(sender, PictureBox).Tag
-        Dim s As CounterBlock = Painter.FleetState.ffq(i + 1)
+        Dim s As CounterBlock = Painter.FleetState.GetVesselByOrder(i + 1)
         Using newCanvas As Graphics = Graphics.FromImage(DisplayBox.Image)
             With s
                 Select Case currentAction
@@ -366,8 +366,8 @@ Partial Public Class ShipyardScreen
                 If shipSelected(i) = True Then
                     shipSelected(i) = False
                 Else
-                    Dim s As CounterBlock = Painter.FleetState.ffq(i + 1)
-                    Dim b As RecordEntry = Painter.IslandCatalog.bun(s.Attack)
+                    Dim s As CounterBlock = Painter.FleetState.GetVesselByOrder(i + 1)
+                    Dim b As RecordEntry = Painter.IslandCatalog.FindMap(s.Attack)
                     If b.Evade > s.Score Then
                         shipSelected(i) = True
                     End If
@@ -395,10 +395,10 @@ Partial Public Class ShipyardScreen
                         shipSelected(scrollShipIndex) = False
                     End If
                     shipSelected(i) = True
-                    cabinEntries = Painter.FleetState.feg(Painter.FleetState.fft(i + 1), 210, 55)
+                    cabinEntries = Painter.FleetState.BuildVesselSlots(Painter.FleetState.GetVesselIdAtOrder(i + 1), 210, 55)
                     scrollShipIndex = i
-                    Dim s As CounterBlock = Painter.FleetState.ffq(i + 1)
-                    Dim b As RecordEntry = Painter.IslandCatalog.bun(s.Attack)
+                    Dim s As CounterBlock = Painter.FleetState.GetVesselByOrder(i + 1)
+                    Dim b As RecordEntry = Painter.IslandCatalog.FindMap(s.Attack)
                     For j As Integer = 0 To hullPictures.Count - 1
                         If j < b.Experience Then
                             hullPictures(j).Visible = True
@@ -428,16 +428,16 @@ Partial Public Class ShipyardScreen
 
                 Dim cTotal As Integer = CalcRepairCost()
 
-                If PromptYesNo("船の修理費" & Painter.FleetState.fen(cTotal) & "Jを払いますか?" _
+                If PromptYesNo("船の修理費" & Painter.FleetState.ToCapacityUnits(cTotal) & "Jを払いますか?" _
                          , True) = True Then
 
-                    Painter.CompanyState.fau(Painter.FleetState.fen(cTotal), True)
+                    Painter.CompanyState.RemoveGold(Painter.FleetState.ToCapacityUnits(cTotal), True)
                     '部分的に所持を変更する
                     For i As Integer = 0 To shipSelected.Count - 1
                         If shipSelected(i) = True Then
                             Dim s1 As CounterBlock
-                            s1 = Painter.FleetState.ffq(i + 1)
-                            Painter.FleetState.fem(s1.HitPoints)
+                            s1 = Painter.FleetState.GetVesselByOrder(i + 1)
+                            Painter.FleetState.ResetVesselCargo(s1.HitPoints)
                         End If
                     Next
                     erh()
@@ -448,9 +448,9 @@ Partial Public Class ShipyardScreen
 
                 If cList.IsRowChecked(id) = True Then
                     Dim it As Integer = cList.GetCellTextByHeader(id, "ID")
-                    If Painter.FleetState.ffe(it) Then
-                        Painter.FleetState.ffi(it, money)
-                        PromptYesNo(Painter.FleetState.ffz(it) & "を購入しました", False)
+                    If Painter.FleetState.CanDeployVessel(it) Then
+                        Painter.FleetState.DeployVessel(it, money)
+                        PromptYesNo(Painter.FleetState.GetVesselName(it) & "を購入しました", False)
                         erh()
                     End If
 
@@ -465,13 +465,13 @@ Partial Public Class ShipyardScreen
                     If shipSelected(j) = True Then
 
                         i1 += 1
-                        k += Painter.FleetState.feo(Painter.FleetState.fft(j + 1))
-                        Painter.FleetState.ffn(Painter.FleetState.fft(j + 1), True)
+                        k += Painter.FleetState.CalculateCargoCapacity(Painter.FleetState.GetVesselIdAtOrder(j + 1))
+                        Painter.FleetState.RemoveVessel(Painter.FleetState.GetVesselIdAtOrder(j + 1), True)
 
 
                     End If
                 Next
-                Painter.CompanyState.fat(k, True)
+                Painter.CompanyState.AddGold(k, True)
 
                 PromptYesNo(i1 & "隻を" & k & "Jで売却しました", False)
                 erh()
@@ -480,20 +480,20 @@ Partial Public Class ShipyardScreen
                     '新しい配置データを作成する
                     Dim k As Integer = 0
                     Dim j As Integer = 0
-                    Dim ship As CounterBlock = Painter.FleetState.ffr(Painter.FleetState.fft(scrollShipIndex + 1))
-                    Dim spec As RecordEntry = Painter.IslandCatalog.bun(ship.Attack)
+                    Dim ship As CounterBlock = Painter.FleetState.GetVessel(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1))
+                    Dim spec As RecordEntry = Painter.IslandCatalog.FindMap(ship.Attack)
                     For Each entry As CabinEntry In cabinEntries
                         With entry
                             If .iub > 0 AndAlso .iua <> .iub Then
-                                j += Painter.FleetState.fed(spec.Rank)
-                                k += Painter.FleetState.fep(spec.Rank, .iub)
-                                Painter.FleetState.fef(Painter.FleetState.fft(scrollShipIndex + 1), .iue, .iub)
+                                j += Painter.FleetState.GetPointsForClass(spec.Rank)
+                                k += Painter.FleetState.FindModuleBonus(spec.Rank, .iub)
+                                Painter.FleetState.SetCrewAssignment(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), .iue, .iub)
                             End If
                         End With
                     Next
 
-                    Painter.CompanyState.fau(k, True)
-                    Painter.CompanyState.fao(j)
+                    Painter.CompanyState.RemoveGold(k, True)
+                    Painter.CompanyState.RemoveStockpile(j)
                     Dim s1 As String = "設置費" & k & "Jとハンマー" & j & "個を払いました"
 
 
@@ -523,7 +523,7 @@ Partial Public Class ShipyardScreen
 
                     If fOK Then
 
-                        Dim sList As ArrayList = Painter.FleetState.feh(Painter.FleetState.fft(scrollShipIndex + 1), Me(selectedCabinId), TargetParty(selectedCabinId), selectedCabinId)
+                        Dim sList As ArrayList = Painter.FleetState.BuildModuleChoices(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), Me(selectedCabinId), TargetParty(selectedCabinId), selectedCabinId)
 
                         Dim i As Integer = 0
                         If sList.Count > 0 Then
@@ -575,8 +575,8 @@ Partial Public Class ShipyardScreen
     End Sub
     ''' <summary>所持金を新しく表示する</summary>
     Private Sub lbShipNameChange_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles lbShipNameChange.MouseClick
-        money = Painter.FleetState.ffj()
-        lbMoney.Text = Painter.FleetState.ffh(money)
+        money = Painter.FleetState.PickUnassignedHarborId()
+        lbMoney.Text = Painter.FleetState.GetHarborLabel(money)
     End Sub
 
 #End Region

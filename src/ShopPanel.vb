@@ -82,12 +82,12 @@ Partial Public Class ShopPanel
         End If
         ' 総重量を取得
         Dim sumKg% = 0, sumPrice% = 0
-        Dim counters As ProfileCounters = Painter.WorldState.GetCounters(Painter.CompanyState.igu)
+        Dim counters As ProfileCounters = Painter.WorldState.GetCounters(Painter.CompanyState.Rank)
         For Each tem As StockEntry In Me.entries
             With tem
                 ' Only entries with a discard count above zero add weight and price.
                 If .ivn > 0 Then ' 処分する場合
-                    Dim que As ProfileRecord = Painter.IslandCatalog.buv(.ivk)
+                    Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(.ivk)
                     ' 総重量に追加
                     sumKg += que.Wisdom * .ivn
                     ' 総額
@@ -121,7 +121,7 @@ Partial Public Class ShopPanel
             ' 重量に応じた費用
             .NumericValue = sumKg * 10
             ' Going over funds only turns the fee red. It does not affect the confirm state.
-            If .NumericValue > Painter.CompanyState.igt Then ' 所持金を超えている
+            If .NumericValue > Painter.CompanyState.Gold Then ' 所持金を超えている
                 .ValueColorHex = "ff0000"
             End If
         End With
@@ -149,7 +149,7 @@ Partial Public Class ShopPanel
         ' is simply not drawn.
         Try
             Dim view As StockEntry = Me.entries("ID" & key)
-            Dim que As ProfileRecord = Painter.IslandCatalog.buv(view.ivk)
+            Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(view.ivk)
             With Me.positions(key)
                 ' Repaint the shop background under the cell first, so old text and the hover
                 ' border are overwritten rather than stacked.
@@ -194,7 +194,7 @@ Partial Public Class ShopPanel
                 Dim view As StockEntry = Me.entries("ID" & key)
                 Try
                     ' If this lookup throws, the card is skipped and the outer frame stays blank.
-                    Dim vdata As CounterBlock = Painter.FleetState.ffr(view.ivh)
+                    Dim vdata As CounterBlock = Painter.FleetState.GetVessel(view.ivh)
                     ' 文書の挿入
                     Painter.DrawShipCard(e, view.ivh, 20, 300, view.ivg, "", Nothing, 0, Nothing)
                 Catch ex As Exception
@@ -208,7 +208,7 @@ Partial Public Class ShopPanel
         MyBase.ShowBackdrop(True)
 
         ' Entries are replaced on every reload, and their discard counts are whatever few holds.
-        Me.entries = Painter.FleetState.few
+        Me.entries = Painter.FleetState.CollectCrewEntries
         Me.lbAllSell.Visible = True
 
         Using g = Graphics.FromImage(Me.DisplayBox.Image)
@@ -294,20 +294,20 @@ Partial Public Class ShopPanel
         For Each cview As StockEntry In Me.entries
             With cview
                 If .ivn > 0 Then
-                    Dim que As ProfileRecord = Painter.IslandCatalog.buv(.ivk)
+                    Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(.ivk)
                     ' 商店街の引き払いメッセージ
                     Painter.AddTextItem(mes, que.Label & "を" & .ivn & "個破棄しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     ' This uses the same 10-per-kg rate as the summary. For example, 2 items of
                     ' 5kg cost 100J.
                     scount += .ivn * que.Wisdom * 10
                     ' 実際の土着特産品と更新
-                    Painter.FleetState.fez(.ivh, .ivg, .ivn)
+                    Painter.FleetState.ReleaseCrewCount(.ivh, .ivg, .ivn)
                 End If
             End With
         Next
         ' 手放した場合の値段
         Painter.AddTextItem(mes, "破棄費用" & scount & "Jを払いました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
-        Painter.CompanyState.fau(scount, True)
+        Painter.CompanyState.RemoveGold(scount, True)
         Me.ShowItemList(mes, mes2)
 
         MyBase.erh()

@@ -29,7 +29,7 @@ Partial Public Class SmithyScreen
 
 
                 If uList.Count > 0 Then
-                    cList.LoadGrid(Painter.LocalText.aih("アイテム修理リスト"), uList, True)
+                    cList.LoadGrid(Painter.LocalText.GetGroupHeaders("アイテム修理リスト"), uList, True)
                     cList.Visible = True
                 End If
 
@@ -41,7 +41,7 @@ Partial Public Class SmithyScreen
 
 
                 If uList.Count > 0 Then
-                    cList.LoadGrid(Painter.LocalText.aih("アイテム作成リスト"), uList, True)
+                    cList.LoadGrid(Painter.LocalText.GetGroupHeaders("アイテム作成リスト"), uList, True)
                     cList.Visible = True
                 End If
 

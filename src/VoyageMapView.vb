@@ -80,7 +80,7 @@ Public Class VoyageMapView
     ''' </summary>
     Private Sub HighlightShipOnMap()
         Dim i As Integer
-        i = Painter.CompanyState.igu
+        i = Painter.CompanyState.Rank
         If slctedi > 0 Then
             i = slctedi
         End If
@@ -99,10 +99,10 @@ Public Class VoyageMapView
         Dim x As Integer = 40
         Dim y As Integer = 450
 
-        If Painter.FleetState.ffu() > 0 Then
+        If Painter.FleetState.GetVesselCount() > 0 Then
             Dim i As Integer
-            For i = 1 To Painter.FleetState.ffu()
-                Painter.DrawShipCard(g, Painter.FleetState.fft(i), x + 210 * (i - 1), y, 0, "埠頭", Nothing, isid, Nothing)
+            For i = 1 To Painter.FleetState.GetVesselCount()
+                Painter.DrawShipCard(g, Painter.FleetState.GetVesselIdAtOrder(i), x + 210 * (i - 1), y, 0, "埠頭", Nothing, isid, Nothing)
             Next
         End If
     End Sub
@@ -150,8 +150,8 @@ Public Class VoyageMapView
         Using pg As Graphics = Graphics.FromImage(Disp.Image)
             pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
             Painter.DrawStatusBar(pg, "")
-            Painter.DrawIslandPanel(pg, Painter.CompanyState.igu, 20, 55, "")
-            Me.DrawFleetCards(pg, Painter.CompanyState.igu)
+            Painter.DrawIslandPanel(pg, Painter.CompanyState.Rank, 20, 55, "")
+            Me.DrawFleetCards(pg, Painter.CompanyState.Rank)
             Me.DrawEventList(pg)
         End Using
 
@@ -279,7 +279,7 @@ Public Class VoyageMapView
         ' GetPixel throws for points outside it.
         bsh = mapi.GetPixel(e.X, e.Y)
 
-        Dim COLL As Collection = Painter.IslandCatalog.bsx()
+        Dim COLL As Collection = Painter.IslandCatalog.WeaponList()
         Dim colo As String
 
         ' The colour key is uppercase hex, e.g. R=18, G=171, B=5 gives "12AB05", so ClassName must
@@ -297,7 +297,7 @@ Public Class VoyageMapView
             If adon.ClassName = colo Then '海の色判定
                 ' Only a newly hovered region that is not the current island triggers a redraw.
                 ' Exit For stops at the first colour match even when it is ignored.
-                If slctedi <> adon.UnitId AndAlso adon.UnitId <> Painter.CompanyState.igu Then
+                If slctedi <> adon.UnitId AndAlso adon.UnitId <> Painter.CompanyState.Rank Then
                     slctedi = adon.UnitId
                     GetSea = True
                 End If
@@ -307,15 +307,15 @@ Public Class VoyageMapView
 
         If GetSea Then
             Dim tempsltedi As Integer = slctedi
-            Dim nowislnd As Integer = Painter.CompanyState.igu
+            Dim nowislnd As Integer = Painter.CompanyState.Rank
             ' Route records are matched with the smaller island id first, so one record set serves
             ' both directions and points are always walked in stored order.
             If tempsltedi > nowislnd Then '入れ替え
-                tempsltedi = Painter.CompanyState.igu
+                tempsltedi = Painter.CompanyState.Rank
                 nowislnd = slctedi
             End If
 
-            Dim 航路一覧 As Collection = Painter.IslandCatalog.btc()
+            Dim 航路一覧 As Collection = Painter.IslandCatalog.TextList()
             Dim starti As Point = New Point(-1, -1)
             Dim endi As Point = New Point(0, 0)
             ' If no route record matches, distance stays 0, tim is 0 and the arrival shows as
@@ -358,9 +358,9 @@ Public Class VoyageMapView
                     Dim bufsat As ExtendedCounters
                     Dim bufpoi As UnitRecord2
                     Dim x As Integer, y As Integer
-                    buf = Painter.IslandCatalog.bvn(Painter.WorldState.Gold)
+                    buf = Painter.IslandCatalog.FindMount(Painter.WorldState.Gold)
                     bufsat = Painter.WorldState.FindSlot(buf.StartDay)
-                    bufpoi = Painter.IslandCatalog.bul(bufsat.Value2)
+                    bufpoi = Painter.IslandCatalog.FindWeapon(bufsat.Value2)
                     ' The 40x40 icon is offset -20,-40 so its bottom centre sits on the event
                     ' point.
                     x = (bufpoi.Strength - 200) \ 10 - 20
@@ -380,13 +380,13 @@ Public Class VoyageMapView
             Dim buftusn As ProfileCounters
             Dim wind As GameLabels.WindKind
 
-            spead = Painter.FleetState.ffv()
+            spead = Painter.FleetState.GetLowestVesselLevel()
 
             buftusn = Painter.WorldState.GetCounters(slctedi)
             ' Wind and waves come from the target island's record, not the current one.
             wind = CType(buftusn.Value6, GameLabels.WindKind)
 
-            spead = Painter.FleetState.ffw(spead, wind)
+            spead = Painter.FleetState.AdjustByDirection(spead, wind)
 
             Dim tim As Integer
             ' This is ceiling division: distance 250 at speed 12 gives 20 remainder 10, so 21. ffw
@@ -444,7 +444,7 @@ Public Class VoyageMapView
                     ' cannot be chosen.
                     slctedi = 0 '選択解除
             End Select
-            If Painter.FleetState.ffu() = 0 Then
+            If Painter.FleetState.GetVesselCount() = 0 Then
                 Painter.AddTextItem(txtSet, "船がありません", -10000, "ff0000", "", 0, 0, 300, 20, StringAlignment.Near)
             End If
 
@@ -480,9 +480,9 @@ Public Class VoyageMapView
                     Dim bufsat As ExtendedCounters
                     Dim bufpoi As UnitRecord2
                     Dim x As Integer, y As Integer
-                    buf = Painter.IslandCatalog.bvn(Painter.WorldState.Gold)
+                    buf = Painter.IslandCatalog.FindMount(Painter.WorldState.Gold)
                     bufsat = Painter.WorldState.FindSlot(buf.StartDay)
-                    bufpoi = Painter.IslandCatalog.bul(bufsat.Value2)
+                    bufpoi = Painter.IslandCatalog.FindWeapon(bufsat.Value2)
                     x = (bufpoi.Strength - 200) \ 10 - 20
                     y = (bufpoi.Intellect - 100) \ 10 - 40
 
@@ -492,9 +492,9 @@ Public Class VoyageMapView
             Using pg As Graphics = Graphics.FromImage(Disp.Image)
                 pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), rct.Left, rct.Top, rct, GraphicsUnit.Pixel)
 
-                DrawFleetCards(pg, Painter.CompanyState.igu)
+                DrawFleetCards(pg, Painter.CompanyState.Rank)
 
-                DrawShip(pg, Painter.CompanyState.igu)
+                DrawShip(pg, Painter.CompanyState.Rank)
 
             End Using
 
@@ -517,7 +517,7 @@ Public Class VoyageMapView
                 ' is ignored.
                 Disp.Visible = False
                 Disp.Enabled = False
-                Painter.FleetState.fgr(sbp)
+                Painter.FleetState.RunProduction(sbp)
                 RaiseEvent IslandSelected(sbp)
             End If
         End If

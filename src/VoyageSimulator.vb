@@ -109,7 +109,7 @@ Partial Public Class VoyageSimulator
                     ' positive are skipped, so followers stay hidden until the trail reaches them.
                     ' Only Luck 1 to 6 are drawn.
                     If .Luck = orgIndex + 1 AndAlso damp(orgIndex * aircraftsize).Level > 0 Then
-                        Dim dAircraft As RecordEntry = Painter.IslandCatalog.GetEntry(.Attack)
+                        Dim dAircraft As RecordEntry = Painter.IslandCatalog.FindMap(.Attack)
                         Dim asize As Integer = GetAirCraftSize(dAircraft.Rank)
                         Dim mrad As Double = (damp(orgIndex * aircraftsize).Ratio * 180.0) / PI
                         Dim numarad As Integer = 0
@@ -158,10 +158,10 @@ Partial Public Class VoyageSimulator
     Private Sub DrawShips(ByRef e As System.Drawing.Graphics, ByRef clsDI As Collection, ByRef ls As Collection)
         Dim xOffset As Integer = 40
         Dim yPos As Integer = 470
-        If Painter.FleetState.GetShipCount() > 0 Then
+        If Painter.FleetState.GetVesselCount() > 0 Then
             ' One card per ship, 210 pixels apart, starting at x 40.
-            For li As Integer = 1 To Painter.FleetState.GetShipCount()
-                Painter.DrawShipCard(e, Painter.FleetState.GetShipId(li), xOffset + 210 * (li - 1), yPos, 0, "", Nothing, 0, ls)
+            For li As Integer = 1 To Painter.FleetState.GetVesselCount()
+                Painter.DrawShipCard(e, Painter.FleetState.GetVesselIdAtOrder(li), xOffset + 210 * (li - 1), yPos, 0, "", Nothing, 0, ls)
             Next
         End If
     End Sub
@@ -204,23 +204,23 @@ Partial Public Class VoyageSimulator
     ''' <remarks></remarks>
     Public Sub Sail(ByVal tgtIsl As Integer)
         RaiseEvent VoyageStarting()
-        Dim fIsl As UnitRecord2 = Painter.IslandCatalog.GetIsland(Painter.CompanyState.CurrentIsland)
+        Dim fIsl As UnitRecord2 = Painter.IslandCatalog.FindWeapon(Painter.CompanyState.Rank)
         Dim depi As Integer = 0
-        Dim sLst As Collection = Painter.IslandCatalog.GetRoutes()
+        Dim sLst As Collection = Painter.IslandCatalog.TextList()
         Dim _rev As Boolean = False
         Dim step1 As Integer = 1
-        Dim lsCrt As Collection = Painter.FleetState.GetShips()
+        Dim lsCrt As Collection = Painter.FleetState.GetVessels()
         '背景を表示
         myBack.Visible = True
         'BGMを切り替え
         Painter.Config.FmodSoundBgmStart("航海")
         '出航地と目的地
-        Dim ipld1 As Integer = Painter.CompanyState.CurrentIsland
+        Dim ipld1 As Integer = Painter.CompanyState.Rank
         Dim ipld2 As Integer = tgtIsl
         ' Ordered with the lower island number first, matching how route records are keyed.
         If ipld1 > ipld2 Then
             _rev = True
-            ipld2 = Painter.CompanyState.CurrentIsland
+            ipld2 = Painter.CompanyState.Rank
             ipld1 = tgtIsl
         End If
         For Each wSea As FiveFieldRecord In sLst
@@ -299,12 +299,12 @@ Partial Public Class VoyageSimulator
             Dim disFromBrtwCurNDst As Integer
 
             '速度の初期化
-            Dim FuelAlertPoint As Integer = Painter.FleetState.GetSpeed()
+            Dim FuelAlertPoint As Integer = Painter.FleetState.GetLowestVesselLevel()
             Dim cTfIsl As ProfileCounters
-            cTfIsl = Painter.WorldState.GetIslandCounters(tgtIsl)
+            cTfIsl = Painter.WorldState.GetCounters(tgtIsl)
             ' Step length per frame in sea-image pixels, adjusted for wind using the destination's
             ' sixth counter.
-            FuelAlertPoint = Painter.FleetState.ApplyWind(FuelAlertPoint, cTfIsl.Value6)
+            FuelAlertPoint = Painter.FleetState.AdjustByDirection(FuelAlertPoint, cTfIsl.Value6)
             Dim mFueldel As Integer = 0
             Dim mFueldec As Integer = 0
             ' The voyage starts at the departure island's own coordinates and heads for point 1,
@@ -371,7 +371,7 @@ Partial Public Class VoyageSimulator
                     '交易品の流出
                     If disEvent = False AndAlso clsEnemyStatus(clsID).GetValue() < lsCrt.Count AndAlso CommonUtils.NextRandom(1, 100) Mod 6 = 0 Then
 
-                        Call Painter.FleetState.LoseCargo(ClsPenalDI)
+                        Call Painter.FleetState.CollectAutoTransfers(ClsPenalDI)
 
                         ' An event only counts, pauses and reports when the fleet call added
                         ' entries to the list. Otherwise the next event is still tried in this
@@ -388,7 +388,7 @@ Partial Public Class VoyageSimulator
                     clsID = GameLabels.SeaEvent.HighWaves
                     '大波の被害
                     If disEvent = False AndAlso clsEnemyStatus(clsID).GetValue() < 2 AndAlso CommonUtils.NextRandom(1, 100) Mod 8 = 0 Then
-                        Call Painter.FleetState.ApplyWaveDamage(ClsPenalDI, tgtIsl)
+                        Call Painter.FleetState.CollectSalvage(ClsPenalDI, tgtIsl)
                         If ClsPenalDI.Count > 0 Then
                             disEvent = True
                             clsEnemyStatus(clsID).Increase(1)
@@ -403,7 +403,7 @@ Partial Public Class VoyageSimulator
                     ' Heat fires only after frame 60, at most twice, and adds 1 delay point.
                     If disEvent = False AndAlso XFuelCounter > 60 AndAlso clsEnemyStatus(clsID).GetValue() < 2 AndAlso CommonUtils.NextRandom(1, 100) Mod 12 = 0 Then
 
-                        Call Painter.FleetState.SpoilCargo(ClsPenalDI, tgtIsl)
+                        Call Painter.FleetState.CollectReturnPayments(ClsPenalDI, tgtIsl)
 
                         If ClsPenalDI.Count > 0 Then
                             disEvent = True
@@ -419,7 +419,7 @@ Partial Public Class VoyageSimulator
                     ' Reef fires at most twice, is drawn from 1 to 200, and adds 2 delay points.
                     If disEvent = False AndAlso clsEnemyStatus(clsID).GetValue() < 2 AndAlso CommonUtils.NextRandom(1, 200) Mod 8 = 0 Then
 
-                        Call Painter.FleetState.ApplyReefDamage(ClsPenalDI, XFuelCounter)
+                        Call Painter.FleetState.CollectPortLosses(ClsPenalDI, XFuelCounter)
 
                         If ClsPenalDI.Count > 0 Then
                             Call AddMessage("岩礁にぶつかってダメージを受けた船があります")
@@ -465,12 +465,12 @@ Partial Public Class VoyageSimulator
         RaiseEvent VoyageEnding()
         ' Also reads CurrentIsland as the departure island, so it must come before the update
         ' below.
-        Dim cFuel As Integer = Painter.WorldState.GetReward(Painter.CompanyState.CurrentIsland, tgtIsl)
+        Dim cFuel As Integer = Painter.WorldState.GetDistance(Painter.CompanyState.Rank, tgtIsl)
 
         ' Fix applies to the whole product before the 1 is added. Example: reward 12000 and random
         ' factor 40 give 12000 / 400 = 30; Difficulty 1 multiplies by 1, giving 31, while
         ' Difficulty 0 halves it to 15 + 1 = 16.
-        cFuel = CInt(Fix(cFuel / (CommonUtils.NextSeededRandom(30, 60, Painter.CompanyState.GetSeed()) * 10) * ((Painter.CompanyState.Difficulty + 1) / 2)) + 1)
+        cFuel = CInt(Fix(cFuel / (CommonUtils.NextSeededRandom(30, 60, Painter.CompanyState.GetSeedTotal()) * 10) * ((Painter.CompanyState.Level + 1) / 2)) + 1)
         cFuel = CInt(cFuel + ClsMaterial.GetValue())
         ' Each delay point weighs as much as four frames. Example: 95 frames with dflow 5 give 20
         ' + 95 = 115, so the penalty is 35; a total under 80 costs nothing.
@@ -484,8 +484,8 @@ Partial Public Class VoyageSimulator
 
         ' Uses the ordered island pair. The distance is the route length from DIDR, not the number
         ' of frames sailed.
-        Painter.CompanyState.AddLifetimeStat(GameLabels.LifetimeStat.SailedDistance, DIDR(ipld1, ipld2))
-        Painter.CompanyState.AddReportMetric(GameLabels.ReportMetric.SailedDistance, DIDR(ipld1, ipld2))
+        Painter.CompanyState.SetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSailDistance, DIDR(ipld1, ipld2))
+        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.SailedDistance, DIDR(ipld1, ipld2))
 
         Dim ret As New StatBlock("王国見聞録Ⅲ")
         With ret
@@ -496,11 +496,11 @@ Partial Public Class VoyageSimulator
 
         ' Must run before CurrentIsland changes below, because the current island is still passed
         ' here as the departure island.
-        Painter.FleetState.ApplyVoyageResult(tgtIsl, Painter.CompanyState.CurrentIsland, ret)
+        Painter.FleetState.CalculateSupply(tgtIsl, Painter.CompanyState.Rank, ret)
 
-        Painter.WorldState.Visit(tgtIsl)
-        Painter.CompanyState.AddLifetimeStat(GameLabels.LifetimeStat.Voyages, 1)
-        Painter.CompanyState.CurrentIsland = tgtIsl
+        Painter.WorldState.IncrementInvestment(tgtIsl)
+        Painter.CompanyState.SetRegionRecordByRegion(GameLabels.LifetimeStat.TotalIslandsVisited, 1)
+        Painter.CompanyState.Rank = tgtIsl
         '---------------------------------------
         Painter.Config.FmodSoundBgmStart("島")
         RaiseEvent VoyageCompleted(ret)
@@ -524,7 +524,7 @@ Partial Public Class VoyageSimulator
             ipld1 = cIsl2
             ipld2 = cIsl1
         End If
-        crtLst2 = Painter.IslandCatalog.GetRoutes()
+        crtLst2 = Painter.IslandCatalog.TextList()
         orgp = New Point(0, 0)
         CDpash = 0
         ' X = -1 marks that no point has been seen yet. The first matching point only seeds the

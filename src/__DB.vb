@@ -686,6 +686,15 @@ Public Class LabelHolder
             i_Label = value
         End Set
     End Property
+    Private i_Detail As String
+    Public Property Detail() As String
+        Get
+            Return i_Detail
+        End Get
+        Set(ByVal value As String)
+            i_Detail = value
+        End Set
+    End Property
 End Class
 
 ''' <summary>
@@ -886,7 +895,16 @@ Partial Public Class CounterGroup
         End Set
     End Property
     Public Sub New(ByRef dbcmd As String)
-        Call dat(dbcmd)
+        Call NewCounterGroup(dbcmd)
+    End Sub
+    Private Sub NewCounterGroup(ByRef dbcmd As String)
+        i_Value1 = New ProtectedLong(dbcmd, 0, "")
+        i_Value2 = New ProtectedLong(dbcmd, 0, "")
+        i_Value3 = New ProtectedLong(dbcmd, 0, "")
+        i_Value4 = New ProtectedLong(dbcmd, 0, "")
+        i_Value5 = New ProtectedLong(dbcmd, 0, "")
+        i_Value6 = New ProtectedLong(dbcmd, 0, "")
+        i_Value7 = New ProtectedLong(dbcmd, 0, "")
     End Sub
 End Class
 

@@ -730,4 +730,15 @@ Partial Public Class ItemData
             Return Me.categoryValue.GetValue
         End Get
     End Property
+    Private Sub InitializeFields(ByRef value As String)
+        idValue = New ProtectedLong(value, 0, "")
+        attackValue = New ProtectedLong(value, 0, "")
+        durabilityValue = New ProtectedLong(value, 0, "")
+        priceValue = New ProtectedLong(value, 0, "")
+        consumableValue = New ProtectedLong(value, 0, "")
+        rarityValue = New ProtectedLong(value, 0, "")
+        itemLevelValue = New ProtectedLong(value, 0, "")
+        slotValue = New ProtectedLong(value, 0, "")
+        categoryValue = New ProtectedLong(value, 0, "")
+    End Sub
 End Class

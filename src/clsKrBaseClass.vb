@@ -10,7 +10,7 @@ Partial Public Class CaptainCabinFirst
     Public Sub ChangeCabin(ByVal ID As Integer)
         _portCode = ID
         ResetView()
-        _counters = Painter.WorldState.GetCounters(Painter.WorldState.FindPort(Painter.CompanyState.CurrentCompany, _portCode))
+        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, _portCode))
         RefreshCabin()
     End Sub
 
@@ -22,8 +22,8 @@ Partial Public Class CaptainCabinFirst
     ''' scaled and applied, and then each member gets experience and fatigue.
     ''' </summary>
     Private Sub CaptainCabinFirst_Executed() Handles MyBase.Executed
-        Painter.CompanyState.AdvanceDays(Painter.Finance.WageCost(CountSelected()))
-        Painter.CompanyState.Spend(Painter.Finance.VoyageCost(Painter.CompanyState.CurrentCompany, _portCode, CountSelected(), GameLabels.ProjectKind.Trade), True)
+        Painter.CompanyState.SpendEnergy(Painter.Finance.WageCost(CountSelected()))
+        Painter.CompanyState.RemoveGold(Painter.Finance.VoyageCost(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Trade), True)
         Dim messages, rewards As Microsoft.VisualBasic.Collection
         Dim bonus, cost As Integer
         Dim total As Integer = TotalSelectedValue()
@@ -35,13 +35,13 @@ Partial Public Class CaptainCabinFirst
         Dim line As GraphicsHelpers.TextLine
         For i = 0 To 11
             If _slotSelected(i) Then
-                member = Painter.IslandCatalog.GetCharacter(_slotIds(i))
+                member = Painter.IslandCatalog.FindDialog(_slotIds(i))
                 perk = CType(member.Stat19, GameLabels.Perk)
                 ' Only the first selected Merchant in slot order is checked. Both outcomes leave
                 ' the loop.
                 If perk = GameLabels.Perk.Merchant Then
                     ' A roll above 15 on 1-100 means the perk does not fire.
-                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.SkillBonus() + Painter.CompanyState.LuckBonus) > 15 Then
+                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) > 15 Then
                         Exit For
                     End If
                     ' The perk raises the total by a fifth, so 250 becomes 300.
@@ -54,12 +54,12 @@ Partial Public Class CaptainCabinFirst
         Next
         ' Each level adds 6 percent, truncated. At 300 and level 2, Fix(300 / 100 * 12) = 36,
         ' giving 336.
-        bonus = Painter.CompanyState.BuildingLevel(20)
+        bonus = Painter.CompanyState.GetCapacity(20)
         If bonus > 0 Then
             total = CInt(total + Fix(total / 100 * (bonus * 6)))
         End If
         ' The perk message, if any, is already in messages, so it comes before the trade lines.
-        Painter.WorldState.ApplyTradeResult(_counters.Value1, total, messages)
+        Painter.WorldState.ApplyWorkerSatisfaction(_counters.Value1, total, messages)
         rewards = New Microsoft.VisualBasic.Collection
         Dim j As Integer
         ' Gains and fatigue scale with the crew count, and their notices go into rewards for the
@@ -99,7 +99,7 @@ Partial Public Class CaptainCabinSecond
     Public Sub SwitchCabin(ByVal ID As Integer)
         _portCode = ID
         ResetView()
-        _counters = Painter.WorldState.GetCounters(Painter.WorldState.FindPort(Painter.CompanyState.CurrentCompany, _portCode))
+        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, _portCode))
         RefreshCabin()
     End Sub
 
@@ -110,8 +110,8 @@ Partial Public Class CaptainCabinSecond
     ''' Survey run. It follows the trade flow but has no building bonus.
     ''' </summary>
     Private Sub CaptainCabinSecond_Executed() Handles MyBase.Executed
-        Painter.CompanyState.AdvanceDays(Painter.Finance.WageCost(CountSelected()))
-        Painter.CompanyState.Spend(Painter.Finance.VoyageCost(Painter.CompanyState.CurrentCompany, _portCode, CountSelected(), GameLabels.ProjectKind.Survey), True)
+        Painter.CompanyState.SpendEnergy(Painter.Finance.WageCost(CountSelected()))
+        Painter.CompanyState.RemoveGold(Painter.Finance.VoyageCost(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Survey), True)
         Dim messages, rewards As Microsoft.VisualBasic.Collection
         Dim cost As Integer
         Dim total As Integer = TotalSelectedValue()
@@ -123,12 +123,12 @@ Partial Public Class CaptainCabinSecond
         Dim line As GraphicsHelpers.TextLine
         For i = 0 To 11
             If _slotSelected(i) Then
-                member = Painter.IslandCatalog.GetCharacter(_slotIds(i))
+                member = Painter.IslandCatalog.FindDialog(_slotIds(i))
                 perk = CType(member.Stat19, GameLabels.Perk)
                 ' Only the first selected Explorer is rolled for. A roll of 15 or less raises the
                 ' total by a fifth.
                 If perk = GameLabels.Perk.Explorer Then
-                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.SkillBonus() + Painter.CompanyState.LuckBonus) > 15 Then
+                    If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) > 15 Then
                         Exit For
                     End If
                     total = CInt(total * 1.2)
@@ -138,7 +138,7 @@ Partial Public Class CaptainCabinSecond
                 End If
             End If
         Next
-        Painter.WorldState.ApplySurveyResult(_counters.Value1, total, messages)
+        Painter.WorldState.ReportExperienceGain(_counters.Value1, total, messages)
         rewards = New Microsoft.VisualBasic.Collection
         Dim j As Integer
         For j = 0 To 11

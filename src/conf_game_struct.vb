@@ -70,6 +70,15 @@ Partial Public Class SevenIntRecord
             Return CInt(_value7.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+        _value3 = New ProtectedLong(name, 0, "")
+        _value4 = New ProtectedLong(name, 0, "")
+        _value5 = New ProtectedLong(name, 0, "")
+        _value6 = New ProtectedLong(name, 0, "")
+        _value7 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 Partial Public Class FourIntRecord
@@ -110,6 +119,12 @@ Partial Public Class FourIntRecord
             Return CInt(_value4.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+        _value3 = New ProtectedLong(name, 0, "")
+        _value4 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 ''' <summary>
@@ -183,6 +198,9 @@ Partial Public Class IntStringRecord
             Return _label
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 ''' <summary>
@@ -372,6 +390,12 @@ Partial Public Class FourIntListRecord
             Return CInt(_value4.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+        _value3 = New ProtectedLong(name, 0, "")
+        _value4 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 ''' <summary>
@@ -474,6 +498,13 @@ Partial Public Class LabeledSixRecord
             Return CInt(_value5.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+        _value3 = New ProtectedLong(name, 0, "")
+        _value4 = New ProtectedLong(name, 0, "")
+        _value5 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 ''' <summary>
@@ -581,6 +612,13 @@ Partial Public Class FiveIntRecord
             Return CInt(_value5.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+        _value3 = New ProtectedLong(name, 0, "")
+        _value4 = New ProtectedLong(name, 0, "")
+        _value5 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 ''' <summary>
@@ -661,6 +699,12 @@ Partial Public Class FourIntEntryRecord
             Return CInt(_value4.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+        _value3 = New ProtectedLong(name, 0, "")
+        _value4 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 ''' <summary>
@@ -755,6 +799,10 @@ Public Class IntStringIntRecord
             Return CInt(_value2.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 ''' <summary>
@@ -923,6 +971,11 @@ Partial Public Class ThreeIntPairRecord
             Return CInt(_value3.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+        _value3 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 Partial Public Class ThreeIntTableRecord
@@ -955,6 +1008,11 @@ Partial Public Class ThreeIntTableRecord
             Return CInt(_value3.GetValue())
         End Get
     End Property
+    Private Sub Initialize(ByRef name As String)
+        _value1 = New ProtectedLong(name, 0, "")
+        _value2 = New ProtectedLong(name, 0, "")
+        _value3 = New ProtectedLong(name, 0, "")
+    End Sub
 End Class
 
 ''' <summary>
