@@ -50,7 +50,7 @@ Public Class AntiqueShopPanel
             Case GameLabels.ActionKind.sell
                 Me.SetConfirmButtonText("売却する")
 
-                Dim items As ArrayList = Painter.Finance.GetSellableItems()
+                Dim items As ArrayList = Painter.Finance.GetItemList()
 
                 If items.Count > 0 Then
                     Me.cList.LoadGrid(Painter.LocalText.GetGroupHeaders("買取リスト"), items, True)
@@ -84,7 +84,7 @@ Public Class AntiqueShopPanel
                 Painter.AddTextItem(lines, Painter.Labels.EquipmentKindLabel(record.Stage) & " 威力 " & record.Reward, _
                      -10000, "", "", baseX, baseY, 300, 20, StringAlignment.Near)
 
-                If Painter.Finance.CanCraft(itemId) Then
+                If Painter.Finance.IsResearched(itemId) Then
                     Painter.AddTextItem(lines, "作成 可", -10000, "", "", baseX, baseY + 20, 300, 20, StringAlignment.Near)
                 Else
                     Painter.AddTextItem(lines, "作成 不可", -10000, "", "", baseX, baseY + 20, 300, 20, StringAlignment.Near)
@@ -397,7 +397,7 @@ Public Class AntiqueShopPanel
                         kind = CType(CInt(cList.GetCellText(rowIndex, 11)), GameLabels.ItemCondition)
                         itemId = CInt(cList.GetCellTextByHeader(rowIndex, "ID"))
 
-                        Painter.Finance.SellItem(kind, itemId, count)
+                        Painter.Finance.UseItem(kind, itemId, count)
                     End If
                 Next
                 message = "買い取って貰いました"

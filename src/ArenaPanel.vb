@@ -238,22 +238,22 @@ Partial Public Class ArenaPanel
             ' tournament was won or lost. Only the bonus depends on rounds won.
             For Each er As UnitRecord In mUnits
 
-                Painter.Finance.StoreUnitState(er.Level, er.Experience)
+                Painter.Finance.SetMaxHp(er.Level, er.Experience)
 
                 '状態異常
                 For i As Integer = 0 To 6
                     If er.IsFlagSet(i) = True Then
-                        Painter.Finance.AddAilment(er.Level, i)
+                        Painter.Finance.ApplyStatusEffect(er.Level, i)
                     End If
                 Next
 
-                Painter.Finance.GrantReward(er.Level, Painter.Finance.GetReward(GameLabels.ProjectKind.Arena, rank, 1), c2)
+                Painter.Finance.AddFatigue(er.Level, Painter.Finance.RollOutput(GameLabels.ProjectKind.Arena, rank, 1), c2)
 
-                Painter.Finance.GrantBonus(er.Level, Painter.Finance.GetBonus(GameLabels.ProjectKind.Arena, rank, kaisu, 1), True, c2)
+                Painter.Finance.GainExperience(er.Level, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Arena, rank, kaisu, 1), True, c2)
 
                 ' Above rank 1, failing to win all three rounds injures every unit.
                 If rank > 1 AndAlso kaisu < 3 Then
-                    Painter.Finance.AddAilment(er.Level, GameLabels.StatusAilment.Injury)
+                    Painter.Finance.ApplyStatusEffect(er.Level, GameLabels.StatusAilment.Injury)
                 End If
 
             Next

@@ -159,7 +159,7 @@ Partial Public Class BattleSystem
                         If .GetLimit(index) > 0 Then
                             Dim item As ItemData = Painter.IslandCatalog.FindBonus(.GetLimit(index))
                             Dim effect As EffectType = CType(item.Id, EffectType)
-                            If CommonUtils.NextRandom(1, 100) <= Painter.Finance.GetRate(index) Then
+                            If CommonUtils.NextRandom(1, 100) <= Painter.Finance.GetAbilityBonus(index) Then
                                 Select Case effect
                                     Case EffectType.MinimumDamage
                                     Case EffectType.Growth
@@ -252,7 +252,7 @@ Partial Public Class BattleSystem
                             ' 2 and bonus 4 cost 11 Gold. A unit short of Gold skips the slot
                             ' without rolling.
                             If unit.Gold >= cost Then
-                                If CommonUtils.NextRandom(1, 100) <= Painter.Finance.GetRate(index) Then
+                                If CommonUtils.NextRandom(1, 100) <= Painter.Finance.GetAbilityBonus(index) Then
                                     With unit
                                         ' Rank 3 units have a 15 percent chance of using the skill
                                         ' for free.
@@ -476,7 +476,7 @@ Partial Public Class BattleSystem
         ' skipped turn shows.
         If attacker.IsFlagSet(2) = True Then
             If CommonUtils.NextRandom(1, 100) <= 25 Then
-                AddMessage(Painter.Finance.GetName(attacker.Level) & "は麻痺で動けない")
+                AddMessage(Painter.Finance.GetCharacterName(attacker.Level) & "は麻痺で動けない")
                 DrawBackground(g)
                 Painter.DrawSkillEffects(g, allies, characterStats, 4, 5, Painter.DrawMode.Attack, attacker.Level, GameLabels.TrapKind.None, 0, action)
                 Painter.DrawAttackLog(g, enemies, characterStats, 0, Nothing, 0)
@@ -492,14 +492,14 @@ Partial Public Class BattleSystem
         OnStepProgressed(waitTime, g)
         For index As Integer = 0 To 2
             If action.GetSlotValue(index) > 0 Then
-                Painter.Finance.RecordUse(attacker.Level, action.GetSlotValue(index))
+                Painter.Finance.ResetSkillProgress(attacker.Level, action.GetSlotValue(index))
                 Dim item As ItemData = Painter.IslandCatalog.FindBonus(action.GetSlotValue(index))
-                ' Each use of item Id 15 raises the bonus through UpdateBonus for the first limit
+                ' Each use of item Id 15 raises the bonus through SetBonus for the first limit
                 ' slot holding that item.
                 If item.Id = 15 Then
                     For slot As Integer = 0 To 2
                         If attacker.GetLimit(slot) = item.Id Then
-                            attacker.UpdateBonus(attacker.GetBonus(slot) + 1)
+                            attacker.SetBonus(slot, attacker.GetBonus(slot) + 1)
                             Exit For
                         End If
                     Next
@@ -533,11 +533,11 @@ Partial Public Class BattleSystem
             Dim character As CharacterRecord = Painter.IslandCatalog.FindDialog(attacker.Level)
             Dim weapon As GameLabels.EquipmentKind = CType(character.Stat17, GameLabels.EquipmentKind)
             Select Case weapon
-                Case GameLabels.EquipmentKind.ShortSword, GameLabels.EquipmentKind.LongSword
+                Case GameLabels.EquipmentKind.Sword, GameLabels.EquipmentKind.Greatsword
                     Painter.Config.PlaySound("剣攻撃")
-                Case GameLabels.EquipmentKind.ShortSpear, GameLabels.EquipmentKind.LongSpear
+                Case GameLabels.EquipmentKind.Spear, GameLabels.EquipmentKind.LongSpear
                     Painter.Config.PlaySound("槍攻撃")
-                Case GameLabels.EquipmentKind.LongBow, GameLabels.EquipmentKind.ShortBow
+                Case GameLabels.EquipmentKind.Crossbow, GameLabels.EquipmentKind.Bow
                     Painter.Config.PlaySound("弓攻撃")
             End Select
             For targetIndex As Integer = 1 To targets.Count
@@ -597,17 +597,17 @@ Partial Public Class BattleSystem
 
                             Dim baseDistance As Integer = 1
                             Select Case weapon
-                                Case GameLabels.EquipmentKind.ShortSword
+                                Case GameLabels.EquipmentKind.Sword
                                     baseDistance = 0
-                                Case GameLabels.EquipmentKind.LongSword
+                                Case GameLabels.EquipmentKind.Greatsword
                                     baseDistance = 1
-                                Case GameLabels.EquipmentKind.ShortSpear
+                                Case GameLabels.EquipmentKind.Spear
                                     baseDistance = 3
                                 Case GameLabels.EquipmentKind.LongSpear
                                     baseDistance = 5
-                                Case GameLabels.EquipmentKind.ShortBow
+                                Case GameLabels.EquipmentKind.Bow
                                     baseDistance = 7
-                                Case GameLabels.EquipmentKind.LongBow
+                                Case GameLabels.EquipmentKind.Crossbow
                                     baseDistance = 8
                             End Select
                             ' Each row of distance beyond the weapon's reach subtracts 0.1. For
@@ -828,12 +828,12 @@ Partial Public Class BattleSystem
                             ' turn any hit into 0. IsLocked marks a triggered perk and is cleared
                             ' after the redraw below.
                             Select Case perk
-                                Case GameLabels.Perk.Evasion
+                                Case GameLabels.Perk.AbsoluteDefense
                                     If CommonUtils.NextRandom(1, 100) <= 10 Then
                                         damage = 0
                                         .IsLocked = True
                                     End If
-                                Case GameLabels.Perk.Guard
+                                Case GameLabels.Perk.GreatDefense
                                     If CommonUtils.NextRandom(1, 100) <= 20 Then
                                         ' Storing damage / 2.0 in an Integer rounds half to even.
                                         ' For example, 5 becomes 2 and 7 becomes 4.
@@ -847,13 +847,13 @@ Partial Public Class BattleSystem
                             Select Case perk
                                 ' Revival restores Experience to target(0) only once, because it
                                 ' requires Speed 0 and raises Speed to 1.
-                                Case GameLabels.Perk.Revival
+                                Case GameLabels.Perk.ArchangelBreath
                                     If .Experience = 0 AndAlso .Speed = 0 Then
                                         .AddSpeed(1)
                                         .Experience = target(0)
                                         .IsLocked = True
                                     End If
-                                Case GameLabels.Perk.LastStand
+                                Case GameLabels.Perk.AngelGuard
                                     ' LastStand fires at or below a fifth of target(0). Its chance
                                     ' is (5 - Speed) * 20 percent, so 100 at Speed 0 down to 20 at
                                     ' Speed 4, and it stops at Speed 5. Each use adds half of
@@ -899,7 +899,7 @@ Partial Public Class BattleSystem
                                     End Select
                                     ' StatusGuard blocks only Weakness, Paralysis and Sleep.
                                     ' Allies have no armor check against ailments.
-                                    If perk = GameLabels.Perk.StatusGuard Then
+                                    If perk = GameLabels.Perk.SpiritBlessing Then
                                         Select Case ailment
                                             Case GameLabels.StatusAilment.Weakness, GameLabels.StatusAilment.Paralysis,
                                                 GameLabels.StatusAilment.Sleep

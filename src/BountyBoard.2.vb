@@ -265,17 +265,17 @@ Partial Public Class BountyBoard
                         Select Case 商品種別
                             Case GameLabels.FacilityType.種資源
                                 Select Case CType(商品情報.Score, GameLabels.ShopGoods)
-                                    Case GameLabels.ShopGoods.主食
+                                    Case GameLabels.ShopGoods.Hammer
                                         出力変数.AddToWins(商品ライン.Value7 * 商品情報.Cost)
-                                    Case GameLabels.ShopGoods.財貨
+                                    Case GameLabels.ShopGoods.Lumber
                                         出力変数.AddToLosses(商品ライン.Value7 * 商品情報.Cost)
-                                    Case GameLabels.ShopGoods.資源
+                                    Case GameLabels.ShopGoods.Ticket
                                         出力変数.AddToRankSlot(商品ライン.Value7 - 1, 商品情報.Cost)
-                                    Case GameLabels.ShopGoods.食料
+                                    Case GameLabels.ShopGoods.ResourceD
                                         出力変数.AddToSkillSlot(0, 商品情報.Cost * 商品ライン.Value7)
-                                    Case GameLabels.ShopGoods.衣料
+                                    Case GameLabels.ShopGoods.ResourceC
                                         出力変数.AddToSkillSlot(1, 商品情報.Cost * 商品ライン.Value7)
-                                    Case GameLabels.ShopGoods.木材
+                                    Case GameLabels.ShopGoods.ResourceB
                                         出力変数.AddToSkillSlot(2, 商品情報.Cost * 商品ライン.Value7)
                                 End Select
                         End Select
@@ -457,14 +457,14 @@ Partial Public Class BountyBoard
                 Painter.CompanyState.AddStockpile(数)
                 出力文 = "報酬としてハンマー" & 数 & "個貰いました"
             Case GameLabels.InventoryKind.Item
-                Painter.Finance.byw(報酬対象, 数)
+                Painter.Finance.AddFacility(報酬対象, 数)
                 Dim 報酬施設名称 As String = Painter.IslandCatalog.FindBoss(報酬対象).QuestTitle
                 出力文 = "報酬として" & 報酬施設名称 & "を" & 数 & "個貰いました"
             Case GameLabels.InventoryKind.Resource
                 Painter.CompanyState.AddWorkshopLevel(報酬対象, 数)
                 出力文 = "報酬として" & Painter.Labels.ResourceGradeLabel(報酬対象) & 数 & "個を貰いました"
             Case GameLabels.InventoryKind.Medicine
-                Painter.Finance.bzu(報酬対象, 数)
+                Painter.Finance.AddCraftedStock(報酬対象, 数)
                 Dim 報酬工芸品名称 As String = Painter.IslandCatalog.FindCutscene(報酬対象).ShopName
                 出力文 = "報酬として" & 報酬工芸品名称 & "を" & 数 & "個貰いました"
             Case GameLabels.InventoryKind.Money
@@ -512,11 +512,11 @@ Partial Public Class BountyBoard
             Case GameLabels.InventoryKind.Hammer
                 出力文 = "ハンマー" & 数 & "個"
             Case GameLabels.InventoryKind.Item
-                出力文 = Painter.Finance.bzj(対象物ID) & 数 & "個"
+                出力文 = Painter.Finance.GetItemName(対象物ID) & 数 & "個"
             Case GameLabels.InventoryKind.Resource
                 出力文 = Painter.Labels.ResourceGradeLabel(対象物ID) & 数 & "個"
             Case GameLabels.InventoryKind.Medicine
-                出力文 = Painter.Finance.bzx(対象物ID) & 数 & "個"
+                出力文 = Painter.Finance.GetRecipeName(対象物ID) & 数 & "個"
             Case GameLabels.InventoryKind.Money
                 出力文 = "お金" & 数 & "J"
             Case GameLabels.InventoryKind.Ticket

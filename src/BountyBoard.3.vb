@@ -361,7 +361,7 @@ Partial Public Class BountyBoard
                 If Painter.FleetState.CountStockpileTotal() >= threshold Then ldRet = True
 
             Case GameLabels.FleetStat.RecipeCount
-                If Painter.Finance.bzb(CType(target, GameLabels.WeaponGroup)) >= threshold Then ldRet = True
+                If Painter.Finance.CountByKind(CType(target, GameLabels.WeaponGroup)) >= threshold Then ldRet = True
             Case GameLabels.FleetStat.RandomRequestsCompleted       '運搬船数
                 If Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.RandomRequestsDone) >= threshold Then ldRet = True
             Case GameLabels.FleetStat.SubGroupLevel       '施設L合計チェック

@@ -67,10 +67,10 @@ Partial Public Class BountyBoard
                         AppendEntry(戻り値, GameLabels.ActionKind.出航)
                     End If
                 Case GameLabels.FacilityType.ダンジョン生産
-                    If Painter.Finance.byo = True Then
+                    If Painter.Finance.HasActiveProjects = True Then
                         AppendEntry(戻り値, GameLabels.ActionKind.生産)
                     End If
-                    If Painter.Finance.byp = True Then
+                    If Painter.Finance.HasCompletedResearch = True Then
                         AppendEntry(戻り値, GameLabels.ActionKind.入荷)
                     End If
                     If IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.製造) = True Then
@@ -79,7 +79,7 @@ Partial Public Class BountyBoard
                         AppendEntry(戻り値, GameLabels.ActionKind.製作)
                     End If
                 Case GameLabels.FacilityType.ダンジョン探索
-                    If Painter.Finance.byu(キャラ.Value1) = True Then
+                    If Painter.Finance.IsProxyFree(キャラ.Value1) = True Then
                         AppendEntry(戻り値, GameLabels.ActionKind.探索)
                     End If
                 Case GameLabels.FacilityType.メンバー雇用
@@ -323,13 +323,13 @@ EndProcedure:
                                         ' one message per level-up.
                                         If k.Value2 = .Value2 Then
                                             Select Case k.Value3
-                                                Case GameLabels.WeaponGroup.剣
+                                                Case GameLabels.WeaponGroup.SwordAndGreatsword
                                                     Painter.AddTextItem(エフェクト, "ランク" & .Value7 & "の剣、長剣を作成できるようになりました(要レシピ)", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
-                                                Case GameLabels.WeaponGroup.槍
+                                                Case GameLabels.WeaponGroup.SpearAndLongspear
                                                     Painter.AddTextItem(エフェクト, "ランク" & .Value7 & "の槍、長槍を作成できるようになりました(要レシピ)", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
-                                                Case GameLabels.WeaponGroup.弓
+                                                Case GameLabels.WeaponGroup.BowAndCrossbow
                                                     Painter.AddTextItem(エフェクト, "ランク" & .Value7 & "の弓、弩を作成できるようになりました(要レシピ)", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
-                                                Case GameLabels.WeaponGroup.鎧
+                                                Case GameLabels.WeaponGroup.ClothesAndArmor
                                                     Painter.AddTextItem(エフェクト, "ランク" & .Value7 & "の服、鎧、重鎧を作成できるようになりました(要レシピ)", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                                             End Select
                                             Exit For

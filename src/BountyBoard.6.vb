@@ -120,7 +120,7 @@ Partial Public Class BountyBoard
                             Dim sei As GameLabels.TagKind = jyu.Attack
                             '仙女キャラ全員ボーナス
                             Painter.CompanyState.AddCapacity(jyu.Attack, 1)
-                            If sei = GameLabels.TagKind.仙女スペシャル Then
+                            If sei = GameLabels.TagKind.ActionPower Then
                                 Painter.CompanyState.AddEnergy(1)
                             End If
 
@@ -180,7 +180,7 @@ Partial Public Class BountyBoard
                         Dim sei As GameLabels.TagKind = jyu.Attack
                         '仙女キャラ全員ボーナス
                         Painter.CompanyState.AddCapacity(jyu.Attack, 1)
-                        If sei = GameLabels.TagKind.仙女スペシャル Then
+                        If sei = GameLabels.TagKind.ActionPower Then
                             Painter.CompanyState.AddEnergy(1)
                         End If
 
@@ -536,9 +536,9 @@ morou:
         ' The amount passed to fau is computed for CompanyState.Rank, not for syid.
         Painter.CompanyState.RemoveGold(Painter.WorldState.GetMonthlyInvestment(Painter.CompanyState.Rank), True)
 
-        ' The level before cvg is kept here, and the loop below counts upward from it.
+        ' The level before AddToValue3 is kept here, and the loop below counts upward from it.
         Dim oildle As Integer = ps.Value3
-        ps.cvg(Me.GetInvestmentCount)
+        ps.AddToValue3(Me.GetInvestmentCount)
         ps.AddToValue4(4 * Me.GetInvestmentCount)
 
         resu = "投資Lvが" & ps.Value3 & "(+" & Me.GetInvestmentCount & ")、最大売却量が" & Me.GetOffset(ps.Value3) & "kg(+" & Me.GetInvestmentCount * 4 & ")になりました" & vbCrLf
@@ -742,7 +742,7 @@ morou:
 
 
                 Select Case itevel
-                    Case GameLabels.Season.新規事業, GameLabels.Season.小改良
+                    Case GameLabels.Season.Spring, GameLabels.Season.Summer
                         .Value5 += 5
                         If isselrank = True Then
                             .Value2 = 3
@@ -754,7 +754,7 @@ morou:
                             End If
                         End If
 
-                    Case GameLabels.Season.商品開発
+                    Case GameLabels.Season.Autumn
                         .Value5 += 15
                         If isselrank = True Then
                             .Value2 = 3
@@ -772,7 +772,7 @@ morou:
                         End If
 
 
-                    Case GameLabels.Season.大改良
+                    Case GameLabels.Season.Winter
                         If isselrank = True Then
                             .Value2 = 3
                             ' In a major improvement, a found quality with Value5 under 5 becomes
@@ -909,7 +909,7 @@ morou:
                             Select Case izej(g) Mod 10
                                 Case 0, 6 '属性付加
 
-                                    namae = GameLabels.LootKind.属性付加
+                                    namae = GameLabels.LootKind.BrokenItem
 
                                     '優れずまだ付加がなされていない品目をランダムで探す
 
@@ -927,11 +927,11 @@ morou:
                                         Dim tniou As QuestRecord = shnt(CommonUtils.NextRandom(1, shnt.Count))
                                         rarakas = tniou.QuestId
                                         ransus = 1
-                                        soujyo1 = Painter.Finance.byk(GameLabels.ActionKind.生産費, rarakas) \ 2
+                                        soujyo1 = Painter.Finance.GetCost(GameLabels.ActionKind.生産費, rarakas) \ 2
                                     End If
                                 Case 7 '宝玉
 
-                                    namae = GameLabels.LootKind.宝玉
+                                    namae = GameLabels.LootKind.Hammer
 
                                     ' Example: igo 2 and a roll of 3 give 60 gems worth 24000.
                                     ransus = Painter.CompanyState.Level * 10 * CommonUtils.NextRandom(1, 5)
@@ -941,13 +941,13 @@ morou:
 
                                 Case 1, 9 '貴金属
 
-                                    namae = GameLabels.LootKind.貴金属
+                                    namae = GameLabels.LootKind.Lumber
                                     ransus = 1
                                     soujyo1 = 5000
 
                                 Case 2 '素材
 
-                                    namae = GameLabels.LootKind.素材
+                                    namae = GameLabels.LootKind.Item
                                     Dim tniou As QuestRecord = Painter.IslandCatalog.FindBoss(CommonUtils.NextRandom(1, 90))
                                     rarakas = tniou.QuestId
 
@@ -958,7 +958,7 @@ morou:
 
                                 Case 3 '食材
 
-                                    namae = GameLabels.LootKind.食材
+                                    namae = GameLabels.LootKind.Resource
                                     rarakas = CommonUtils.NextRandom(0, 4)
 
                                     ransus = CommonUtils.NextRandom(1, 5) * 10
@@ -969,7 +969,7 @@ morou:
 
                                 Case 4, 8 '雑貨
 
-                                    namae = GameLabels.LootKind.雑貨
+                                    namae = GameLabels.LootKind.ShipItem
                                     Dim tniou As LabeledSixRecord = _
                                         Painter.IslandCatalog.FindParty(CommonUtils.NextSeededRandom(1, 50, izej(g)))
                                     ransus = 1
@@ -980,7 +980,7 @@ morou:
 
                                 Case 5 '金銭
 
-                                    namae = GameLabels.LootKind.金銭
+                                    namae = GameLabels.LootKind.Ticket
                                     rarakas = CommonUtils.NextSeededRandom(0, 4, izej(g))
                                     ransus = 1
                                     soujyo1 = CInt(Me.GetStorageLimit(CType(rarakas, GameLabels.TicketGrade)) * ransus)

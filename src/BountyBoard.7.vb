@@ -19,22 +19,22 @@ Partial Public Class BountyBoard
 
                         Dim kind As GameLabels.LootKind = .FourthStat
                         Select Case kind
-                            Case GameLabels.LootKind.拡張
+                            Case GameLabels.LootKind.BrokenItem
                                 Dim quest As QuestRecord = Painter.IslandCatalog.FindBoss(.SixthStat)
                                 cells.SetText(1, "壊れた" & quest.QuestTitle & "(" & Painter.Labels.EquipmentKindLabel(quest.Stage) & " 威力" & quest.Reward & ")" & .FifthStat & "個")
-                            Case GameLabels.LootKind.設置
+                            Case GameLabels.LootKind.Hammer
                                 cells.SetText(1, "ハンマー" & .FifthStat & "個")
-                            Case GameLabels.LootKind.汎用島
+                            Case GameLabels.LootKind.Item
                                 Dim material As QuestRecord = Painter.IslandCatalog.FindBoss(.SixthStat)
                                 cells.SetText(1, material.QuestTitle & .FifthStat & "個")
-                            Case GameLabels.LootKind.コーヒー
+                            Case GameLabels.LootKind.Resource
                                 cells.SetText(1, Painter.Labels.ResourceGradeLabel(.SixthStat) & .FifthStat & "個")
-                            Case GameLabels.LootKind.求人
+                            Case GameLabels.LootKind.ShipItem
                                 Dim recruit As LabeledSixRecord = Painter.IslandCatalog.FindParty(.SixthStat)
                                 cells.SetText(1, recruit.Label & "(" & Painter.Labels.ShipPartLabel(recruit.Value2) & " " & Painter.FleetState.GetBonusLabel(recruit.Value1) & ")")
-                            Case GameLabels.LootKind.書物
+                            Case GameLabels.LootKind.Ticket
                                 cells.SetText(1, Painter.Labels.TicketGradeLabel(.SixthStat) & .FifthStat & "枚")
-                            Case GameLabels.LootKind.木材
+                            Case GameLabels.LootKind.Lumber
                                 cells.SetText(1, "木材" & .FifthStat)
                         End Select
                         cells.SetText(2, .ThirdStat)
@@ -66,19 +66,19 @@ Partial Public Class BountyBoard
                         Painter.CompanyState.RemoveGold(.ThirdStat, True)
 
                         Select Case CType(.FourthStat, GameLabels.LootKind)
-                            Case GameLabels.LootKind.拡張
-                                Painter.Finance.AddEquipment(.SixthStat, .FifthStat)
-                            Case GameLabels.LootKind.設置
+                            Case GameLabels.LootKind.BrokenItem
+                                Painter.Finance.AddBrokenItem(.SixthStat, .FifthStat)
+                            Case GameLabels.LootKind.Hammer
                                 Painter.CompanyState.AddStockpile(.FifthStat)
-                            Case GameLabels.LootKind.汎用島
-                                Painter.Finance.AddItem(.SixthStat, .FifthStat)
-                            Case GameLabels.LootKind.コーヒー
+                            Case GameLabels.LootKind.Item
+                                Painter.Finance.AddFacility(.SixthStat, .FifthStat)
+                            Case GameLabels.LootKind.Resource
                                 Painter.CompanyState.AddWorkshopLevel(.SixthStat, .FifthStat)
-                            Case GameLabels.LootKind.求人
+                            Case GameLabels.LootKind.ShipItem
                                 Painter.FleetState.AddStockpile(.SixthStat)
-                            Case GameLabels.LootKind.書物
+                            Case GameLabels.LootKind.Ticket
                                 Painter.CompanyState.AddUpgradeLevel(.SixthStat, .FifthStat)
-                            Case GameLabels.LootKind.木材
+                            Case GameLabels.LootKind.Lumber
                                 Painter.CompanyState.AddReputation(.FifthStat)
                         End Select
 
@@ -275,9 +275,9 @@ Partial Public Class BountyBoard
         Dim kind As GameLabels.TagKind = profile.Attack
 
         Select Case kind
-            Case GameLabels.TagKind.体力
+            Case GameLabels.TagKind.ActionPower
                 label = Painter.Labels.TagKindLabel(profile.Attack) & "アップ"
-            Case GameLabels.TagKind.貿易, GameLabels.TagKind.展覧会, GameLabels.TagKind.演説, GameLabels.TagKind.公演, GameLabels.TagKind.晩餐会, GameLabels.TagKind.パトロール
+            Case GameLabels.TagKind.AllyExpUp, GameLabels.TagKind.FormationExpUp, GameLabels.TagKind.ExplorationUp, GameLabels.TagKind.ConstructionUp, GameLabels.TagKind.NegotiationUp, GameLabels.TagKind.ResearchUp
                 label = Painter.Labels.TagKindLabel(profile.Attack)
             Case Else
                 label = Painter.Labels.TagKindLabel(profile.Attack) & "Lv+1"
@@ -489,16 +489,16 @@ Partial Public Class BountyBoard
 
         Select Case grade
 
-            Case GameLabels.TicketGrade.クレア歴史書
+            Case GameLabels.TicketGrade.PinkTicket
                 Return 8000
 
-            Case GameLabels.TicketGrade.クレア大辞典
+            Case GameLabels.TicketGrade.GreenTicket
                 Return 30000
 
-            Case GameLabels.TicketGrade.クレア事典
+            Case GameLabels.TicketGrade.BlueTicket
                 Return 100000
 
-            Case GameLabels.TicketGrade.クレア大百科事典
+            Case GameLabels.TicketGrade.SilverTicket
                 Return 400000
 
             Case Else

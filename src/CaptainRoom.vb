@@ -30,7 +30,7 @@ Partial Public Class CaptainRoom
         value(10) = Painter.WorldState.SumCompletedLevels()
         value(11) = Painter.Expedition.CountRecruitedExplorers()
         value(12) = Painter.Expedition.CountWorkingExplorers()
-        value(13) = Painter.Finance.CountResearchedItems()
+        value(13) = Painter.Finance.CountCompletedResearch()
         value(14) = Painter.Expedition.CountFoundExplorers()
 
         Dim intervalX As Integer = 20
@@ -128,7 +128,7 @@ Partial Public Class CaptainRoom
                     .Size = New Size(200, 60)
                 End With
             Case "人物"
-                strs = Painter.Finance.GetPersonList()
+                strs = Painter.Finance.GetVisitorRows()
                 With Me.thisList
                     .Location = New Point(300, 55)
                     .Size = New Size(160, 160)
@@ -139,9 +139,9 @@ Partial Public Class CaptainRoom
                 End With
 
             Case "アイテム"
-                strs = Painter.Finance.GetItemList()
+                strs = Painter.Finance.GetStatusRows()
             Case "薬"
-                strs = Painter.Finance.GetMedicineList()
+                strs = Painter.Finance.GetRecipeRows()
             Case "船"
                 strs = Painter.FleetState.BuildShipyardRows()
                 With Me.thisList
@@ -372,7 +372,7 @@ Partial Public Class CaptainRoom
                     painting = CommonUtils.AppendLine(painting, "")
                     For i As Integer = 0 To 2
                         If cost(i) > 0 Then
-                            painting = CommonUtils.AppendLine(painting, Painter.Finance.DescribeRequirement(cost(i)))
+                            painting = CommonUtils.AppendLine(painting, Painter.Finance.GetItemName(cost(i)))
                         End If
                     Next
                     Using g As Graphics = Graphics.FromImage(Me.thisList.Image)
@@ -512,7 +512,7 @@ Partial Public Class CaptainRoom
                                         h = h & "資源" & data.Cost
                                     Case GameLabels.ShopGoods.Ticket
                                         h = h & "チケット" & data.Cost & "枚"
-                                    Case GameLabels.ShopGoods.Wood
+                                    Case GameLabels.ShopGoods.Lumber
                                         h = h & "木材" & data.Cost & "*Lv"
                                     Case GameLabels.ShopGoods.ResourceD
                                         h = h & "D資源" & data.Cost & "*Lv"

@@ -15,8 +15,8 @@ Public Class CaptainRoomScreen
         Dim NS As Integer = CountSelected()
         Dim lbTextMercenary As GraphicsHelpers.TextLine
         Dim Enable As Boolean = True
-        Dim CP As Integer = Painter.Finance.bwf(NS)
-        Dim FCP As Integer = Painter.Finance.bwg(Painter.CompanyState.Rank, _portCode, NS, _projectKind)
+        Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
+        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, _projectKind)
         Dim TotalFP As Integer = TotalSelectedValue()
         Dim sX As Integer = 20
         Dim sY As Integer = 205
@@ -182,16 +182,16 @@ Public Class CaptainRoomScreen
     End Sub
 
     Private Sub OnExecute() Handles MyBase.Executed
-        Painter.CompanyState.SpendEnergy(Painter.Finance.bwf(CountSelected()))
-        Painter.CompanyState.RemoveGold(Painter.Finance.bwg(Painter.CompanyState.Rank, _portCode, CountSelected(), _projectKind), True)
+        Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), _projectKind), True)
         Dim NS As Integer = TotalSelectedValue()
-        Dim ML As Integer = Painter.Finance.bwh(_projectKind, _counters.Value7, 1)
+        Dim ML As Integer = Painter.Finance.RollOutput(_projectKind, _counters.Value7, 1)
         Dim TextList As New Collection
         For b As Integer = 0 To 11
             If _slotSelected(b) Then
                 Dim MS As CharacterRecord = Painter.IslandCatalog.FindDialog(_slotIds(b))
                 Dim SK As GameLabels.Perk = MS.Stat19
-                If SK = GameLabels.Perk._建設 Then
+                If SK = GameLabels.Perk.StrongArm Then
                     If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) > 15 Then
                         Exit For
                     End If
@@ -232,9 +232,9 @@ Public Class CaptainRoomScreen
         Dim SkillTextList As New Collection
         For i As Integer = 0 To 11
             If _slotSelected(i) Then
-                Dim PC As PlayerSave = Painter.Finance.bwy(_slotIds(i))
-                Painter.Finance.bxi(PC.Health, Painter.Finance.bwi(_projectKind, _counters.Value5, _counters.Value7, CountSelected()), True, SkillTextList)
-                Painter.Finance.bxj(PC.Health, Painter.Finance.bwh(_projectKind, _counters.Value7, CountSelected()), SkillTextList)
+                Dim PC As PlayerSave = Painter.Finance.FindCharacter(_slotIds(i))
+                Painter.Finance.GainExperience(PC.Health, Painter.Finance.CalcUpgradeCost(_projectKind, _counters.Value5, _counters.Value7, CountSelected()), True, SkillTextList)
+                Painter.Finance.AddFatigue(PC.Health, Painter.Finance.RollOutput(_projectKind, _counters.Value7, CountSelected()), SkillTextList)
             End If
         Next
         PromptCollections(TextList, SkillTextList)

@@ -6,9 +6,13 @@ Public Class PairedStatus
     Private _first As ProtectedLong
     Private _second As ProtectedLong
     ''' <summary>
-    ''' This raises Second through Increase (a count such as the monsters met, which starts at 0).
+    ''' This lowers Second through Decrease. Apart from the Second setter, the class has no call
+    ''' that raises it.
     ''' </summary>
     Public Sub ApplySecondDelta(ByVal value As Integer)
+        _second.Decrease(value)
+    End Sub
+    Public Sub IncreaseSecond(ByVal value As Integer)
         _second.Increase(value)
     End Sub
     ''' <summary>

@@ -306,6 +306,19 @@ Module CommonUtils
         Return result
     End Function
 
+    ''' <summary>
+    ''' Appends line on a new line of text; an empty text gives line alone.
+    ''' </summary>
+    Public Function AppendLine(text As String, line As String) As String
+        Dim result As String
+        If text = "" Then
+            result = line
+        Else
+            result = text & vbCrLf & line
+        End If
+        Return result
+    End Function
+
     Public Function CeilingDivide(dividend As Integer, divisor As Integer) As Integer
         Dim quotient As Integer
         quotient = dividend \ divisor

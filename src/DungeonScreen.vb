@@ -307,7 +307,7 @@ Partial Public Class DungeonScreen
                                 Select Case perk
                                     ' The Resilient perk blocks poison, paralysis and curse, and
                                     ' only these.
-                                    Case GameLabels.Perk.Resilient
+                                    Case GameLabels.Perk.SpiritBlessing
                                         Select Case target
                                             Case GameLabels.StatusAilment.Poison, GameLabels.StatusAilment.Paralysis, GameLabels.StatusAilment.Curse
                                                 modi = False
@@ -415,7 +415,7 @@ Partial Public Class DungeonScreen
 
                 ' Each member's Level, current Experience and find bonus are added to the seed, so
                 ' the rolls depend on party makeup and current HP.
-                Call Me.seedCounter.Increase(.Level + .Experience + Painter.Finance.GetFindBonus(.Level))
+                Call Me.seedCounter.Increase(.Level + .Experience + Painter.Finance.GetLevel(.Level))
             End With
         Next
 
@@ -648,21 +648,21 @@ Partial Public Class DungeonScreen
 
             For Each member As UnitRecord In Me.members
                 With member
-                    Call Painter.Finance.RecordExperience(.Level, .Experience)
+                    Call Painter.Finance.SetMaxHp(.Level, .Experience)
 
                     For xx As Integer = 0 To 6
-                        If .IsFlagSet(xx) = True Then Call Painter.Finance.ApplyAilment(.Level, CType(xx, GameLabels.StatusAilment))
+                        If .IsFlagSet(xx) = True Then Call Painter.Finance.ApplyStatusEffect(.Level, CType(xx, GameLabels.StatusAilment))
                     Next
 
-                    Call Painter.Finance.ApplyCost(.Level, Painter.Finance.GetProjectCost(GameLabels.ProjectKind.Exploration, Me.dungeonData.Value2, 1), temp2)
+                    Call Painter.Finance.AddFatigue(.Level, Painter.Finance.RollOutput(GameLabels.ProjectKind.Exploration, Me.dungeonData.Value2, 1), temp2)
 
                     If returned = True Then
-                        Call Painter.Finance.ApplyReward(.Level, Painter.Finance.GetProjectReward(GameLabels.ProjectKind.Exploration, Me.formationIndex, 0, 1), True, temp2)
+                        Call Painter.Finance.GainExperience(.Level, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Exploration, Me.formationIndex, 0, 1), True, temp2)
                     Else
                         ' In a wipe, members get Exhaustion only in tiers above 2. Found items and
                         ' resources are never handed over in a wipe.
                         If Me.dungeonData.Value2 > 2 Then
-                            Call Painter.Finance.ApplyAilment(.Level, GameLabels.StatusAilment.Exhaustion)
+                            Call Painter.Finance.ApplyStatusEffect(.Level, GameLabels.StatusAilment.Exhaustion)
                         End If
                     End If
                 End With
@@ -679,7 +679,7 @@ Partial Public Class DungeonScreen
                                 ' formation. Higher keys count as broken items, matching LoseItem.
                                 If .BaseValue <= 100 Then
                                     Painter.Expedition.AddMemberTrait(Me.formationIndex, .BaseValue)
-                                    Painter.Finance.AddItem(.BaseValue, .OffsetValue)
+                                    Painter.Finance.AddFacility(.BaseValue, .OffsetValue)
                                     Call Painter.AddTextItem(temp, Painter.Finance.GetItemName(.BaseValue) & "を" & .OffsetValue & "個入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                                 Else
                                     Painter.Finance.AddBrokenItem(.BaseValue, .OffsetValue)

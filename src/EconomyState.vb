@@ -1425,7 +1425,7 @@ Partial Public Class EconomyState
         lData(1) = mGold.GetValue
         lData(2) = Energy
         lData(3) = Rank
-        lData(4) = Painter.Finance.GetTotalLevel
+        lData(4) = Painter.Finance.SumLevels
         lData(5) = Level
         lData(6) = Stockpile
         lData(7) = Reputation

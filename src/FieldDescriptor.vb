@@ -33,6 +33,14 @@ Partial Public Class FieldDescriptor
     End Property
 
     '{method定義域}
+    ''' <summary>
+    ''' The image mode is the number of Data fields: "a" is 1 (as is), "a,w" 2, "a,w,h" 3,
+    ''' "a,x,y,w" 4 and "a,x,y,w,h" 5.
+    ''' </summary>
+    Public Function GetImageMode() As Integer
+        Return dataText.Split(",").Count
+    End Function
+
     Public Function GetDataField(ByVal index As Integer) As String
         ' Data is split on commas with no trimming; field 0 is the first item.
         Dim fields() As String = dataText.Split(",")
@@ -53,7 +61,7 @@ Partial Public Class FieldDescriptor
         If Not (Kind.ToLower() = "image") Then
             Return res
         End If
-        Select Case GetLayoutMode()
+        Select Case GetImageMode()
             Case 2, 3
                 res = CInt(GetDataField(1))
             Case 4, 5
@@ -71,7 +79,7 @@ Partial Public Class FieldDescriptor
         If Not (Kind.ToLower() = "image") Then
             Return res
         End If
-        Select Case GetLayoutMode()
+        Select Case GetImageMode()
             Case 2
                 res = CInt(GetDataField(1))
             Case 3
@@ -93,7 +101,7 @@ Partial Public Class FieldDescriptor
         If Not (Kind.ToLower() = "image") Then
             Return res
         End If
-        Select Case GetLayoutMode()
+        Select Case GetImageMode()
             Case 4, 5
                 res = CInt(GetDataField(1))
         End Select
@@ -105,7 +113,7 @@ Partial Public Class FieldDescriptor
         If Not (Kind.ToLower() = "image") Then
             Return res
         End If
-        Select Case GetLayoutMode()
+        Select Case GetImageMode()
             Case 4, 5
                 res = CInt(GetDataField(2))
         End Select

@@ -24,7 +24,7 @@ Partial Public Class FleetManager
                     travel = Painter.WorldState.CalculateSalePrice(.DestinationId, roll, .LastRoll)
                     profile = Painter.IslandCatalog.FindEnemy(.DestinationId)
 
-                    moduleStat = GetModuleStat(fleetInfo.ShipClass, GameLabels.RoomType.building)
+                    moduleStat = GetModuleStat(fleetInfo.ShipClass, GameLabels.RoomType.Cabin)
                     If moduleStat > 20 Then
                         moduleStat = CommonUtils.NextRandom(20, moduleStat)
                     End If
@@ -85,7 +85,7 @@ Partial Public Class FleetManager
         Dim sortState As ColumnSortState
         Dim playerRow As Row
 
-        threshold = Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.prepare) + Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.repair)
+        threshold = Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.Sales) + Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.Fare)
 
         playerRow = New Row(2)
         With playerRow
@@ -135,7 +135,7 @@ Partial Public Class FleetManager
     Public Function CountOverloadedFleets() As Integer
         Dim result As Integer = 1
         Dim threshold As Integer
-        threshold = Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.prepare) + Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.repair)
+        threshold = Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.Sales) + Painter.CompanyState.GetSeasonRecordBySeason(GameLabels.ReportMetric.Fare)
         For Each fleetItem As Fleet In fleetList
             With fleetItem
                 If .Points > threshold Then
@@ -290,13 +290,13 @@ Partial Public Class FleetManager
                         Dim kind As GameLabels.RoomType = .Work
                         Dim allowed As Boolean = False
                         Select Case kind
-                            Case GameLabels.RoomType.building, GameLabels.RoomType.fighting
+                            Case GameLabels.RoomType.Cabin, GameLabels.RoomType.SecondClassRoom
                                 allowed = True
-                            Case GameLabels.RoomType.escort, GameLabels.RoomType.pioneer, GameLabels.RoomType.training
+                            Case GameLabels.RoomType.Fridge, GameLabels.RoomType.Safe, GameLabels.RoomType.Laboratory
                                 If crewItem.IsUpperRow = False Then
                                     allowed = True
                                 End If
-                            Case GameLabels.RoomType.repair, GameLabels.RoomType.mining
+                            Case GameLabels.RoomType.FirstClassRoom, GameLabels.RoomType.SuiteRoom
                                 If crewItem.IsUpperRow = True Then
                                     allowed = True
                                 End If
@@ -333,7 +333,7 @@ Partial Public Class FleetManager
             With crewItem
                 Dim wk As GameLabels.RoomType
                 wk = .Work
-                If wk = GameLabels.RoomType.training Then
+                If wk = GameLabels.RoomType.Laboratory Then
                     Dim vessel As CounterBlock
                     vessel = GetVessel(.VesselId)
                     Dim record As RecordEntry
@@ -355,9 +355,9 @@ Partial Public Class FleetManager
     Public Function GetUnitSuffix(ByVal wk As GameLabels.RoomType) As String
         Dim result As String = ""
         Select Case wk
-            Case GameLabels.RoomType.building, GameLabels.RoomType.escort, GameLabels.RoomType.pioneer
+            Case GameLabels.RoomType.Cabin, GameLabels.RoomType.Fridge, GameLabels.RoomType.Safe
                 result = "Kg"
-            Case GameLabels.RoomType.training
+            Case GameLabels.RoomType.Laboratory
                 result = "回"
             Case Else
                 result = "人"
@@ -370,19 +370,19 @@ Partial Public Class FleetManager
         Dim armor As ArmorRecord
         armor = Painter.IslandCatalog.FindArmor(chs_no)
         Select Case wk
-            Case GameLabels.RoomType.building
+            Case GameLabels.RoomType.Cabin
                 result = armor.BuildingLevel
-            Case GameLabels.RoomType.repair
+            Case GameLabels.RoomType.FirstClassRoom
                 result = armor.RepairLevel
-            Case GameLabels.RoomType.escort
+            Case GameLabels.RoomType.Fridge
                 result = armor.EscortLevel
-            Case GameLabels.RoomType.training
+            Case GameLabels.RoomType.Laboratory
                 result = armor.TrainingLevel
-            Case GameLabels.RoomType.fighting
+            Case GameLabels.RoomType.SecondClassRoom
                 result = armor.FightingLevel
-            Case GameLabels.RoomType.mining
+            Case GameLabels.RoomType.SuiteRoom
                 result = armor.MiningLevel
-            Case GameLabels.RoomType.pioneer
+            Case GameLabels.RoomType.Safe
                 result = armor.PioneerLevel
         End Select
         Return result
@@ -519,9 +519,9 @@ Partial Public Class FleetManager
                     crewItem = FindCrew(vessel.HitPoints, j)
 
                     Select Case crewItem.Work
-                        Case GameLabels.RoomType.building
-                        Case GameLabels.RoomType.escort
-                        Case GameLabels.RoomType.pioneer
+                        Case GameLabels.RoomType.Cabin
+                        Case GameLabels.RoomType.Fridge
+                        Case GameLabels.RoomType.Safe
                         Case Else
                             Continue For
                     End Select
@@ -569,19 +569,19 @@ Partial Public Class FleetManager
             With armor
                 If .ShipClass = chs_type Then
                     Select Case wk
-                        Case GameLabels.RoomType.building
+                        Case GameLabels.RoomType.Cabin
                             result = .BuildingLevel
-                        Case GameLabels.RoomType.escort
+                        Case GameLabels.RoomType.Fridge
                             result = .EscortLevel
-                        Case GameLabels.RoomType.pioneer
+                        Case GameLabels.RoomType.Safe
                             result = .PioneerLevel
-                        Case GameLabels.RoomType.repair
+                        Case GameLabels.RoomType.FirstClassRoom
                             result = .RepairLevel
-                        Case GameLabels.RoomType.fighting
+                        Case GameLabels.RoomType.SecondClassRoom
                             result = .FightingLevel
-                        Case GameLabels.RoomType.mining
+                        Case GameLabels.RoomType.SuiteRoom
                             result = .MiningLevel
-                        Case GameLabels.RoomType.training
+                        Case GameLabels.RoomType.Laboratory
                             result = .TrainingLevel
                     End Select
                     Exit For
@@ -654,7 +654,7 @@ Partial Public Class FleetManager
                         .WorkAmount = work_limit
                         .SortType = sort_type
                         .Durability = profile.Morale
-                        If .Durability < 100 AndAlso .Work = GameLabels.RoomType.escort Then
+                        If .Durability < 100 AndAlso .Work = GameLabels.RoomType.Fridge Then
                             .Durability = .Durability * 2
                         End If
                     End If
@@ -974,7 +974,7 @@ Partial Public Class FleetManager
                 crewItem.CrewId = NextCrewId()
                 crewItem.VesselId = vessel.HitPoints
                 crewItem.IsUpperRow = True
-                crewItem.Work = GameLabels.RoomType.building
+                crewItem.Work = GameLabels.RoomType.Cabin
                 crewItem.SectionNo = i
                 crewItem.SlotNo = work_no
                 crewList.Add(crewItem, "ID" & crewItem.CrewId)
@@ -990,7 +990,7 @@ Partial Public Class FleetManager
                 crewItem.VesselId = vessel.HitPoints
                 crewItem.IsUpperRow = False
                 crewItem.SectionNo = i
-                crewItem.Work = GameLabels.RoomType.building
+                crewItem.Work = GameLabels.RoomType.Cabin
                 crewItem.SlotNo = work_no
                 crewList.Add(crewItem, "ID" & crewItem.CrewId)
                 work_no += 1
@@ -1164,13 +1164,13 @@ Partial Public Class FleetManager
     Public Function AdjustByDirection(ByVal no As Integer, ByVal command As GameLabels.WindKind) As Integer
         Dim result As Integer
         Select Case command
-            Case GameLabels.WindKind.go2left
+            Case GameLabels.WindKind.HeadWind
                 no -= 2
-            Case GameLabels.WindKind.go1right
+            Case GameLabels.WindKind.TailWind
                 no += 1
-            Case GameLabels.WindKind.go1left
+            Case GameLabels.WindKind.Calm
                 no -= 1
-            Case GameLabels.WindKind.go2right
+            Case GameLabels.WindKind.FairWind
                 no += 2
         End Select
         result = no
@@ -1232,13 +1232,13 @@ Partial Public Class FleetManager
         kind = part.Value2
 
         Select Case kind
-            Case GameLabels.ShipPart.speed
+            Case GameLabels.ShipPart.MainSail
                 If part.Value1 Mod 2 = 0 Then
                     result = "se31"
                 Else
                     result = "se32"
                 End If
-            Case GameLabels.ShipPart.stable
+            Case GameLabels.ShipPart.YardSail
                 If part.Value1 Mod 2 = 0 Then
                     result = "se41"
                 Else
@@ -1443,15 +1443,15 @@ Partial Public Class FleetManager
         part = Painter.IslandCatalog.FindParty(perk_no)
         wk = part.Value2
         Select Case wk
-            Case GameLabels.ShipPart.faith
+            Case GameLabels.ShipPart.Figurehead
                 result = "信頼"
-            Case GameLabels.ShipPart.popular
+            Case GameLabels.ShipPart.Plank
                 result = "人気"
-            Case GameLabels.ShipPart.lukey
+            Case GameLabels.ShipPart.Crest
                 result = "運"
-            Case GameLabels.ShipPart.speed
+            Case GameLabels.ShipPart.MainSail
                 result = "速度"
-            Case GameLabels.ShipPart.stable
+            Case GameLabels.ShipPart.YardSail
                 result = "安定"
         End Select
         result &= "+" & part.Value3
@@ -1541,15 +1541,15 @@ Partial Public Class FleetManager
                                 kind = part.Value2
 
                                 Select Case kind
-                                    Case GameLabels.ShipPart.faith
+                                    Case GameLabels.ShipPart.Figurehead
                                         vessel.Agility += part.Value3
-                                    Case GameLabels.ShipPart.popular
+                                    Case GameLabels.ShipPart.Plank
                                         vessel.Stamina += part.Value3
-                                    Case GameLabels.ShipPart.lukey
+                                    Case GameLabels.ShipPart.Crest
                                         vessel.Charisma += part.Value3
-                                    Case GameLabels.ShipPart.speed
+                                    Case GameLabels.ShipPart.MainSail
                                         vessel.Defense += part.Value3
-                                    Case GameLabels.ShipPart.stable
+                                    Case GameLabels.ShipPart.YardSail
                                         vessel.Speed += part.Value3
                                 End Select
                             End If
@@ -1569,11 +1569,11 @@ Partial Public Class FleetManager
 
         With armor
             Select Case work
-                Case GameLabels.RoomType.fighting
+                Case GameLabels.RoomType.SecondClassRoom
                     result = .FightingLevel
-                Case GameLabels.RoomType.repair
+                Case GameLabels.RoomType.FirstClassRoom
                     result = .RepairLevel
-                Case GameLabels.RoomType.mining
+                Case GameLabels.RoomType.SuiteRoom
                     result = .MiningLevel
             End Select
         End With
@@ -1622,7 +1622,7 @@ Partial Public Class FleetManager
                     End Select
 
                     Select Case work
-                        Case GameLabels.RoomType.fighting
+                        Case GameLabels.RoomType.SecondClassRoom
                             If chs_count > 0 Then
                                 For i2 As Integer = 1 To chs_count
                                     If CommonUtils.NextRandom(1, 100) >= counters.Value7 * 8 Then
@@ -1632,7 +1632,7 @@ Partial Public Class FleetManager
                             End If
 
                             succeed = True
-                        Case GameLabels.RoomType.repair
+                        Case GameLabels.RoomType.FirstClassRoom
                             succeed = True
 
                             If chs_count > 0 Then
@@ -1642,7 +1642,7 @@ Partial Public Class FleetManager
                                     End If
                                 Next
                             End If
-                        Case GameLabels.RoomType.mining
+                        Case GameLabels.RoomType.SuiteRoom
                             succeed = True
 
                             If chs_count > 0 Then
@@ -1672,11 +1672,11 @@ Partial Public Class FleetManager
 
         factor = DistanceFactor(dis)
         Select Case wk
-            Case GameLabels.RoomType.fighting
+            Case GameLabels.RoomType.SecondClassRoom
                 result = Fix(4 * factor)
-            Case GameLabels.RoomType.repair
+            Case GameLabels.RoomType.FirstClassRoom
                 result = Fix(16 * factor)
-            Case GameLabels.RoomType.mining
+            Case GameLabels.RoomType.SuiteRoom
                 result = Fix(64 * factor)
         End Select
         Return result
@@ -1714,19 +1714,19 @@ Partial Public Class FleetManager
                 With crewItem
                     If .VesselId = vessel.HitPoints Then
                         Select Case .Work
-                            Case GameLabels.RoomType.fighting
+                            Case GameLabels.RoomType.SecondClassRoom
                                 If .WorkAmount > 0 Then
                                     fighting += .WorkAmount
                                     sets.AddSeventhStat(Fix(.WorkAmount * 4 * factor))
                                     .WorkAmount = 0
                                 End If
-                            Case GameLabels.RoomType.repair
+                            Case GameLabels.RoomType.FirstClassRoom
                                 If .WorkAmount > 0 Then
                                     repair += .WorkAmount
                                     sets.AddEighthStat(Fix(.WorkAmount * 16 * factor))
                                     .WorkAmount = 0
                                 End If
-                            Case GameLabels.RoomType.mining
+                            Case GameLabels.RoomType.SuiteRoom
                                 If .WorkAmount > 0 Then
                                     mining += .WorkAmount
                                     sets.AddNinthStat(Fix(.WorkAmount * 64 * factor))
@@ -1786,7 +1786,7 @@ Partial Public Class FleetManager
                                     Dim wk As GameLabels.RoomType
                                     wk = .Work
                                     Select Case wk
-                                        Case GameLabels.RoomType.building, GameLabels.RoomType.escort
+                                        Case GameLabels.RoomType.Cabin, GameLabels.RoomType.Fridge
                                         Case Else
                                             Continue For
                                     End Select
@@ -1942,7 +1942,7 @@ Partial Public Class FleetManager
                                 If .ProjectNo > 0 Then
                                     ch_work = .Work
                                     Select Case ch_work
-                                        Case GameLabels.RoomType.building
+                                        Case GameLabels.RoomType.Cabin
                                         Case Else
                                             Continue For
                                     End Select
@@ -1998,7 +1998,7 @@ Partial Public Class FleetManager
                     Dim wk As GameLabels.RoomType
                     wk = crewItem.Work
                     If .Durability < 100 Then
-                        If wk = GameLabels.RoomType.building OrElse wk = GameLabels.RoomType.pioneer Then
+                        If wk = GameLabels.RoomType.Cabin OrElse wk = GameLabels.RoomType.Safe Then
                             payable = True
                         End If
                     End If

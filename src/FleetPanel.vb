@@ -57,7 +57,7 @@ Partial Public Class FleetPanel
         ' value for the skill chosen from _projectKind in the constructor.
         For i As Integer = 0 To 11
             If _slotSelected(i) Then
-                Dim d As PlayerSave = Painter.Finance.bwy(_slotIds(i))
+                Dim d As PlayerSave = Painter.Finance.FindCharacter(_slotIds(i))
 
                 Count += d(_slotKind)
             End If
@@ -291,7 +291,7 @@ Partial Public Class FleetPanel
             ' Ids are 1-based and a 0 in _slotIds marks an empty tile. Matching ids are packed
             ' into the first tiles: if only ids 2 and 5 match, _slotIds becomes {2, 5, 0,
             ' ...}.
-            If Painter.Finance.bwo(i + 1, _projectKind) Then
+            If Painter.Finance.CanAct(i + 1, _projectKind) Then
                 _slotIds(Counter) = i + 1
                 Painter.DrawShipDetail(SlotPictures(Counter), i + 1, Display, False, 0, _slotKind, Nothing, True)
                 SlotPictures(Counter).Visible = True

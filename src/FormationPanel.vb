@@ -154,21 +154,21 @@ Public Class FormationPanel
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Attack, -1)
                             Case GameLabels.StatBuff.AttackUp
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Attack, 1)
-                            Case GameLabels.StatBuff.HitPointsDown
+                            Case GameLabels.StatBuff.AccuracyDown
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.HitPoints, -1)
-                            Case GameLabels.StatBuff.HitPointsUp
+                            Case GameLabels.StatBuff.AccuracyUp
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.HitPoints, 1)
-                            Case GameLabels.StatBuff.GuardDown
+                            Case GameLabels.StatBuff.DefenseDown
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Guard, -1)
-                            Case GameLabels.StatBuff.GuardUp
+                            Case GameLabels.StatBuff.DefenseUp
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Guard, 1)
-                            Case GameLabels.StatBuff.CautionDown
+                            Case GameLabels.StatBuff.EvasionDown
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Caution, -1)
-                            Case GameLabels.StatBuff.CautionUp
+                            Case GameLabels.StatBuff.EvasionUp
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Caution, 1)
-                            Case GameLabels.StatBuff.AgilityDown
+                            Case GameLabels.StatBuff.SpeedDown
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Agility, -1)
-                            Case GameLabels.StatBuff.AgilityUp
+                            Case GameLabels.StatBuff.SpeedUp
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Agility, 1)
                         End Select
                     End If
@@ -205,7 +205,7 @@ Public Class FormationPanel
                 Case GameLabels.ActionKind.Tournament
                     If Painter.Expedition.GetPriceTier(iSelectRank) > Painter.CompanyState.Gold Then valid = False
             End Select
-            If Painter.CompanyState.Energy < Painter.Finance.GetMoveEnergy(Painter.Expedition.GetLocationTier(iExpeditionID)) Then valid = False
+            If Painter.CompanyState.Energy < Painter.Finance.GetSlotBonus(Painter.Expedition.GetLocationTier(iExpeditionID)) Then valid = False
 
             ig = Painter.Expedition.GetCharacter(iExpeditionID)
             parValue = 0
@@ -399,7 +399,7 @@ Public Class FormationPanel
                 If iMemberID(i) > 0 Then
                     cntMember += 1
                     '素の観察力取得
-                    tmpMember = Painter.Finance.GetMember(iMemberID(i))
+                    tmpMember = Painter.Finance.FindCharacter(iMemberID(i))
                     ' Index 5 is used as the member's base Observe value. Each bonus then scales
                     ' it with its magnitude and ten times that magnitude; for example, +3 calls
                     ' ApplyMarkup(obz, 3, 30, True).
@@ -452,7 +452,7 @@ Public Class FormationPanel
             If iWork > cfBase.Ammo Then clSlot.ValueColorHex = "ff0000"
             clList.Add(clSlot)
 
-            cl = New GraphicsHelpers.TextLine("行動力 ", Painter.Finance.GetMoveEnergy(Painter.Expedition.GetLocationTier(iExpeditionID)), X + 2, Y + 80, W, 20)
+            cl = New GraphicsHelpers.TextLine("行動力 ", Painter.Finance.GetSlotBonus(Painter.Expedition.GetLocationTier(iExpeditionID)), X + 2, Y + 80, W, 20)
             If cl.NumericValue > Painter.CompanyState.Energy Then cl.ValueColorHex = "ff0000"
             clList.Add(cl)
 
@@ -781,7 +781,7 @@ Public Class FormationPanel
         ' until that is true.
         For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
             clfor = GetIncreseValueMember(i + 1)
-            cMember = Painter.Finance.GetMember(iMemberID(i))
+            cMember = Painter.Finance.FindCharacter(iMemberID(i))
 
             cUnit = New UnitRecord("王国見聞録Ⅲ")
             cChara = Painter.IslandCatalog.FindDialog(iMemberID(i))
@@ -789,7 +789,7 @@ Public Class FormationPanel
                 ' MaxLevel carries the 1-based slot number and Level carries the member ID; the
                 ' ordering loop and the key rely on both.
                 .MaxLevel = i + 1
-                .Hunger = Painter.Finance.GetMemberHunger(iMemberID(i))
+                .Hunger = Painter.Finance.GetBaseAccuracy(iMemberID(i))
                 .Level = iMemberID(i)
                 .Experience = cMember.Turns
                 .Gold = cMember(9)
@@ -832,13 +832,13 @@ Public Class FormationPanel
             Next wk
             '
             For BonusCont As Integer = 0 To 6
-                cUnit.SetFlag(BonusCont, Painter.Finance.HasAilment(iMemberID(i), CType(BonusCont, GameLabels.StatusAilment)))
+                cUnit.SetFlag(BonusCont, Painter.Finance.HasStatusEffect(iMemberID(i), CType(BonusCont, GameLabels.StatusAilment)))
             Next BonusCont
 
             For GearCont As Integer = 0 To 2
                 cUnit.SetLimit(GearCont, cMember.GetBonus(GearCont))
                 If cUnit.GetLimit(GearCont) > 0 Then
-                    cUnit.SetBonus(GearCont, Painter.Finance.GetEquipmentBonus(cUnit.Level, cUnit.GetLimit(GearCont)))
+                    cUnit.SetBonus(GearCont, Painter.Finance.GetSkillLevel(cUnit.Level, cUnit.GetLimit(GearCont)))
                 End If
             Next GearCont
 
@@ -907,7 +907,7 @@ Public Class FormationPanel
         Dim cStatus As SextetStatus
         '
         For i = 0 To Painter.Expedition.GetLocationTier(iExpeditionID) - 1
-            ' Members and unlocked effects are written into the level block before DecideValue.
+            ' Members and unlocked effects are written into the level block before AddHealth.
             ' Locked slots keep whatever they already held.
             ig(i) = iMemberID(i)
         Next
@@ -919,7 +919,7 @@ Public Class FormationPanel
             End If
         Next
         '
-        ig.DecideValue(1)
+        ig.AddHealth(1)
 
         Dim expName As String = "王国見聞録Ⅲ"
         cEX = New CharacterStats(expName)
@@ -978,7 +978,7 @@ Public Class FormationPanel
         ' Action points and cost are charged before the event is raised, so handlers see the
         ' reduced amounts. GetPartyMember is built at raise time, after the level block was
         ' updated.
-        Painter.CompanyState.SpendEnergy(Painter.Finance.GetMoveEnergy(cgl.Value2))
+        Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(cgl.Value2))
         Select Case opeExpedition
             Case GameLabels.ActionKind.Exploration
                 cProgress = Painter.Expedition.GetExplorer(iSelectMaze)

@@ -34,7 +34,7 @@ Partial Public Class FormationScreen
             lbWeapon.Text = "武器"
             lbArmer.Text = "防具"
             For i As Integer = 0 To 2
-                Me.lbSkillSlots(i).Text = "攻撃の追加効果" & i + 1 & "　発動" & Painter.Finance.bxy(i) & "%"
+                Me.lbSkillSlots(i).Text = "攻撃の追加効果" & i + 1 & "　発動" & Painter.Finance.GetAbilityBonus(i) & "%"
             Next
         End If
     End Sub
@@ -99,13 +99,13 @@ Partial Public Class FormationScreen
     Private Sub SkillSlot_MouseClick(sender As Object, e As MouseEventArgs)
         Dim TabNum As Integer = DirectCast(sender, PictureBox).Tag
         Dim SelectList As ArrayList
-        SelectList = Painter.Finance.byc(_memberId, TabNum)
+        SelectList = Painter.Finance.GetSkillRemovalOptions(_memberId, TabNum)
         If SelectList.Count > 0 Then
             Dim SkillNum As Integer = 0
             Dim sText As String = "セットする攻撃の追加効果を選択してください"
             Dim ListTitle As String = "セット追加効果"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
-                Painter.Finance.byd(_memberId, SkillNum, TabNum)
+                Painter.Finance.SetSlotSkill(_memberId, SkillNum, TabNum)
                 ebd()
             End If
         Else
@@ -132,13 +132,13 @@ Partial Public Class FormationScreen
         End If
     End Sub
     Private Sub lbArmer_MouseClick(sender As Object, e As MouseEventArgs) Handles lbArmer.MouseClick
-        Dim SelectList As ArrayList = Painter.Finance.caa(_memberId)
+        Dim SelectList As ArrayList = Painter.Finance.GetAccessoryOptions(_memberId)
         If SelectList.Count > 0 Then
             Dim SkillNum As Integer = 0
             Dim sText As String = "装備する防具を選んでください"
             Dim ListTitle As String = "装備防具リスト"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
-                Painter.Finance.bxf(_memberId, SkillNum)
+                Painter.Finance.SetSecondaryWeapon(_memberId, SkillNum)
                 Me.RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
                 ebd()
             End If
@@ -147,13 +147,13 @@ Partial Public Class FormationScreen
         End If
     End Sub
     Private Sub lbWeapon_MouseClick(sender As Object, e As MouseEventArgs) Handles lbWeapon.MouseClick
-        Dim SelectList As ArrayList = Painter.Finance.bzz(_memberId)
+        Dim SelectList As ArrayList = Painter.Finance.GetEquipmentOptions(_memberId)
         If SelectList.Count > 0 Then
             Dim SkillNum As Integer = 0
             Dim sText As String = "装備する武器を選んでください"
             Dim ListTitle As String = "装備武器リスト"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
-                Painter.Finance.bxe(_memberId, SkillNum)
+                Painter.Finance.SetPrimaryWeapon(_memberId, SkillNum)
                 RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
                 ebd()
             End If
@@ -163,13 +163,13 @@ Partial Public Class FormationScreen
     End Sub
 
     Private Sub LearningAttackSkill_MouseClick(sender As Object, e As MouseEventArgs) Handles LearningAttackSkill.MouseClick
-        Dim SelectList As ArrayList = Painter.Finance.bxm(_memberId)
+        Dim SelectList As ArrayList = Painter.Finance.GetLearnableSkills(_memberId)
         If SelectList.Count > 0 Then
             Dim SkillNum As Integer = 0
             Dim sText As String = "獲得する攻撃の追加効果を選択してください"
             Dim ListTitle As String = "攻撃追加効果"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
-                Painter.Finance.bxv(_memberId, SkillNum)
+                Painter.Finance.LearnSkill(_memberId, SkillNum)
                 ebd()
                 RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
             End If
@@ -178,13 +178,13 @@ Partial Public Class FormationScreen
         End If
     End Sub
     Private Sub LvUpSkill_MouseClick(sender As Object, e As MouseEventArgs) Handles LvUpSkill.MouseClick
-        Dim SelectList As ArrayList = Painter.Finance.bxq(_memberId)
+        Dim SelectList As ArrayList = Painter.Finance.GetSkillDisplayList(_memberId)
         If SelectList.Count > 0 Then
             Dim SkillNum As Integer = 0
             Dim sText As String = "レベルアップする攻撃の追加効果を選択してください"
             Dim ListTitle As String = "攻撃追加効果"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
-                Painter.Finance.bxu(_memberId, SkillNum)
+                Painter.Finance.UpgradeSkill(_memberId, SkillNum)
                 ebd()
                 RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
             End If
@@ -193,13 +193,13 @@ Partial Public Class FormationScreen
         End If
     End Sub
     Private Sub lbMedicine_MouseClick(sender As Object, e As MouseEventArgs) Handles lbMedicine.MouseClick
-        Dim SelectList As ArrayList = Painter.Finance.bzq(_memberId)
+        Dim SelectList As ArrayList = Painter.Finance.GetCraftOptions(_memberId)
         If SelectList.Count > 0 Then
             Dim SkillNum As Integer = 0
             Dim sText As String = "どの薬を使用しますか?"
             Dim ListTitle As String = "薬消費"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
-                Dim Str As String = Painter.Finance.bzp(_memberId, SkillNum)
+                Dim Str As String = Painter.Finance.ApplyItemEffect(_memberId, SkillNum)
                 PromptConfirm(Str, False)
                 RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
             End If
@@ -208,13 +208,13 @@ Partial Public Class FormationScreen
         End If
     End Sub
     Private Sub lbAPrecover_MouseClick(sender As Object, e As MouseEventArgs) Handles lbAPrecover.MouseClick
-        Dim SelectList As ArrayList = Painter.Finance.bzs()
+        Dim SelectList As ArrayList = Painter.Finance.GetCookingOptions()
         If SelectList.Count > 0 Then
             Dim SkillNum As Integer = 0
             Dim sText As String = "どの薬を使用しますか?"
             Dim ListTitle As String = "薬消費"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
-                Dim Str As String = Painter.Finance.bzp(0, SkillNum)
+                Dim Str As String = Painter.Finance.ApplyItemEffect(0, SkillNum)
                 PromptConfirm(Str, False)
                 Me.ResetView()
             End If

@@ -649,6 +649,9 @@ Public Class LevelBlock
     Public Sub RemoveHealth(ByVal 値 As Integer)
         Me.値_Health.Decrease(値)
     End Sub
+    Public Sub AddHealth(ByVal 値 As Integer)
+        Me.値_Health.Increase(値)
+    End Sub
     ''' <summary>
     ''' Indices 0 to 4 are valid. Index 5 and above reads as 0, and a write there does nothing.
     ''' A negative index is not checked and throws IndexOutOfRangeException.

@@ -1414,6 +1414,10 @@ Public Class GameDataStore
         Return rewardCollection
     End Function
 
+    Public Function PuzzleList() As Collection
+        Return puzzleCollection
+    End Function
+
     ''' <summary>
     ''' This is the only way to reach code rows, since they carry no key.
     ''' </summary>

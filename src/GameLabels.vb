@@ -1472,6 +1472,7 @@ Public Class GameLabels
         SpearAndLongspear
         BowAndCrossbow
         ClothesAndArmor
+        全て = 0
     End Enum
 
 End Class

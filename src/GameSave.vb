@@ -279,7 +279,7 @@ Public Class GameSave
     Public Function RollEncounterId(ByVal ileType As Integer, ByVal ileNumber As Integer) As Integer
         Dim tResult As Integer = 0
 
-        Dim tBefor As Collection = Painter.IslandCatalog.CodeList
+        Dim tBefor As Collection = Painter.IslandCatalog.PuzzleList
         Dim tAfter As New Collection
         '条件に一致する陣形を抽出
         For Each tItem As IntIntStringRecord In tBefor
@@ -306,7 +306,7 @@ Public Class GameSave
     Public Function BuildTileGrid(ByVal ileType As Integer, ByVal ileNumber As Integer) As Collection
         Dim tResult As New Collection
         Dim tID As Integer
-        Dim tBefor As Collection = Painter.IslandCatalog.ZoneList
+        Dim tBefor As Collection = Painter.IslandCatalog.CodeList
         tID = RollEncounterId(ileType, ileNumber)
         If tID > 0 Then
             Dim tCount As Integer = 1
@@ -370,12 +370,12 @@ TMP_NEXT:
         tItem01.AddToFifth(1)
         Dim tEstate As SixIntTableRecord = GetRewardEntry(ileTerm, MirrorRow(Painter.CompanyState.GetTurnOfYear))
         Select Case tEstate.Value4
-            Case Is = GameLabels.RequestReward.資源
+            Case Is = GameLabels.RequestReward.Bounty
                 Painter.CompanyState.AddGold(tEstate.Value6, True)
-            Case Is = GameLabels.RequestReward.施設素材, GameLabels.RequestReward.種族契約
+            Case Is = GameLabels.RequestReward.Resource, GameLabels.RequestReward.Ticket
                 Painter.CompanyState.AddWorkshopLevel(tEstate.Value5, tEstate.Value6)
-            Case Is = GameLabels.RequestReward.作物
-                Painter.Finance.bzu(tEstate.Value5, tEstate.Value6)
+            Case Is = GameLabels.RequestReward.Medicine
+                Painter.Finance.AddCraftedStock(tEstate.Value5, tEstate.Value6)
         End Select
         Return tResult
     End Function
@@ -453,14 +453,14 @@ TMP_NEXT:
         Dim tResult As String = ""
         Dim tEstate As SixIntTableRecord = GetRewardEntry(ileSeasonID, ileTerm)
         Select Case tEstate.Value4
-            Case Is = GameLabels.RequestReward.資源
+            Case Is = GameLabels.RequestReward.Bounty
                 tResult = "賞金" & tEstate.Value6 & "J"
-            Case Is = GameLabels.RequestReward.施設素材
+            Case Is = GameLabels.RequestReward.Resource
                 tResult = Painter.Labels.ResourceGradeLabel(tEstate.Value5) & tEstate.Value6 & "個"
-            Case Is = GameLabels.RequestReward.種族契約
+            Case Is = GameLabels.RequestReward.Ticket
                 tResult = Painter.Labels.TicketGradeLabel(tEstate.Value5) & tEstate.Value6 & "枚"
-            Case Is = GameLabels.RequestReward.作物
-                tResult = Painter.Finance.bzx(tEstate.Value5) & tEstate.Value6 & "個"
+            Case Is = GameLabels.RequestReward.Medicine
+                tResult = Painter.Finance.GetRecipeName(tEstate.Value5) & tEstate.Value6 & "個"
         End Select
         Return tResult
     End Function
@@ -880,7 +880,7 @@ TMP_NEXT:
         For Each tItem In stockList
             With tItem
                 If .First = ileID Then
-                    .ApplySecondDelta(1)
+                    .IncreaseSecond(1)
                     Exit For
                 End If
             End With
@@ -1263,8 +1263,8 @@ TMP_NEXT:
                 With tdata01
                     .SetText(0, 0)
                     .SetText(1, tItem07.QuestTitle)
-                    .SetText(2, Painter.Finance.bzk(tItem07.QuestId))
-                    .SetText(3, Painter.Finance.bys(tItem07.QuestId))
+                    .SetText(2, Painter.Finance.GetStock(tItem07.QuestId))
+                    .SetText(3, Painter.Finance.GetResearchProgress(tItem07.QuestId))
                     .SetText(4, Painter.Labels.TicketGradeLabel(tItem07.Duration) & "1枚")
                     If Painter.CompanyState(tItem07.Duration) = 0 Then .SetAltText(4, "ff0000")
                     .SetText(5, tItem07.QuestId)
@@ -1590,7 +1590,7 @@ TMP_SETOK:
         Do
             If tSkill(tCount) > 0 Then
                 Dim tItem02 As ItemData = Painter.IslandCatalog.FindBonus(tSkill(tCount))
-                tResult = CommonUtils.aci(tResult, tItem02.Name & " Lv" & tLv(tCount))
+                tResult = CommonUtils.AppendLine(tResult, tItem02.Name & " Lv" & tLv(tCount))
             End If
             tCount += 1
         Loop While tCount <= 2

@@ -486,29 +486,29 @@ Public Class GameWorld
         Dim ret As String = ""
 
         Select Case e
-            Case GameLabels.Perk.物理減衰
+            Case GameLabels.Perk.AbsoluteDefense
                 ret = "戦闘時、10%の確率でダメージを無効にする"
-            Case GameLabels.Perk.魔法減衰
+            Case GameLabels.Perk.GreatDefense
                 ret = "戦闘時、20%の確率でダメージを半減する"
-            Case GameLabels.Perk.WP無効
+            Case GameLabels.Perk.SaintPrayer
                 ret = "戦闘時、15%の確率でWP消費を無効にする"
-            Case GameLabels.Perk.瀕死回復
+            Case GameLabels.Perk.AngelGuard
                 ret = "戦闘時、瀕死状態になると、最大HPの50%を回復することがある"
-            Case GameLabels.Perk.蘇生
+            Case GameLabels.Perk.ArchangelBreath
                 ret = "探索時、HPが0になっても一度だけ全回復する"
-            Case GameLabels.Perk.研究上昇
+            Case GameLabels.Perk.DemonWhisper
                 ret = "研究時、通常より能力を発揮することがある"
-            Case GameLabels.Perk.状態異常無効
+            Case GameLabels.Perk.SpiritBlessing
                 ret = "毒、麻痺、呪い無効"
-            Case GameLabels.Perk.交易上昇
+            Case GameLabels.Perk.HaggleMaster
                 ret = "交易品売却時、高く売れることがある"
-            Case GameLabels.Perk.設計上昇
+            Case GameLabels.Perk.StrongArm
                 ret = "建設時、通常より能力を発揮することがある"
-            Case GameLabels.Perk.交渉向上
+            Case GameLabels.Perk.Debater
                 ret = "交渉時、通常より能力を発揮することがある"
-            Case GameLabels.Perk.経営上昇
+            Case GameLabels.Perk.CostCutter
                 ret = "経営時、通常より能力を発揮することがある"
-            Case GameLabels.Perk.疲労回復
+            Case GameLabels.Perk.SuperRegen
                 ret = "疲労がたまったとき、60%の確率で疲労が0になることがある"
         End Select
 
@@ -755,7 +755,7 @@ Public Class GameWorld
 
                 str.AddScore(1)
                 If FindVisitorProgress(id, str.Score + 1) = 0 Then
-                    ret = CommonUtils.aci(ret, vbCrLf & pro.Label & "が仲間になりました")
+                    ret = CommonUtils.AppendLine(ret, vbCrLf & pro.Label & "が仲間になりました")
                     str.IsUnlocked = True
                 End If
 
@@ -1083,17 +1083,17 @@ Public Class GameWorld
         Dim pro As CharacterRecord = Painter.IslandCatalog.FindDialog(mn)
         Dim b_value As GameLabels.EquipmentKind = pro.Stat17
         Select Case b_value
-            Case GameLabels.EquipmentKind.製作
+            Case GameLabels.EquipmentKind.Bow
                 ret = 60
-            Case GameLabels.EquipmentKind.調理
+            Case GameLabels.EquipmentKind.Crossbow
                 ret = 70
-            Case GameLabels.EquipmentKind.採取
+            Case GameLabels.EquipmentKind.Spear
                 ret = 65
-            Case GameLabels.EquipmentKind.木工
+            Case GameLabels.EquipmentKind.Sword
                 ret = 70
-            Case GameLabels.EquipmentKind.漁業
+            Case GameLabels.EquipmentKind.Longspear
                 ret = 75
-            Case GameLabels.EquipmentKind.剥製
+            Case GameLabels.EquipmentKind.Greatsword
                 ret = 80
         End Select
 
@@ -1195,7 +1195,7 @@ Public Class GameWorld
                     exc = True
                 End If
                 '疲労回復チェック
-                If exc = True AndAlso mn_eve = GameLabels.Perk.疲労回復 AndAlso .Experience >= 70 AndAlso CommonUtils.NextRandom(1, 100) <= 65 Then
+                If exc = True AndAlso mn_eve = GameLabels.Perk.SuperRegen AndAlso .Experience >= 70 AndAlso CommonUtils.NextRandom(1, 100) <= 65 Then
                     exc = False
                     .Experience = 0
                     Dim sub_msg As New GraphicsHelpers.TextLine(GetCharacterName(id) & "は" & Painter.Labels.PerkLabel(mn_eve) & "で疲労がなくなった", 0, 0, 300, 20)
@@ -1327,15 +1327,15 @@ Public Class GameWorld
                                 check = False
                         End Select
                         Select Case pro.Stat17
-                            Case GameLabels.EquipmentKind.木工, GameLabels.EquipmentKind.剥製
+                            Case GameLabels.EquipmentKind.Sword, GameLabels.EquipmentKind.Greatsword
                                 If sk_id = EffectType.RowAttack Then
                                     check = True
                                 End If
-                            Case GameLabels.EquipmentKind.採取, GameLabels.EquipmentKind.漁業
+                            Case GameLabels.EquipmentKind.Spear, GameLabels.EquipmentKind.Longspear
                                 If sk_id = EffectType.ColumnAttack Then
                                     check = True
                                 End If
-                            Case GameLabels.EquipmentKind.製作, GameLabels.EquipmentKind.調理
+                            Case GameLabels.EquipmentKind.Bow, GameLabels.EquipmentKind.Crossbow
                                 If sk_id = EffectType.BlindAttack Then
                                     check = True
                                 End If
@@ -1675,15 +1675,15 @@ Public Class GameWorld
                             End Select
 
                             Select Case pro.Stat17
-                                Case GameLabels.EquipmentKind.木工, GameLabels.EquipmentKind.剥製
+                                Case GameLabels.EquipmentKind.Sword, GameLabels.EquipmentKind.Greatsword
                                     If .Id = EffectType.RowAttack Then
                                         check = True
                                     End If
-                                Case GameLabels.EquipmentKind.採取, GameLabels.EquipmentKind.漁業
+                                Case GameLabels.EquipmentKind.Spear, GameLabels.EquipmentKind.Longspear
                                     If .Id = EffectType.ColumnAttack Then
                                         check = True
                                     End If
-                                Case GameLabels.EquipmentKind.製作, GameLabels.EquipmentKind.調理
+                                Case GameLabels.EquipmentKind.Bow, GameLabels.EquipmentKind.Crossbow
                                     If .Id = EffectType.BlindAttack Then
                                         check = True
                                     End If
@@ -2126,20 +2126,20 @@ Public Class GameWorld
                     Dim check As Boolean = False
                     Dim tp As GameLabels.EquipmentKind = pro.Stage
                     Select Case tp
-                        Case GameLabels.EquipmentKind.木工, GameLabels.EquipmentKind.剥製
-                            If it = GameLabels.WeaponGroup.木材置き場 AndAlso pro.Duration < yut.Value7 Then
+                        Case GameLabels.EquipmentKind.Sword, GameLabels.EquipmentKind.Greatsword
+                            If it = GameLabels.WeaponGroup.SwordAndGreatsword AndAlso pro.Duration < yut.Value7 Then
                                 check = True
                             End If
-                        Case GameLabels.EquipmentKind.採取, GameLabels.EquipmentKind.漁業
-                            If it = GameLabels.WeaponGroup.資源置き場 AndAlso pro.Duration < yut.Value7 Then
+                        Case GameLabels.EquipmentKind.Spear, GameLabels.EquipmentKind.Longspear
+                            If it = GameLabels.WeaponGroup.SpearAndLongspear AndAlso pro.Duration < yut.Value7 Then
                                 check = True
                             End If
-                        Case GameLabels.EquipmentKind.製作, GameLabels.EquipmentKind.調理
-                            If it = GameLabels.WeaponGroup.調理場 AndAlso pro.Duration < yut.Value7 Then
+                        Case GameLabels.EquipmentKind.Bow, GameLabels.EquipmentKind.Crossbow
+                            If it = GameLabels.WeaponGroup.BowAndCrossbow AndAlso pro.Duration < yut.Value7 Then
                                 check = True
                             End If
-                        Case GameLabels.EquipmentKind.交易, GameLabels.EquipmentKind.輸送, GameLabels.EquipmentKind.投資
-                            If it = GameLabels.WeaponGroup.会議場 AndAlso pro.Duration < yut.Value7 Then
+                        Case GameLabels.EquipmentKind.Clothes, GameLabels.EquipmentKind.Armor, GameLabels.EquipmentKind.HeavyArmor
+                            If it = GameLabels.WeaponGroup.ClothesAndArmor AndAlso pro.Duration < yut.Value7 Then
                                 check = True
                             End If
                     End Select
@@ -2482,20 +2482,20 @@ Public Class GameWorld
                     Select Case kind
                         Case GameLabels.WeaponGroup.全て
                             ret += 1
-                        Case GameLabels.WeaponGroup.木材置き場
-                            If tp = GameLabels.EquipmentKind.木工 Or tp = GameLabels.EquipmentKind.剥製 Then
+                        Case GameLabels.WeaponGroup.SwordAndGreatsword
+                            If tp = GameLabels.EquipmentKind.Sword Or tp = GameLabels.EquipmentKind.Greatsword Then
                                 ret += 1
                             End If
-                        Case GameLabels.WeaponGroup.資源置き場
-                            If tp = GameLabels.EquipmentKind.採取 Or tp = GameLabels.EquipmentKind.漁業 Then
+                        Case GameLabels.WeaponGroup.SpearAndLongspear
+                            If tp = GameLabels.EquipmentKind.Spear Or tp = GameLabels.EquipmentKind.Longspear Then
                                 ret += 1
                             End If
-                        Case GameLabels.WeaponGroup.調理場
-                            If tp = GameLabels.EquipmentKind.製作 Or tp = GameLabels.EquipmentKind.調理 Then
+                        Case GameLabels.WeaponGroup.BowAndCrossbow
+                            If tp = GameLabels.EquipmentKind.Bow Or tp = GameLabels.EquipmentKind.Crossbow Then
                                 ret += 1
                             End If
-                        Case GameLabels.WeaponGroup.会議場
-                            If tp = GameLabels.EquipmentKind.交易 Or tp = GameLabels.EquipmentKind.輸送 Or tp = GameLabels.EquipmentKind.投資 Then
+                        Case GameLabels.WeaponGroup.ClothesAndArmor
+                            If tp = GameLabels.EquipmentKind.Clothes Or tp = GameLabels.EquipmentKind.Armor Or tp = GameLabels.EquipmentKind.HeavyArmor Then
                                 ret += 1
                             End If
                     End Select
@@ -2786,31 +2786,31 @@ Public Class GameWorld
             Dim eve As GameLabels.StatusAilment = GameLabels.StatusAilment.火傷
             Dim cure As Boolean = True
             Select Case kind
-                Case GameLabels.RecoveryKind.料理
-                Case GameLabels.RecoveryKind.HP回復
+                Case GameLabels.RecoveryKind.HealActionPower
+                Case GameLabels.RecoveryKind.HealStamina
                     mn.AddTurns(pro.BuyPrice)
                     If mn.Turns > mn(0) Then
                         mn.Turns = mn(0)
                     End If
                     ret = ret.Insert(ret.Count - 2, "が" & pro.BuyPrice) & "しました"
                     cure = False
-                Case GameLabels.RecoveryKind.疲労回復
+                Case GameLabels.RecoveryKind.HealFatigue
                     mn.SubtractExperience(pro.BuyPrice)
                     ret = ret.Insert(ret.Count - 2, "が" & pro.BuyPrice) & "しました"
                     cure = False
-                Case GameLabels.RecoveryKind.毒治療
+                Case GameLabels.RecoveryKind.HealPoison
                     eve = GameLabels.StatusAilment.毒
-                Case GameLabels.RecoveryKind.気絶治療
+                Case GameLabels.RecoveryKind.HealFaint
                     eve = GameLabels.StatusAilment.気絶
-                Case GameLabels.RecoveryKind.暗闇治療
+                Case GameLabels.RecoveryKind.HealDarkness
                     eve = GameLabels.StatusAilment.暗闇
-                Case GameLabels.RecoveryKind.麻痺治療
+                Case GameLabels.RecoveryKind.HealParalysis
                     eve = GameLabels.StatusAilment.麻痺
-                Case GameLabels.RecoveryKind.呪い治療
+                Case GameLabels.RecoveryKind.HealCurse
                     eve = GameLabels.StatusAilment.呪い
-                Case GameLabels.RecoveryKind.流血治療
+                Case GameLabels.RecoveryKind.HealBleeding
                     eve = GameLabels.StatusAilment.流血
-                Case GameLabels.RecoveryKind.火傷治療
+                Case GameLabels.RecoveryKind.HealBurn
                     eve = GameLabels.StatusAilment.火傷
             End Select
 
@@ -2823,7 +2823,7 @@ Public Class GameWorld
                 End If
             End If
         Else
-            If kind = GameLabels.RecoveryKind.料理 Then
+            If kind = GameLabels.RecoveryKind.HealActionPower Then
                 Painter.CompanyState.RestoreEnergy(pro.BuyPrice)
                 ret = ret.Insert(ret.Count - 2, "が" & pro.BuyPrice) & "しました"
             End If
@@ -2846,39 +2846,39 @@ Public Class GameWorld
                     Dim kind As GameLabels.RecoveryKind = pro.Stock
                     Dim check As Boolean = False
                     Select Case kind
-                        Case GameLabels.RecoveryKind.毒治療
+                        Case GameLabels.RecoveryKind.HealPoison
                             If HasStatusEffect(id, GameLabels.StatusAilment.毒) = True Then
                                 check = True
                             End If
-                        Case GameLabels.RecoveryKind.HP回復
+                        Case GameLabels.RecoveryKind.HealStamina
                             If mn.Turns < mn(0) Then
                                 check = True
                             End If
-                        Case GameLabels.RecoveryKind.気絶治療
+                        Case GameLabels.RecoveryKind.HealFaint
                             If HasStatusEffect(id, GameLabels.StatusAilment.気絶) = True Then
                                 check = True
                             End If
-                        Case GameLabels.RecoveryKind.暗闇治療
+                        Case GameLabels.RecoveryKind.HealDarkness
                             If HasStatusEffect(id, GameLabels.StatusAilment.暗闇) = True Then
                                 check = True
                             End If
-                        Case GameLabels.RecoveryKind.麻痺治療
+                        Case GameLabels.RecoveryKind.HealParalysis
                             If HasStatusEffect(id, GameLabels.StatusAilment.麻痺) = True Then
                                 check = True
                             End If
-                        Case GameLabels.RecoveryKind.呪い治療
+                        Case GameLabels.RecoveryKind.HealCurse
                             If HasStatusEffect(id, GameLabels.StatusAilment.呪い) = True Then
                                 check = True
                             End If
-                        Case GameLabels.RecoveryKind.流血治療
+                        Case GameLabels.RecoveryKind.HealBleeding
                             If HasStatusEffect(id, GameLabels.StatusAilment.流血) = True Then
                                 check = True
                             End If
-                        Case GameLabels.RecoveryKind.疲労回復
+                        Case GameLabels.RecoveryKind.HealFatigue
                             If mn.Experience > 0 Then
                                 check = True
                             End If
-                        Case GameLabels.RecoveryKind.火傷治療
+                        Case GameLabels.RecoveryKind.HealBurn
                             If HasStatusEffect(id, GameLabels.StatusAilment.火傷) = True Then
                                 check = True
                             End If
@@ -2907,11 +2907,11 @@ Public Class GameWorld
 
         ret = Painter.Labels.RecoveryKindLabel(kind)
         Select Case kind
-            Case GameLabels.RecoveryKind.料理
+            Case GameLabels.RecoveryKind.HealActionPower
                 ret &= pro.BuyPrice
-            Case GameLabels.RecoveryKind.HP回復
+            Case GameLabels.RecoveryKind.HealStamina
                 ret &= pro.BuyPrice
-            Case GameLabels.RecoveryKind.疲労回復
+            Case GameLabels.RecoveryKind.HealFatigue
                 ret &= pro.BuyPrice
             Case Else
                 ret = ret & pro.BuyPrice & "%"
@@ -2931,7 +2931,7 @@ Public Class GameWorld
                 If .Agility > 0 Then
                     Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(.Strength)
                     Dim kind As GameLabels.RecoveryKind = pro.Stock
-                    If kind = GameLabels.RecoveryKind.料理 Then
+                    If kind = GameLabels.RecoveryKind.HealActionPower Then
                         Dim add As New Row(4)
                         add.SetText(0, 0)
                         add.SetText(1, pro.ShopName)
@@ -3166,7 +3166,7 @@ Public Class GameWorld
                     add.NextText = pro.QuestTitle
                     add.NextText = Painter.Labels.EquipmentKindLabel(tp)
                     add.NextText = pro.Duration + 1
-                    If tp <> GameLabels.EquipmentKind.道具 Then
+                    If tp <> GameLabels.EquipmentKind.Material Then
                         add.NextText = pro.Reward
                     Else
                         add.NextText = ""
@@ -3215,7 +3215,7 @@ Public Class GameWorld
                     add.SetText(1, pro.ShopName)
                     add.SetText(2, lta.Agility)
                     Select Case kind
-                        Case GameLabels.RecoveryKind.HP回復, GameLabels.RecoveryKind.疲労回復, GameLabels.RecoveryKind.料理
+                        Case GameLabels.RecoveryKind.HealStamina, GameLabels.RecoveryKind.HealFatigue, GameLabels.RecoveryKind.HealActionPower
                             add.SetText(3, Painter.Labels.RecoveryKindLabel(kind) & pro.BuyPrice)
                         Case Else
                             add.SetText(3, Painter.Labels.RecoveryKindLabel(kind) & pro.BuyPrice & "％")

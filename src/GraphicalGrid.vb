@@ -519,12 +519,12 @@ Public Class GraphicalGrid
             header = CType(pHeaderSet("header" & CStr(icol)), ColumnDefinition)    'colに該当するヘッダー情報を取得
             ' The first hidden column ends the layout, so no column after it is shown. ColumnCount
             ' ends as the last shown column index, or -1 if none.
-            If header.Kind = ColumnDefinition.ColumnKind.NoDisp Then Exit For  '非表示の場合は処理停止
+            If header.Kind = ColumnDefinition.ColumnKind.Hidden Then Exit For  '非表示の場合は処理停止
 
             dGrid.ColumnCount = dGrid.ColumnCount + 1  '列数を１カウントアップ
             dGrid.ContentWidth = dGrid.ContentWidth + header.Width '幅を足す
             dGrid.ColumnStarts(icol) = dGrid.ContentWidth   'X座標配列に幅を格納
-            If header.Kind = ColumnDefinition.ColumnKind.CheckBox Then 'チェックボックス列のとき
+            If header.Kind = ColumnDefinition.ColumnKind.Footer Then 'チェックボックス列のとき
                 dGrid.HasCheckColumn = True
                 dGrid.CheckColumn = dGrid.ColumnCount  'チェック列として該当列を指定
             End If
@@ -735,7 +735,7 @@ Public Class GraphicalGrid
                     Dim lgRect As Rectangle = GetDispCellArea(lStRow + lDataCounter - dGrid.HeaderRows, icol)
 
                     Select Case header.Kind
-                        Case ColumnDefinition.ColumnKind.CheckBox    'チェックボックスモードの時
+                        Case ColumnDefinition.ColumnKind.Footer    'チェックボックスモードの時
                             If bLogging Then
                                 Painter.Items.AppendText(LogPath, "GridCheck")
                             End If
@@ -745,7 +745,7 @@ Public Class GraphicalGrid
                                 DrawImageCore(pGraphics, header.GetImage(), lgRect)
                             End If
 
-                        Case ColumnDefinition.ColumnKind.ImageMode
+                        Case ColumnDefinition.ColumnKind.Picture
                             If bLogging Then
                                 Painter.Items.AppendText(LogPath, "GridImage")
                             End If
@@ -772,7 +772,7 @@ Public Class GraphicalGrid
 
                             pGraphics.DrawImage(header.GetImage(), AddDX, lgRect.Top + lYAdd, lGraphRect, GraphicsUnit.Pixel)
 
-                        Case ColumnDefinition.ColumnKind.GraphMode
+                        Case ColumnDefinition.ColumnKind.Data
                             If bLogging Then
                                 Painter.Items.AppendText(LogPath, "GridGraph")
                             End If
@@ -799,7 +799,7 @@ Public Class GraphicalGrid
                     ' Graph columns also get their text drawn over the bar. Continue For moves on
                     ' to the next column, not the next row.
                     Select Case header.Kind
-                        Case ColumnDefinition.ColumnKind.TextBox, ColumnDefinition.ColumnKind.GraphMode
+                        Case ColumnDefinition.ColumnKind.Header, ColumnDefinition.ColumnKind.Data
                             If bLogging Then
                                 Painter.Items.AppendText(LogPath, "GridText=" & rowData.GetText(icol))
                             End If
@@ -821,7 +821,7 @@ Public Class GraphicalGrid
                             DrawTextCore(pGraphics, lGraphRectF, rowData.GetText(icol),
                                                  pColor, header.LabelAlignment)
 
-                        Case ColumnDefinition.ColumnKind.ImageMode
+                        Case ColumnDefinition.ColumnKind.Picture
                             '属性表示処理
                             If rowData.GetText(icol) = "" Then
                                 Continue For

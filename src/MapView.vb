@@ -629,7 +629,7 @@ Partial Public Class MapView
         Painter.WorldState.LoadWorldState()
         Painter.Expedition.InitializeSave()
         Painter.FleetState.InitializeFleets()
-        Painter.Finance.Initialize()
+        Painter.Finance.InitializeWorld()
         Me.Redraw(False)
         Me.fScene.PlayScene(1)
     End Sub

@@ -267,7 +267,7 @@ Public Class MarketForm
         Settle = New Collection
         ' The bonus is tried only while SaleBonusUsed is clear, the ailment is absent, and the
         ' seeded roll from 1 to 100 is 15 or less.
-        If Not Painter.WorldState.IsActive AndAlso Not Painter.Finance.HasAilment(1, GameLabels.StatusAilment.交渉術) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal()) <= 15 Then
+        If Not Painter.WorldState.IsActive AndAlso Not Painter.Finance.HasStatusEffect(1, GameLabels.StatusAilment.交渉術) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal()) <= 15 Then
             ' For example, a 1000J sale becomes 1200J. CInt rounds half to even, so 1003J
             ' times 1.2, which is 1203.6, becomes 1204J.
             Money = CInt(Money * 1.2)
@@ -288,7 +288,7 @@ Public Class MarketForm
                     kind = CType(.FirstTotal, GameLabels.TagKind)
                     txt = ""
                     Select Case kind
-                        Case GameLabels.TagKind.名声
+                        Case GameLabels.TagKind.ActionPower
                             ' Levels are read after RecordSale, so the text shows the level
                             ' reached. 名声 is shown as a plain value and every other kind with
                             ' "Lv".
@@ -307,9 +307,9 @@ Public Class MarketForm
         Painter.CompanyState.AddGold(Money, True)
         Painter.WorldState.SetFacilityLevel(Painter.CompanyState.Rank, WeightSum)
         Painter.CompanyState.SetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales, Money)
-        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.売却額, Money)
-        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.売却重量, WeightSum)
-        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.売却数, ItemCount)
+        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.Sales, Money)
+        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.TradeGoodsSoldWeight, WeightSum)
+        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.TradeGoodsSoldQuantity, ItemCount)
         Painter.FleetState.BuildFleetTable()
 
         Honin = New Collection
@@ -1004,7 +1004,7 @@ Public Class MarketForm
                     Dim gb2 As CrewSlot = CType(Me.GoodsPopImg("ID" & CType(selectPos, String)), CrewSlot)
 
                     Dim fg5 As GameLabels.RoomType = CType(gb2.Kind, GameLabels.RoomType)
-                    If fg5 = GameLabels.RoomType.商品 Then
+                    If fg5 = GameLabels.RoomType.Fridge Then
                         If pers.Morale < 100 Then
                             ic = GraphicsHelpers.CreateIconFromBitmap(Painter.ImageStore.GetBitmap(txt), 1, 48, False, False)
 
@@ -1096,7 +1096,7 @@ Public Class MarketForm
                     pers = Painter.IslandCatalog.FindEnemy(fg2.Value3)
 
                     ' A 商品 slot does not take goods whose Morale is 100.
-                    If fg5 = GameLabels.RoomType.商品 AndAlso pers.Morale = 100 Then
+                    If fg5 = GameLabels.RoomType.Fridge AndAlso pers.Morale = 100 Then
                         ShopPictureClick = False
                         Me.selectPos = -1
                         Me.Display.Cursor = Cursors.Default

@@ -107,6 +107,9 @@ Public Class PairStats2
     Public Sub AddToSecond(ByVal amount As Integer)
         secondValue.Decrease(amount)
     End Sub
+    Public Sub IncreaseSecond(ByVal amount As Integer)
+        secondValue.Increase(amount)
+    End Sub
     Private Sub InitializeFields(ByRef key As String)
         firstValue = New ProtectedLong(key, 0, "")
         secondValue = New ProtectedLong(key, 0, "")
@@ -318,6 +321,12 @@ Public Class MixedStats
     End Property
     Public Sub AddToExtra(ByVal amount As Integer)
         extraValue.Decrease(amount)
+    End Sub
+    ''' <summary>
+    ''' Adds a lottery payout to Extra (the turn's prize total).
+    ''' </summary>
+    Public Sub AddPrize(ByVal amount As Integer)
+        extraValue.Increase(amount)
     End Sub
     Public Property Bonus As Integer
         Get

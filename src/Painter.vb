@@ -704,35 +704,35 @@ Module Painter
                 ' itr False places the crew slot on the lower row, 50 below the upper one.
                 ' Slots are right-aligned in four 50-pixel columns: with model.Defense 2, its
                 ' 1 lands in column 4 - 2 + 0 = 2, at x + 100.
-                If .itr = False Then
+                If .IsUpperRow = False Then
                     slotY += 50
-                    slotX = 4 - model.Defense + .its - 1
+                    slotX = 4 - model.Defense + .SectionNo - 1
                     slotX = slotX * 50 + x
                 Else
                     ' Upper-row slots use the same right alignment, counted against
                     ' model.Attack.
-                    slotX = 4 - model.Attack + .its - 1
+                    slotX = 4 - model.Attack + .SectionNo - 1
                     slotX = slotX * 50 + x
                 End If
 
-                Dim roomKind As GameLabels.RoomType = CType(member.itn, GameLabels.RoomType)
+                Dim roomKind As GameLabels.RoomType = CType(member.Work, GameLabels.RoomType)
                 g.DrawImage(ImageStore.GetBitmap(Labels.RoomTypeLabel(roomKind)), slotX, slotY, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
 
-                If .ito > 0 Then
-                    Dim cargo As ProfileRecord = IslandCatalog.FindEnemy(member.ito)
-                    g.DrawImage(ImageStore.GetBitmap(WorldState.FormatTurnCode(member.ito)), slotX, slotY, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                If .ProjectNo > 0 Then
+                    Dim cargo As ProfileRecord = IslandCatalog.FindEnemy(member.ProjectNo)
+                    g.DrawImage(ImageStore.GetBitmap(WorldState.FormatTurnCode(member.ProjectNo)), slotX, slotY, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
 
                     ' Without marks, the slot shows load weight against capacity, quantity,
                     ' price and itu when under 100. With marks, it shows only the quantity and
                     ' the mark.
                     If IsNothing(marks) Then
                         '輸送量
-                        CommonUtils.DrawText(g, member.itp * cargo.Wisdom & "/" & FleetState.GetModuleStatForType(model.Rank, roomKind) & "kg", SmallFont, New RectangleF(slotX, slotY, 50, 16), GetStatusColor(.ito), StringAlignment.Far, StringAlignment.Center, False)
+                        CommonUtils.DrawText(g, member.WorkAmount * cargo.Wisdom & "/" & FleetState.GetModuleStatForType(model.Rank, roomKind) & "kg", SmallFont, New RectangleF(slotX, slotY, 50, 16), GetStatusColor(.ProjectNo), StringAlignment.Far, StringAlignment.Center, False)
 
-                        CommonUtils.DrawText(g, .itp, MediumFont, New RectangleF(slotX, slotY + 18, 50, 16), GetStatusColor(.ito), StringAlignment.Far, StringAlignment.Center, False)
+                        CommonUtils.DrawText(g, .WorkAmount, MediumFont, New RectangleF(slotX, slotY + 18, 50, 16), GetStatusColor(.ProjectNo), StringAlignment.Far, StringAlignment.Center, False)
 
-                        If .itu < 100 Then
-                            CommonUtils.DrawText(g, .itu, MediumFont, New RectangleF(slotX, slotY + 18, 50, 16), GetStatusColor(.ito), StringAlignment.Near, StringAlignment.Center, False)
+                        If .Durability < 100 Then
+                            CommonUtils.DrawText(g, .Durability, MediumFont, New RectangleF(slotX, slotY + 18, 50, 16), GetStatusColor(.ProjectNo), StringAlignment.Near, StringAlignment.Center, False)
                         End If
 
                         ' A supplyRank of 0 falls back to the company's own rank for pricing.
@@ -742,11 +742,11 @@ Module Painter
                         End If
 
                         '単価
-                        CommonUtils.DrawText(g, WorldState.CalculateSalePrice(.ito, rank, .itt) & "J", MediumFont, New RectangleF(slotX, slotY + 32, 50, 16), GetStatusColor(.ito), StringAlignment.Far, StringAlignment.Center, False)
+                        CommonUtils.DrawText(g, WorldState.CalculateSalePrice(.ProjectNo, rank, .SortType) & "J", MediumFont, New RectangleF(slotX, slotY + 32, 50, 16), GetStatusColor(.ProjectNo), StringAlignment.Far, StringAlignment.Center, False)
 
                     Else
 
-                        CommonUtils.DrawText(g, .itp, MediumFont, New RectangleF(slotX, slotY + 32, 50, 16), GetStatusColor(.ito), StringAlignment.Far, StringAlignment.Center, False)
+                        CommonUtils.DrawText(g, .WorkAmount, MediumFont, New RectangleF(slotX, slotY + 32, 50, 16), GetStatusColor(.ProjectNo), StringAlignment.Far, StringAlignment.Center, False)
 
                         Dim mark As TripleStats
                         For Each mark In marks
@@ -760,7 +760,7 @@ Module Painter
                     End If
                 Else
                     Select Case roomKind
-                        Case GameLabels.RoomType.Cargo, GameLabels.RoomType.Hold, GameLabels.RoomType.Tank
+                        Case GameLabels.RoomType.Cabin, GameLabels.RoomType.Fridge, GameLabels.RoomType.Safe
                             ' Empty cargo-type rooms show their capacity only when no cargo
                             ' overlay list is given.
                             If IsNothing(cargoSlots) Then
@@ -768,7 +768,7 @@ Module Painter
                                 CommonUtils.DrawText(g, FleetState.GetModuleStatForType(model.Rank, roomKind) & "kg", SmallFont, New RectangleF(slotX, slotY, 50, 16), Color.White, StringAlignment.Far, StringAlignment.Center, False)
                             End If
 
-                        Case GameLabels.RoomType.Cabin, GameLabels.RoomType.Galley, GameLabels.RoomType.Deck
+                        Case GameLabels.RoomType.SecondClassRoom, GameLabels.RoomType.FirstClassRoom, GameLabels.RoomType.SuiteRoom
                             ' Empty crew rooms show a supply cost only when supplyRank is
                             ' above 0, and a stat value only when marks are given.
                             If supplyRank > 0 Then
@@ -776,7 +776,7 @@ Module Painter
                             End If
 
                             If Not IsNothing(marks) Then
-                                CommonUtils.DrawText(g, .itp & "/" & FleetState.GetModuleStat(model.Rank, roomKind), MediumFont, New RectangleF(slotX, slotY, 50, 50), Color.White, StringAlignment.Center, StringAlignment.Far, False)
+                                CommonUtils.DrawText(g, .WorkAmount & "/" & FleetState.GetModuleStat(model.Rank, roomKind), MediumFont, New RectangleF(slotX, slotY, 50, 50), Color.White, StringAlignment.Center, StringAlignment.Far, False)
                             End If
                     End Select
                 End If
@@ -790,20 +790,20 @@ Module Painter
             Dim cargoSlot As CrewSlot
             For Each cargoSlot In cargoSlots
                 With cargoSlot
-                    If vesselId = .iut AndAlso .iuw > 0 Then
-                        If .iuv = True Then
+                    If vesselId = .ShipId AndAlso .ItemCode > 0 Then
+                        If .IsUpperRow = True Then
                             ' Cargo overlays use the same column formula as the crew slots
                             ' above, with iuv in place of itr, so each icon lands on its slot.
-                            slotX = x + (4 - model.Attack + .iuz - 1) * 50
+                            slotX = x + (4 - model.Attack + .SectionNo - 1) * 50
                         Else
-                            slotX = x + (4 - model.Defense + .iuz - 1) * 50
+                            slotX = x + (4 - model.Defense + .SectionNo - 1) * 50
                         End If
                         Dim rowY As Integer = y + 50
-                        If .iuv = False Then
+                        If .IsUpperRow = False Then
                             rowY += 50
                         End If
 
-                        g.DrawImage(ImageStore.GetBitmap(WorldState.FormatTurnCode(.iuw)), slotX, rowY, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
+                        g.DrawImage(ImageStore.GetBitmap(WorldState.FormatTurnCode(.ItemCode)), slotX, rowY, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                     End If
                 End With
             Next

@@ -42,7 +42,7 @@ Partial Public Class ProxyGatherPanel
     Private Sub RequestSelected() Handles MyBase.ChoiceSelected
         ' The ID column of the checked row names the item to gather.
         Dim id As Integer = cList.GetCellTextByHeader(cList.CheckedRowIndex, "ID")
-        Painter.Finance.RequestProxyGather(mTargetId, id)
+        Painter.Finance.AddProxyTask(mTargetId, id)
 
         PromptYesNo(Painter.Finance.GetItemName(id) & "の採取を代行屋に依頼しました", False)
         HideOverlay()

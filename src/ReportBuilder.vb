@@ -172,6 +172,32 @@ Public Class ReportBuilder
         headerCount += 1
     End Sub
 
+    ''' <summary>
+    ''' A check column ("0" unchecked, else checked). It draws the picture given to SetPicture, a
+    ''' strip with the unchecked state above the checked one.
+    ''' </summary>
+    Public Sub AddCheck(ByVal identifier As String, ByVal width As Integer)
+        Dim col As New ColumnDefinition
+
+        If currentGroup = "" Then
+            Exit Sub
+        End If
+
+        With col
+            .Key = currentGroup
+            .Kind = ColumnDefinition.ColumnKind.Footer
+            .Index = CountGroup(currentGroup) + 1
+            .Identifier = identifier
+            .Width = width
+            .Height = rowHeight
+            .SetImage(pictureImage)
+        End With
+
+        '{collectionに登録}
+        columns.Add(col, "Header" & headerCount, Nothing, Nothing)
+        headerCount += 1
+    End Sub
+
     '{全件取得}
     Public Function GetGroupHeaders(ByVal group As String) As Collection
         Dim i As Integer = 0

@@ -142,7 +142,7 @@ Partial Public Class ResearchPanel
             If _slotSelected(i) = True Then
                 Dim buildData As CharacterRecord = Painter.IslandCatalog.FindDialog(_slotIds(i))
                 Dim buildingCategory As GameLabels.Perk = CType(buildData.Stat19, GameLabels.Perk)
-                If buildingCategory = GameLabels.Perk.大学 Then
+                If buildingCategory = GameLabels.Perk.DemonWhisper Then
                     'バフ発動
                     If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) <= 15 Then
                         intBaseScore = CInt(intBaseScore * 1.2)

@@ -67,7 +67,7 @@ Public Class SaveLoadMenu
         If UBound(myParts) = 4 Then
             Painter.CompanyState.LoadSaveData(myParts(0))
             Painter.WorldState.Deserialize(myParts(1))
-            Painter.Finance.Restore(myParts(2))
+            Painter.Finance.Deserialize(myParts(2))
             Painter.FleetState.DeserializeState(myParts(3))
             Painter.Expedition.Deserialize(myParts(4))
             ' Called only after all five parts are restored.

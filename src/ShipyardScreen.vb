@@ -50,8 +50,8 @@ Partial Public Class ShipyardScreen
             If Not IsNothing(cabinEntries) Then
                 For Each entry As CabinEntry In cabinEntries
                     With entry
-                        If .iue = cabinId Then
-                            result = .iua
+                        If .SlotNo = cabinId Then
+                            result = .Work
                             Exit For
                         End If
                     End With
@@ -67,8 +67,8 @@ Partial Public Class ShipyardScreen
             If Not IsNothing(cabinEntries) Then
                 For Each entry As CabinEntry In cabinEntries
                     With entry
-                        If .iue = cabinId Then
-                            result = .iub
+                        If .SlotNo = cabinId Then
+                            result = .NewWork
                             Exit For
                         End If
                     End With
@@ -82,8 +82,8 @@ Partial Public Class ShipyardScreen
         If Not IsNothing(cabinEntries) Then
             For Each entry As CabinEntry In cabinEntries
                 With entry
-                    If .iue = cabinId Then
-                        .iub = partyId
+                    If .SlotNo = cabinId Then
+                        .NewWork = partyId
                         Exit For
                     End If
                 End With
@@ -484,10 +484,10 @@ Partial Public Class ShipyardScreen
                     Dim spec As RecordEntry = Painter.IslandCatalog.FindMap(ship.Attack)
                     For Each entry As CabinEntry In cabinEntries
                         With entry
-                            If .iub > 0 AndAlso .iua <> .iub Then
+                            If .NewWork > 0 AndAlso .Work <> .NewWork Then
                                 j += Painter.FleetState.GetPointsForClass(spec.Rank)
-                                k += Painter.FleetState.FindModuleBonus(spec.Rank, .iub)
-                                Painter.FleetState.SetCrewAssignment(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), .iue, .iub)
+                                k += Painter.FleetState.FindModuleBonus(spec.Rank, .NewWork)
+                                Painter.FleetState.SetCrewAssignment(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), .SlotNo, .NewWork)
                             End If
                         End With
                     Next
@@ -512,8 +512,8 @@ Partial Public Class ShipyardScreen
                     Dim fOK As Boolean = True
                     For Each entry As CabinEntry In cabinEntries
                         With entry
-                            If .iue = selectedCabinId Then
-                                If .iuc > 0 Then
+                            If .SlotNo = selectedCabinId Then
+                                If .ProjectNo > 0 Then
                                     fOK = False
                                 End If
                                 Exit For
@@ -546,12 +546,12 @@ Partial Public Class ShipyardScreen
                     Dim locUkIdAsClick As Integer = -1
                     For Each entry As CabinEntry In cabinEntries
                         With entry
-                            If e.X >= .iui _
-                                AndAlso e.X <= .iui + 50 _
-                                AndAlso e.Y >= .iuj _
-                                AndAlso e.Y <= .iuj + 50 Then
+                            If e.X >= .X _
+                                AndAlso e.X <= .X + 50 _
+                                AndAlso e.Y >= .Y _
+                                AndAlso e.Y <= .Y + 50 Then
 
-                                locUkIdAsClick = .iue
+                                locUkIdAsClick = .SlotNo
                                 Exit For
                             End If
                         End With

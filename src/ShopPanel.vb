@@ -41,14 +41,14 @@ Partial Public Class ShopPanel
                 ' within 0 to ivm (the stocked count).
                 If e.Delta > 0 Then
                     ' 減らす
-                    If .ivn > 0 Then
-                        .ivn -= 1
+                    If .SellCount > 0 Then
+                        .SellCount -= 1
                         changed = True
                     End If
                 Else
                     ' 増やす
-                    If .ivn < .ivm Then
-                        .ivn += 1
+                    If .SellCount < .HeldCount Then
+                        .SellCount += 1
                         changed = True
                     End If
                 End If
@@ -86,12 +86,12 @@ Partial Public Class ShopPanel
         For Each tem As StockEntry In Me.entries
             With tem
                 ' Only entries with a discard count above zero add weight and price.
-                If .ivn > 0 Then ' 処分する場合
-                    Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(.ivk)
+                If .SellCount > 0 Then ' 処分する場合
+                    Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(.ItemCode)
                     ' 総重量に追加
-                    sumKg += que.Wisdom * .ivn
+                    sumKg += que.Wisdom * .SellCount
                     ' 総額
-                    sumPrice += .ivp * .ivn
+                    sumPrice += .SellPrice * .SellCount
                 End If
             End With
         Next
@@ -149,7 +149,7 @@ Partial Public Class ShopPanel
         ' is simply not drawn.
         Try
             Dim view As StockEntry = Me.entries("ID" & key)
-            Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(view.ivk)
+            Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(view.ItemCode)
             With Me.positions(key)
                 ' Repaint the shop background under the cell first, so old text and the hover
                 ' border are overwritten rather than stacked.
@@ -160,16 +160,16 @@ Partial Public Class ShopPanel
                 e.DrawImage(Painter.ImageStore.GetBitmap(Painter.WorldState.FormatTurnCode(que.RecordId)), .X + 3, .Y + 3, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
                 ' 基礎情報記入
                 ' 価格
-                CommonUtils.DrawText(e, view.ivp & "J", Painter.BodyFont, New RectangleF(.X + 3, .Y + 1, 100 - 4, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
+                CommonUtils.DrawText(e, view.SellPrice & "J", Painter.BodyFont, New RectangleF(.X + 3, .Y + 1, 100 - 4, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
                 ' 単位重量
                 CommonUtils.DrawText(e, que.Wisdom & "Kg", Painter.BodyFont, New RectangleF(.X + 3, .Y + 16, 100 - 4, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
                 ' 所持数
-                CommonUtils.DrawText(e, view.ivm & "C", Painter.BodyFont, New RectangleF(.X + 3, .Y + 31, 100 - 4, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
+                CommonUtils.DrawText(e, view.HeldCount & "C", Painter.BodyFont, New RectangleF(.X + 3, .Y + 31, 100 - 4, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
                 ' 処分数と重量
-                CommonUtils.DrawText(e, view.ivn & "C/" & (view.ivn * que.Wisdom) & "kg", Painter.BodyFont, New RectangleF(.X + 3, .Y + 61, 100 - 4, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
+                CommonUtils.DrawText(e, view.SellCount & "C/" & (view.SellCount * que.Wisdom) & "kg", Painter.BodyFont, New RectangleF(.X + 3, .Y + 61, 100 - 4, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
                 ' 賞味期限処理
-                If view.ivs < 100 AndAlso view.ivs >= 0 Then
-                    CommonUtils.DrawText(e, "賞味期限" & view.ivs & "Turn", Painter.BodyFont, New RectangleF(.X, .Y + 76, 100, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
+                If view.Life < 100 AndAlso view.Life >= 0 Then
+                    CommonUtils.DrawText(e, "賞味期限" & view.Life & "Turn", Painter.BodyFont, New RectangleF(.X, .Y + 76, 100, 16 - 1), Color.White, StringAlignment.Far, StringAlignment.Center, False)
                 End If
                 ' ホバー処理ならば
                 If hov Then
@@ -194,9 +194,9 @@ Partial Public Class ShopPanel
                 Dim view As StockEntry = Me.entries("ID" & key)
                 Try
                     ' If this lookup throws, the card is skipped and the outer frame stays blank.
-                    Dim vdata As CounterBlock = Painter.FleetState.GetVessel(view.ivh)
+                    Dim vdata As CounterBlock = Painter.FleetState.GetVessel(view.ShipId)
                     ' 文書の挿入
-                    Painter.DrawShipCard(e, view.ivh, 20, 300, view.ivg, "", Nothing, 0, Nothing)
+                    Painter.DrawShipCard(e, view.ShipId, 20, 300, view.SlotNo, "", Nothing, 0, Nothing)
                 Catch ex As Exception
                 End Try
             Catch ex As Exception
@@ -220,7 +220,7 @@ Partial Public Class ShopPanel
             For Each b As StockEntry In Me.entries
                 ' ivr is used as the cell key, so it must equal the "ID" suffix and the positions
                 ' index.
-                Me.DrawEntry(g, b.ivr, False)
+                Me.DrawEntry(g, b.Index, False)
             Next
 
             ' 重量計算値
@@ -293,15 +293,15 @@ Partial Public Class ShopPanel
         Dim mes2 As New Collection
         For Each cview As StockEntry In Me.entries
             With cview
-                If .ivn > 0 Then
-                    Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(.ivk)
+                If .SellCount > 0 Then
+                    Dim que As ProfileRecord = Painter.IslandCatalog.FindEnemy(.ItemCode)
                     ' 商店街の引き払いメッセージ
-                    Painter.AddTextItem(mes, que.Label & "を" & .ivn & "個破棄しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
+                    Painter.AddTextItem(mes, que.Label & "を" & .SellCount & "個破棄しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     ' This uses the same 10-per-kg rate as the summary. For example, 2 items of
                     ' 5kg cost 100J.
-                    scount += .ivn * que.Wisdom * 10
+                    scount += .SellCount * que.Wisdom * 10
                     ' 実際の土着特産品と更新
-                    Painter.FleetState.ReleaseCrewCount(.ivh, .ivg, .ivn)
+                    Painter.FleetState.ReleaseCrewCount(.ShipId, .SlotNo, .SellCount)
                 End If
             End With
         Next
@@ -327,8 +327,8 @@ Partial Public Class ShopPanel
             For Each e2 As StockEntry In Me.entries
                 ' This always sets each count to its maximum and does not toggle. Lowering counts
                 ' again takes the wheel.
-                e2.ivn = e2.ivm
-                Me.DrawEntry(g, e2.ivr, False)
+                e2.SellCount = e2.HeldCount
+                Me.DrawEntry(g, e2.Index, False)
             Next
 
             ' 重量計算値

@@ -25,7 +25,7 @@ Partial Public Class SmithyScreen
             Case GameLabels.ActionKind.修理
                 SetConfirmButtonText("修理する")
 
-                Dim uList As ArrayList = Painter.Finance.byl(workerId)
+                Dim uList As ArrayList = Painter.Finance.GetBuildMenu(workerId)
 
 
                 If uList.Count > 0 Then
@@ -37,7 +37,7 @@ Partial Public Class SmithyScreen
             Case GameLabels.ActionKind.生産
                 SetConfirmButtonText("作成する")
 
-                Dim uList As ArrayList = Painter.Finance.byn(workerId)
+                Dim uList As ArrayList = Painter.Finance.GetUpgradeMenu(workerId)
 
 
                 If uList.Count > 0 Then
@@ -95,13 +95,13 @@ Partial Public Class SmithyScreen
         Select Case currentAction
             Case GameLabels.ActionKind.修理
                 Dim i As Integer = cList.GetCellTextByHeader(cList.CheckedRowIndex, "ID")
-                Painter.Finance.byg(i)
-                message = Painter.Finance.bzj(i) & "を修理してもらいました"
+                Painter.Finance.BuildFacility(i)
+                message = Painter.Finance.GetItemName(i) & "を修理してもらいました"
                 message &= vbCrLf & "引き続き修理しますか?"
             Case GameLabels.ActionKind.生産
                 Dim i As Integer = cList.GetCellTextByHeader(cList.CheckedRowIndex, "ID")
-                Painter.Finance.byh(i)
-                message = Painter.Finance.bzj(i) & "を作成してもらいました"
+                Painter.Finance.UpgradeFacility(i)
+                message = Painter.Finance.GetItemName(i) & "を作成してもらいました"
                 message &= vbCrLf & "引き続き作成しますか?"
         End Select
 

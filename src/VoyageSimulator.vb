@@ -74,6 +74,16 @@ Partial Public Class VoyageSimulator
         strf.Dispose()
     End Sub
     ''' <summary>
+    ''' メッセージを追加（一番古いものを押し出し、最新を最後の枠に入れる）
+    ''' </summary>
+    ''' <param name="msg">メッセージ</param>
+    Private Sub AddMessage(ByVal msg As String)
+        For li As Integer = 0 To myRetMsg.Length - 2
+            myRetMsg(li) = myRetMsg(li + 1)
+        Next
+        myRetMsg(myRetMsg.Length - 1) = msg
+    End Sub
+    ''' <summary>
     ''' 船の画像サイズを取得
     ''' </summary>
     ''' <param name="ld"></param>
@@ -343,7 +353,7 @@ Partial Public Class VoyageSimulator
 
                     ' Mysterious wind fires at most once per voyage, only after frame 90 and only
                     ' while delay has built up. It cancels all accumulated delay.
-                    Dim clsID As GameLabels.SeaEvent = GameLabels.SeaEvent.MysteriousWind
+                    Dim clsID As GameLabels.SeaEvent = GameLabels.SeaEvent.DivineWind
                     '不思議な風
                     If disEvent = False AndAlso clsEnemyStatus(clsID).GetValue() < 1 AndAlso dflow > 0 AndAlso XFuelCounter > 90 Then
                         If CommonUtils.NextRandom(1, 255) < lTmp AndAlso CommonUtils.NextRandom(1, 100) Mod 5 = 0 Then
@@ -354,7 +364,7 @@ Partial Public Class VoyageSimulator
                         End If
                     End If
 
-                    clsID = GameLabels.SeaEvent.Driftwood
+                    clsID = GameLabels.SeaEvent.LumberFound
                     '木材の入手
                     If disEvent = False AndAlso clsEnemyStatus(clsID).GetValue() < lsCrt.Count AndAlso CommonUtils.NextRandom(1, 100) < lTmp AndAlso CommonUtils.NextRandom(1, 100) Mod 4 = 0 Then
                         ' Driftwood is capped at one per ship. The wood scales with fleet size and
@@ -367,7 +377,7 @@ Partial Public Class VoyageSimulator
                         damageRate = 200
                     End If
 
-                    clsID = GameLabels.SeaEvent.CargoLoss
+                    clsID = GameLabels.SeaEvent.TradeGoodsLeak
                     '交易品の流出
                     If disEvent = False AndAlso clsEnemyStatus(clsID).GetValue() < lsCrt.Count AndAlso CommonUtils.NextRandom(1, 100) Mod 6 = 0 Then
 
@@ -385,7 +395,7 @@ Partial Public Class VoyageSimulator
                     End If
 
                     ' Waves fire at most twice per voyage and add 3 delay points.
-                    clsID = GameLabels.SeaEvent.HighWaves
+                    clsID = GameLabels.SeaEvent.TradeGoodsDamage
                     '大波の被害
                     If disEvent = False AndAlso clsEnemyStatus(clsID).GetValue() < 2 AndAlso CommonUtils.NextRandom(1, 100) Mod 8 = 0 Then
                         Call Painter.FleetState.CollectSalvage(ClsPenalDI, tgtIsl)
@@ -399,7 +409,7 @@ Partial Public Class VoyageSimulator
                     End If
 
                     '暑さによる消費期限の減少
-                    clsID = GameLabels.SeaEvent.Heat
+                    clsID = GameLabels.SeaEvent.Spoilage
                     ' Heat fires only after frame 60, at most twice, and adds 1 delay point.
                     If disEvent = False AndAlso XFuelCounter > 60 AndAlso clsEnemyStatus(clsID).GetValue() < 2 AndAlso CommonUtils.NextRandom(1, 100) Mod 12 = 0 Then
 
@@ -485,7 +495,7 @@ Partial Public Class VoyageSimulator
         ' Uses the ordered island pair. The distance is the route length from DIDR, not the number
         ' of frames sailed.
         Painter.CompanyState.SetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSailDistance, DIDR(ipld1, ipld2))
-        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.SailedDistance, DIDR(ipld1, ipld2))
+        Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.SailDistance, DIDR(ipld1, ipld2))
 
         Dim ret As New StatBlock("王国見聞録Ⅲ")
         With ret

@@ -40,6 +40,9 @@ Public Class ProfileCounters
             i_Value3.SetValue(value)
         End Set
     End Property
+    Public Sub AddToValue3(ByVal amount As Int32)
+        i_Value3.Increase(amount)
+    End Sub
     Public Sub SubtractFromValue3(ByVal amount As Int32)
         i_Value3.Decrease(amount)
     End Sub

@@ -544,6 +544,12 @@ Public Class BattleState
     Public Sub ApplyDamage(ByVal value As Integer)
         Me.damageValue = Me.damageValue - value
     End Sub
+    ''' <summary>
+    ''' Raises Damage (the number of hits) by value; DoubleHit adds 1, so Damage 1 becomes 2.
+    ''' </summary>
+    Public Sub AddHits(ByVal value As Integer)
+        Me.damageValue = Me.damageValue + value
+    End Sub
     Private damageValue As Integer
     Public Property IsCritical() As Boolean
         Get

@@ -22,12 +22,12 @@ Partial Public Class CaptainCabinFirst
     ''' scaled and applied, and then each member gets experience and fatigue.
     ''' </summary>
     Private Sub CaptainCabinFirst_Executed() Handles MyBase.Executed
-        Painter.CompanyState.SpendEnergy(Painter.Finance.WageCost(CountSelected()))
-        Painter.CompanyState.RemoveGold(Painter.Finance.VoyageCost(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Trade), True)
+        Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Trade), True)
         Dim messages, rewards As Microsoft.VisualBasic.Collection
         Dim bonus, cost As Integer
         Dim total As Integer = TotalSelectedValue()
-        cost = Painter.Finance.FatigueCost(GameLabels.ProjectKind.Trade, _counters.Value7, 1)
+        cost = Painter.Finance.RollOutput(GameLabels.ProjectKind.Trade, _counters.Value7, 1)
         messages = New Microsoft.VisualBasic.Collection
         Dim i As Integer
         Dim perk As GameLabels.Perk
@@ -39,7 +39,7 @@ Partial Public Class CaptainCabinFirst
                 perk = CType(member.Stat19, GameLabels.Perk)
                 ' Only the first selected Merchant in slot order is checked. Both outcomes leave
                 ' the loop.
-                If perk = GameLabels.Perk.Merchant Then
+                If perk = GameLabels.Perk.Debater Then
                     ' A roll above 15 on 1-100 means the perk does not fire.
                     If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) > 15 Then
                         Exit For
@@ -66,9 +66,9 @@ Partial Public Class CaptainCabinFirst
         ' one prompt.
         For j = 0 To 11
             If _slotSelected(j) Then
-                Dim crew As PlayerSave = Painter.Finance.GetPlayerSave(_slotIds(j))
-                Painter.Finance.AddExperience(crew.Health, Painter.Finance.ExperienceGain(GameLabels.ProjectKind.Trade, _counters.Value5, _counters.Value7, CountSelected()), True, rewards)
-                Painter.Finance.AddFatigue(crew.Health, Painter.Finance.FatigueCost(GameLabels.ProjectKind.Trade, _counters.Value7, CountSelected()), rewards)
+                Dim crew As PlayerSave = Painter.Finance.FindCharacter(_slotIds(j))
+                Painter.Finance.GainExperience(crew.Health, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Trade, _counters.Value5, _counters.Value7, CountSelected()), True, rewards)
+                Painter.Finance.AddFatigue(crew.Health, Painter.Finance.RollOutput(GameLabels.ProjectKind.Trade, _counters.Value7, CountSelected()), rewards)
             End If
         Next
         PromptCollections(messages, rewards)
@@ -110,12 +110,12 @@ Partial Public Class CaptainCabinSecond
     ''' Survey run. It follows the trade flow but has no building bonus.
     ''' </summary>
     Private Sub CaptainCabinSecond_Executed() Handles MyBase.Executed
-        Painter.CompanyState.SpendEnergy(Painter.Finance.WageCost(CountSelected()))
-        Painter.CompanyState.RemoveGold(Painter.Finance.VoyageCost(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Survey), True)
+        Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Survey), True)
         Dim messages, rewards As Microsoft.VisualBasic.Collection
         Dim cost As Integer
         Dim total As Integer = TotalSelectedValue()
-        cost = Painter.Finance.FatigueCost(GameLabels.ProjectKind.Survey, _counters.Value7, 1)
+        cost = Painter.Finance.RollOutput(GameLabels.ProjectKind.Survey, _counters.Value7, 1)
         messages = New Microsoft.VisualBasic.Collection
         Dim i As Integer
         Dim perk As GameLabels.Perk
@@ -127,7 +127,7 @@ Partial Public Class CaptainCabinSecond
                 perk = CType(member.Stat19, GameLabels.Perk)
                 ' Only the first selected Explorer is rolled for. A roll of 15 or less raises the
                 ' total by a fifth.
-                If perk = GameLabels.Perk.Explorer Then
+                If perk = GameLabels.Perk.CostCutter Then
                     If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) > 15 Then
                         Exit For
                     End If
@@ -143,9 +143,9 @@ Partial Public Class CaptainCabinSecond
         Dim j As Integer
         For j = 0 To 11
             If _slotSelected(j) Then
-                Dim crew As PlayerSave = Painter.Finance.GetPlayerSave(_slotIds(j))
-                Painter.Finance.AddExperience(crew.Health, Painter.Finance.ExperienceGain(GameLabels.ProjectKind.Survey, _counters.Value5, _counters.Value7, CountSelected()), True, rewards)
-                Painter.Finance.AddFatigue(crew.Health, Painter.Finance.FatigueCost(GameLabels.ProjectKind.Survey, _counters.Value7, CountSelected()), rewards)
+                Dim crew As PlayerSave = Painter.Finance.FindCharacter(_slotIds(j))
+                Painter.Finance.GainExperience(crew.Health, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Survey, _counters.Value5, _counters.Value7, CountSelected()), True, rewards)
+                Painter.Finance.AddFatigue(crew.Health, Painter.Finance.RollOutput(GameLabels.ProjectKind.Survey, _counters.Value7, CountSelected()), rewards)
             End If
         Next
         PromptCollections(messages, rewards)
