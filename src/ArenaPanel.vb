@@ -253,7 +253,7 @@ Partial Public Class ArenaPanel
 
                 ' Above rank 1, failing to win all three rounds injures every unit.
                 If rank > 1 AndAlso kaisu < 3 Then
-                    Painter.Finance.ApplyStatusEffect(er.Level, GameLabels.StatusAilment.Injury)
+                    Painter.Finance.ApplyStatusEffect(er.Level, GameLabels.StatusAilment.Bleeding)
                 End If
 
             Next

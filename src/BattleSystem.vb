@@ -51,6 +51,19 @@ Partial Public Class BattleSystem
     End Function
 
     ''' <summary>
+    ''' 勝利後の精算: 倒した敵(逃げた敵は除く)をモンスター図鑑の遭遇数に1ずつ記録する。
+    ''' </summary>
+    Private Sub SettleEnemies(ByVal enemies As Collection)
+        For Each unit As UnitRecord In enemies
+            With unit
+                If .Experience <= 0 AndAlso .IsRecruited = False Then
+                    Painter.Expedition.MarkStockUsed(.Dexterity)
+                End If
+            End With
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Adds every active enemy to order with IsVisible False, which marks an enemy turn. Score
     ''' carries Level as the unit's id. Also clears each enemy's Title.
     ''' </summary>
@@ -649,26 +662,26 @@ Partial Public Class BattleSystem
                                     ' Experience to 0 directly instead of setting a flag.
                                     If armor.IsEnabled3 = False Then
                                         Dim chance As Integer = 0
-                                        Dim ailment As GameLabels.StatusAilment = GameLabels.StatusAilment.Burn
+                                        Dim ailment As GameLabels.StatusAilment = GameLabels.StatusAilment.Burned
                                         Select Case CType(action(effectIndex), EffectType)
                                             Case EffectType.BurnAttack
                                                 chance = 14
-                                                ailment = GameLabels.StatusAilment.Burn
+                                                ailment = GameLabels.StatusAilment.Burned
                                             Case EffectType.BlindAttack
                                                 chance = 16
-                                                ailment = GameLabels.StatusAilment.Blindness
+                                                ailment = GameLabels.StatusAilment.Blinded
                                             Case EffectType.DeathAttack
                                                 chance = 4
-                                                ailment = GameLabels.StatusAilment.Death
+                                                ailment = GameLabels.StatusAilment.Fainted
                                             Case EffectType.StaggerAttack
                                                 chance = 8
-                                                ailment = GameLabels.StatusAilment.Stagger
+                                                ailment = GameLabels.StatusAilment.Frozen
                                             Case EffectType.ParalyzeAttack
                                                 chance = 12
-                                                ailment = GameLabels.StatusAilment.Paralysis
+                                                ailment = GameLabels.StatusAilment.Paralyzed
                                         End Select
                                         If CommonUtils.NextRandom(1, 100) <= chance Then
-                                            If ailment = GameLabels.StatusAilment.Death Then
+                                            If ailment = GameLabels.StatusAilment.Fainted Then
                                                 .Experience = 0
                                             Else
                                                 .SetFlag(ailment, True)
@@ -870,44 +883,44 @@ Partial Public Class BattleSystem
                             For effectIndex As Integer = 0 To 2
                                 If action(effectIndex) > 0 Then
                                     Dim chance As Integer = 0
-                                    Dim ailment As GameLabels.StatusAilment = GameLabels.StatusAilment.Burn
+                                    Dim ailment As GameLabels.StatusAilment = GameLabels.StatusAilment.Burned
                                     Select Case CType(action(effectIndex), EffectType)
                                         Case EffectType.BurnAttack
                                             chance = 14
-                                            ailment = GameLabels.StatusAilment.Burn
+                                            ailment = GameLabels.StatusAilment.Burned
                                         Case EffectType.BlindAttack
                                             chance = 16
-                                            ailment = GameLabels.StatusAilment.Blindness
+                                            ailment = GameLabels.StatusAilment.Blinded
                                         Case EffectType.DeathAttack
                                             chance = 4
-                                            ailment = GameLabels.StatusAilment.Death
+                                            ailment = GameLabels.StatusAilment.Fainted
                                         Case EffectType.StaggerAttack
                                             chance = 8
-                                            ailment = GameLabels.StatusAilment.Stagger
+                                            ailment = GameLabels.StatusAilment.Frozen
                                         Case EffectType.ParalyzeAttack
                                             chance = 12
-                                            ailment = GameLabels.StatusAilment.Paralysis
+                                            ailment = GameLabels.StatusAilment.Paralyzed
                                         Case EffectType.SleepAttack
                                             chance = 20
-                                            ailment = GameLabels.StatusAilment.Sleep
+                                            ailment = GameLabels.StatusAilment.Cursed
                                         Case EffectType.FragileAttack
                                             chance = 18
-                                            ailment = GameLabels.StatusAilment.Fragile
+                                            ailment = GameLabels.StatusAilment.Bleeding
                                         Case EffectType.WeakenAttack
                                             chance = 10
-                                            ailment = GameLabels.StatusAilment.Weakness
+                                            ailment = GameLabels.StatusAilment.Poisoned
                                     End Select
                                     ' StatusGuard blocks only Weakness, Paralysis and Sleep.
                                     ' Allies have no armor check against ailments.
                                     If perk = GameLabels.Perk.SpiritBlessing Then
                                         Select Case ailment
-                                            Case GameLabels.StatusAilment.Weakness, GameLabels.StatusAilment.Paralysis,
-                                                GameLabels.StatusAilment.Sleep
+                                            Case GameLabels.StatusAilment.Poisoned, GameLabels.StatusAilment.Paralyzed,
+                                                GameLabels.StatusAilment.Cursed
                                                 chance = 0
                                         End Select
                                     End If
                                     If CommonUtils.NextRandom(1, 100) <= chance Then
-                                        If ailment = GameLabels.StatusAilment.Death Then
+                                        If ailment = GameLabels.StatusAilment.Fainted Then
                                             .Experience = 0
                                         Else
                                             .SetFlag(ailment, True)

@@ -274,6 +274,11 @@ Partial Public Class CaptainRoom
 
         AddHandler Me.cList.RowLeave, AddressOf pListLeaveEventHandler
     End Sub
+    Private Sub pListLeaveEventHandler()
+        ' 行から離れたら詳細表示を隠す
+        Me.thisList.Visible = False
+        Me.lastList.Visible = False
+    End Sub
     Private Sub pListButtonClick(sender As Object, e As MouseEventArgs)
         Dim i As Integer = CInt(CType(sender, Label).Tag)
         sUpdateList(Me.cListButton(i).Text)

@@ -216,7 +216,7 @@ Partial Public Class CaptainRoomPanel
             Dim def As Integer = 0
             Dim np As New ProductionContext
             np.Market = Painter.WorldState
-            Dim nl As New GraphicsHelpers.ValueCallback(AddressOf np.hej)
+            Dim nl As New GraphicsHelpers.ValueCallback(AddressOf np.OnSelected)
             If PromptSelection("生産する交易品を選択してください", col, "生産交易品", def, nl, CStr(ftSlot.Value1)) = True Then
 
                 intTrade = def
@@ -242,6 +242,9 @@ Partial Public Class CaptainRoomPanel
 
     Partial Friend Class ProductionContext
         Public Market As BountyBoard
+        Public Sub OnSelected(ByVal str As String, ByVal nf As System.Delegate)
+            Market.BuildItemDetails(str, CType(nf, GraphicsHelpers.ListCallback))
+        End Sub
     End Class
 
     Private Sub sendExecute(ByVal sender As Object, ByVal e As MouseEventArgs) Handles lbSend.MouseClick

@@ -161,17 +161,17 @@ Partial Public Class DungeonScreen
 
         Select Case Me.dungeonData.Value2
             Case 1
-                familyArray = New Integer() {GameLabels.TrapKind.Alarm, GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.BearTrap}
+                familyArray = New Integer() {GameLabels.TrapKind.AlarmSwitch, GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.BearTrap}
             Case 2
-                familyArray = New Integer() {GameLabels.TrapKind.Alarm, GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.BearTrap, GameLabels.TrapKind.Rockfall}
+                familyArray = New Integer() {GameLabels.TrapKind.AlarmSwitch, GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.BearTrap, GameLabels.TrapKind.Rockfall}
             Case 3
-                familyArray = New Integer() {GameLabels.TrapKind.Alarm, GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.BearTrap, GameLabels.TrapKind.Rockfall, GameLabels.TrapKind.ItemLoss}
+                familyArray = New Integer() {GameLabels.TrapKind.AlarmSwitch, GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.BearTrap, GameLabels.TrapKind.Rockfall, GameLabels.TrapKind.TripStone}
             Case 4
-                familyArray = New Integer() {GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.BearTrap, GameLabels.TrapKind.Rockfall, GameLabels.TrapKind.ItemLoss, GameLabels.TrapKind.Summon, GameLabels.TrapKind.SleepGas}
+                familyArray = New Integer() {GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.BearTrap, GameLabels.TrapKind.Rockfall, GameLabels.TrapKind.TripStone, GameLabels.TrapKind.Summon, GameLabels.TrapKind.SleepGas}
             Case 5
-                familyArray = New Integer() {GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.Rockfall, GameLabels.TrapKind.ItemLoss, GameLabels.TrapKind.Summon, GameLabels.TrapKind.Arrow, GameLabels.TrapKind.SleepGas, GameLabels.TrapKind.BowShot3}
+                familyArray = New Integer() {GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.Rockfall, GameLabels.TrapKind.TripStone, GameLabels.TrapKind.Summon, GameLabels.TrapKind.BigRockfall, GameLabels.TrapKind.SleepGas, GameLabels.TrapKind.PoisonArrow}
             Case Else
-                familyArray = New Integer() {GameLabels.TrapKind.ItemLoss, GameLabels.TrapKind.Summon, GameLabels.TrapKind.Arrow, GameLabels.TrapKind.SleepGas, GameLabels.TrapKind.BowShot2, GameLabels.TrapKind.BowShot3, GameLabels.TrapKind.Curse, GameLabels.TrapKind.Explosion}
+                familyArray = New Integer() {GameLabels.TrapKind.TripStone, GameLabels.TrapKind.Summon, GameLabels.TrapKind.BigRockfall, GameLabels.TrapKind.SleepGas, GameLabels.TrapKind.IronArrow, GameLabels.TrapKind.PoisonArrow, GameLabels.TrapKind.Curse, GameLabels.TrapKind.BigLandmine}
         End Select
 
         CreateTrapEvent = CType(familyArray(CommonUtils.NextSeededRandom(0, familyArray.Count - 1, lvl)), GameLabels.TrapKind)
@@ -182,9 +182,9 @@ Partial Public Class DungeonScreen
             Case GameLabels.TrapKind.Rockfall : rate = 10
             Case GameLabels.TrapKind.Confusion : rate = 25
             Case GameLabels.TrapKind.BearTrap : rate = 20
-            Case GameLabels.TrapKind.BowShot1 : rate = 15
-            Case GameLabels.TrapKind.BowShot3 : rate = 20
-            Case GameLabels.TrapKind.ItemLoss : rate = 15
+            Case GameLabels.TrapKind.WoodenArrow : rate = 15
+            Case GameLabels.TrapKind.PoisonArrow : rate = 20
+            Case GameLabels.TrapKind.TripStone : rate = 15
             Case GameLabels.TrapKind.Curse : rate = 10
         End Select
 
@@ -201,7 +201,7 @@ Partial Public Class DungeonScreen
                 CreateTrapEvent = GameLabels.TrapKind.None
                 ' Only an avoided ItemLoss passes 1 instead of 0 as the frame argument of the
                 ' first effect draw.
-                If baseEvent = GameLabels.TrapKind.ItemLoss Then
+                If baseEvent = GameLabels.TrapKind.TripStone Then
                     restCount = 1
                 End If
             End If
@@ -229,35 +229,35 @@ Partial Public Class DungeonScreen
             Me.AddMessage(Painter.Labels.TrapKindLabel(CreateTrapEvent) & "の罠を踏んでしまった")
 
             Select Case CreateTrapEvent
-                Case GameLabels.TrapKind.BowShot2
+                Case GameLabels.TrapKind.IronArrow
                     target = GameLabels.StatusAilment.Bleeding
-                Case GameLabels.TrapKind.BowShot3
-                    target = GameLabels.StatusAilment.Poison
-                Case GameLabels.TrapKind.Landmine, GameLabels.TrapKind.Explosion
-                    target = GameLabels.StatusAilment.Burn
+                Case GameLabels.TrapKind.PoisonArrow
+                    target = GameLabels.StatusAilment.Poisoned
+                Case GameLabels.TrapKind.Landmine, GameLabels.TrapKind.BigLandmine
+                    target = GameLabels.StatusAilment.Burned
                 Case GameLabels.TrapKind.Curse
-                    target = GameLabels.StatusAilment.Curse
+                    target = GameLabels.StatusAilment.Cursed
             End Select
 
             Select Case baseEvent
-                Case GameLabels.TrapKind.Explosion
+                Case GameLabels.TrapKind.BigLandmine
                     anime = 7
                     allMember = True
                     Painter.Config.PlaySound("罠地雷")
-                Case GameLabels.TrapKind.Arrow
+                Case GameLabels.TrapKind.BigRockfall
                     anime = 6
-                Case GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.BowShot2, GameLabels.TrapKind.BowShot3
+                Case GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.IronArrow, GameLabels.TrapKind.PoisonArrow
                     Painter.Config.PlaySound("弓攻撃")
                     anime = 5
                 Case GameLabels.TrapKind.Landmine
                     anime = 8
                     Painter.Config.PlaySound("罠地雷")
-                Case GameLabels.TrapKind.Alarm
+                Case GameLabels.TrapKind.AlarmSwitch
                     Painter.Config.PlaySound("罠警報")
                 Case GameLabels.TrapKind.Confusion
                     anime = 15
                     Painter.Config.PlaySound("罠混乱")
-                Case GameLabels.TrapKind.ItemLoss
+                Case GameLabels.TrapKind.TripStone
                 Case GameLabels.TrapKind.SleepGas
                     anime = 10
                     Painter.Config.PlaySound("罠眠りガス")
@@ -286,7 +286,7 @@ Partial Public Class DungeonScreen
 
                 ' Bow traps draw one extra effect frame, number 10, after their animation.
                 Select Case baseEvent
-                    Case GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.BowShot2, GameLabels.TrapKind.BowShot3
+                    Case GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.IronArrow, GameLabels.TrapKind.PoisonArrow
                         Call Me.DrawScreen(grp)
                         Call Painter.DrawSkillEffects(grp, Me.members, Me.stats, 6, 0, Painter.DrawMode.Skill, testChara.Level, baseEvent, 10, Nothing)
                         Me.Disp.Refresh()
@@ -309,7 +309,7 @@ Partial Public Class DungeonScreen
                                     ' only these.
                                     Case GameLabels.Perk.SpiritBlessing
                                         Select Case target
-                                            Case GameLabels.StatusAilment.Poison, GameLabels.StatusAilment.Paralysis, GameLabels.StatusAilment.Curse
+                                            Case GameLabels.StatusAilment.Poisoned, GameLabels.StatusAilment.Paralyzed, GameLabels.StatusAilment.Cursed
                                                 modi = False
                                                 Call Me.AddMessage(Painter.Finance.GetCharacterName(.Level) & "には効かなかった")
                                         End Select
@@ -327,7 +327,7 @@ Partial Public Class DungeonScreen
             ' An avoided bow shot plays a quick 9-frame animation at 10 ms per frame before the
             ' avoid message.
             Select Case baseEvent
-                Case GameLabels.TrapKind.BowShot1, GameLabels.TrapKind.BowShot2, GameLabels.TrapKind.BowShot3
+                Case GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.IronArrow, GameLabels.TrapKind.PoisonArrow
                     anime = 9
                     For xx As Integer = 1 To anime
                         Call Me.DrawScreen(grp)
@@ -365,6 +365,23 @@ Partial Public Class DungeonScreen
             Me.foundItems.Add(newItem)
         End If
         Call Me.AddMessage(Painter.Finance.GetItemName(key) & "を見つけた")
+    End Sub
+
+    ''' <summary>
+    ''' 特別なアイテム: キーが100を超えるアイテム(持ち帰ると壊れたアイテム)のうち、この迷宮の資源と同じ
+    ''' グレード((Value2 - 1) \ 2)のものから seed で1つ選んで見つける。該当が無ければ Value8 のアイテム。
+    ''' </summary>
+    Private Sub FindSpecialItem(ByVal seed As Integer)
+        Dim grade As Integer = (Me.dungeonData.Value2 - 1) \ 2
+        Dim keys As New Collection
+        For Each pro As QuestRecord In Painter.IslandCatalog.BossList()
+            If pro.QuestId > 100 AndAlso pro.Duration = grade Then keys.Add(pro.QuestId)
+        Next
+        If keys.Count > 0 Then
+            Call Me.FindItem(CInt(keys(CommonUtils.NextSeededRandom(1, keys.Count, seed))))
+        Else
+            Call Me.FindItem(Me.dungeonData.Value8)
+        End If
     End Sub
 
     Private Function AnyoneAlive() As Boolean
@@ -575,7 +592,7 @@ Partial Public Class DungeonScreen
                         Select Case result
                             Case GameLabels.TrapKind.Rockfall
                                 damage = CommonUtils.NextSeededRandom(5 + Me.dungeonData.Value2 * 2, 15 + Me.dungeonData.Value2 * 3, rl(2))
-                            Case GameLabels.TrapKind.Arrow
+                            Case GameLabels.TrapKind.BigRockfall
                                 damage = CommonUtils.NextSeededRandom(10 + Me.dungeonData.Value2 * 2, 20 + Me.dungeonData.Value2 * 4, rl(2))
                             Case GameLabels.TrapKind.Confusion
                                 Me.stats.Strength -= 3
@@ -585,9 +602,9 @@ Partial Public Class DungeonScreen
                                 Me.stats.Strength -= 1
                                 Call Me.AddMessage("探索時間が1減った")
 
-                            Case GameLabels.TrapKind.BowShot1
+                            Case GameLabels.TrapKind.WoodenArrow
                                 damage = CommonUtils.NextSeededRandom(5 + Me.dungeonData.Value2 * 2, 15 + Me.dungeonData.Value2 * 2, rl(2))
-                            Case GameLabels.TrapKind.BowShot2
+                            Case GameLabels.TrapKind.IronArrow
                                 damage = CommonUtils.NextSeededRandom(10 + Me.dungeonData.Value2 * 2, 20 + Me.dungeonData.Value2 * 3, rl(2))
                             Case GameLabels.TrapKind.SleepGas
                                 Me.stats.Strength -= 2
@@ -595,11 +612,11 @@ Partial Public Class DungeonScreen
 
                             Case GameLabels.TrapKind.Landmine
                                 damage = CommonUtils.NextSeededRandom(15 + Me.dungeonData.Value2 * 2, 30 + Me.dungeonData.Value2 * 3, rl(2))
-                            Case GameLabels.TrapKind.Explosion
+                            Case GameLabels.TrapKind.BigLandmine
                                 damage = CommonUtils.NextSeededRandom(20 + Me.dungeonData.Value2 * 3, 40 + Me.dungeonData.Value2 * 4, rl(2))
-                            Case GameLabels.TrapKind.ItemLoss
+                            Case GameLabels.TrapKind.TripStone
                                 Call Me.LoseItem()
-                            Case GameLabels.TrapKind.Alarm
+                            Case GameLabels.TrapKind.AlarmSwitch
                                 ' Alarm sets an ambush chance of 30 to 60. Summon sets 100, which
                                 ' makes the next non-battle step a battle.
                                 boun = CommonUtils.NextSeededRandom(30, 60, rl(2))
@@ -662,7 +679,7 @@ Partial Public Class DungeonScreen
                         ' In a wipe, members get Exhaustion only in tiers above 2. Found items and
                         ' resources are never handed over in a wipe.
                         If Me.dungeonData.Value2 > 2 Then
-                            Call Painter.Finance.ApplyStatusEffect(.Level, GameLabels.StatusAilment.Exhaustion)
+                            Call Painter.Finance.ApplyStatusEffect(.Level, GameLabels.StatusAilment.Fainted)
                         End If
                     End If
                 End With

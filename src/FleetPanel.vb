@@ -442,15 +442,15 @@ Partial Public Class FleetPanel
         ' Kinds not listed here leave _slotKind at its default value.
         Select Case Me._projectKind
             Case GameLabels.ProjectKind.C_ビレッジ
-                Me._slotKind = GameLabels.SkillKind.C_解読
+                Me._slotKind = GameLabels.SkillKind.Research
             Case GameLabels.ProjectKind.C_ダンジョン
-                Me._slotKind = GameLabels.SkillKind.C_探索
+                Me._slotKind = GameLabels.SkillKind.Observation
             Case GameLabels.ProjectKind.C_ガレオン
-                Me._slotKind = GameLabels.SkillKind.C_操船
+                Me._slotKind = GameLabels.SkillKind.Construction
             Case GameLabels.ProjectKind.C_ワールドマップ
-                Me._slotKind = GameLabels.SkillKind.C_測量
+                Me._slotKind = GameLabels.SkillKind.Management
             Case GameLabels.ProjectKind.C_屋内
-                Me._slotKind = GameLabels.SkillKind.C_交渉
+                Me._slotKind = GameLabels.SkillKind.Negotiation
         End Select
 
         Me._imageKey = HelpImageName

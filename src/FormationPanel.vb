@@ -92,13 +92,13 @@ Public Class FormationPanel
                 If iSelectFormation(i) > 0 Then
                     Select Case CType(iSelectFormation(i), CharacterId)
                         Case CharacterId.HitPointsUp
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.HitPoints, 1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Hp, 1)
                         Case CharacterId.HitPointsUpLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.HitPoints, 3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Hp, 3)
                         Case CharacterId.HitPointsDown
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.HitPoints, -1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Hp, -1)
                         Case CharacterId.HitPointsDownLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.HitPoints, -3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Hp, -3)
                         Case CharacterId.AttackUp
                             AppendExpeditionMazeMember(res, GameLabels.SkillKind.Attack, 1)
                         Case CharacterId.AttackUpLarge
@@ -108,37 +108,37 @@ Public Class FormationPanel
                         Case CharacterId.AttackDownLarge
                             AppendExpeditionMazeMember(res, GameLabels.SkillKind.Attack, -3)
                         Case CharacterId.ObserveUp
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Observe, 1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Observation, 1)
                         Case CharacterId.ObserveUpLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Observe, 3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Observation, 3)
                         Case CharacterId.ObserveDown
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Observe, -1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Observation, -1)
                         Case CharacterId.ObserveDownLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Observe, -3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Observation, -3)
                         Case CharacterId.GuardUp
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Guard, 1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Defense, 1)
                         Case CharacterId.GuardUpLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Guard, 3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Defense, 3)
                         Case CharacterId.GuardDown
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Guard, -1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Defense, -1)
                         Case CharacterId.GuardDownLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Guard, -3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Defense, -3)
                         Case CharacterId.CautionUp
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Caution, 1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Accuracy, 1)
                         Case CharacterId.CautionUpLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Caution, 3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Accuracy, 3)
                         Case CharacterId.CautionDown
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Caution, -1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Accuracy, -1)
                         Case CharacterId.CautionDownLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Caution, -3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Accuracy, -3)
                         Case CharacterId.AgilityUp
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Agility, 1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Speed, 1)
                         Case CharacterId.AgilityUpLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Agility, 3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Speed, 3)
                         Case CharacterId.AgilityDown
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Agility, -1)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Speed, -1)
                         Case CharacterId.AgilityDownLarge
-                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Agility, -3)
+                            AppendExpeditionMazeMember(res, GameLabels.SkillKind.Speed, -3)
                     End Select
                 End If
             Next i
@@ -154,22 +154,22 @@ Public Class FormationPanel
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Attack, -1)
                             Case GameLabels.StatBuff.AttackUp
                                 AppendExpeditionMazeMember(res, GameLabels.SkillKind.Attack, 1)
-                            Case GameLabels.StatBuff.AccuracyDown
-                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.HitPoints, -1)
-                            Case GameLabels.StatBuff.AccuracyUp
-                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.HitPoints, 1)
-                            Case GameLabels.StatBuff.DefenseDown
-                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Guard, -1)
-                            Case GameLabels.StatBuff.DefenseUp
-                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Guard, 1)
                             Case GameLabels.StatBuff.EvasionDown
-                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Caution, -1)
+                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Hp, -1)
                             Case GameLabels.StatBuff.EvasionUp
-                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Caution, 1)
+                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Hp, 1)
+                            Case GameLabels.StatBuff.DefenseDown
+                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Defense, -1)
+                            Case GameLabels.StatBuff.DefenseUp
+                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Defense, 1)
+                            Case GameLabels.StatBuff.AccuracyDown
+                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Accuracy, -1)
+                            Case GameLabels.StatBuff.AccuracyUp
+                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Accuracy, 1)
                             Case GameLabels.StatBuff.SpeedDown
-                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Agility, -1)
+                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Speed, -1)
                             Case GameLabels.StatBuff.SpeedUp
-                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Agility, 1)
+                                AppendExpeditionMazeMember(res, GameLabels.SkillKind.Speed, 1)
                         End Select
                     End If
                 End With
@@ -260,7 +260,7 @@ Public Class FormationPanel
 
         '参加数表記
         wkMessage = ""
-        wkMessage = wkMessage & "参加回数 " & ig.Third & "回" & vbCrLf
+        wkMessage = wkMessage & "参加回数 " & ig.Fourth & "回" & vbCrLf
         wkMessage = wkMessage & "優勝回数 " & ig.Fifth & "回"
         clwk = New GraphicsHelpers.TextLine(wkMessage, X, Y + 20, W, 30)
         clMsg.Add(clwk)
@@ -408,7 +408,7 @@ Public Class FormationPanel
                     '観察力を増減する陣形効果があるか
                     For Each iWk In clBonus
                         With iWk
-                            If .BaseValue = GameLabels.SkillKind.Observe Then
+                            If .BaseValue = GameLabels.SkillKind.Observation Then
                                 If .CurrentValue > 0 Then
                                     obz = GraphicsHelpers.ApplyMarkup(obz, .CurrentValue, .CurrentValue * 10, True)
                                 ElseIf .CurrentValue < 0 Then
@@ -610,7 +610,7 @@ Public Class FormationPanel
 
         ' Order matters here. Selections are released and all members and effects are cleared
         ' before restoring, so switching formations never keeps entries from the previous one.
-        Call ReleaseSelectedSlots(GameLabels.SkillKind.Observe)
+        Call ReleaseSelectedSlots(GameLabels.SkillKind.Observation)
 
         '選択されていたメンバーを[空]に設定
         For i = 0 To iMemberID.Count - 1
@@ -822,7 +822,7 @@ Public Class FormationPanel
 
             For Each wk In clfor
                 With wk
-                    If .BaseValue = GameLabels.SkillKind.Caution Then
+                    If .BaseValue = GameLabels.SkillKind.Accuracy Then
                         ' Each point of Caution bonus changes Hunger by 3: +2 adds 6 and -1
                         ' subtracts 3.
                         cUnit.Hunger += .CurrentValue * 3
@@ -852,7 +852,7 @@ Public Class FormationPanel
                 End If
                 If .Rank > 0 Then
                     cQuest2 = Painter.IslandCatalog.FindBoss(.Rank)
-                    cUnit(GameLabels.SkillKind.Guard) += cQuest2.Reward
+                    cUnit(GameLabels.SkillKind.Defense) += cQuest2.Reward
                 End If
             End With
 

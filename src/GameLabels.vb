@@ -1036,6 +1036,7 @@ Public Class GameLabels
         Bleeding
         Fainted
         Frozen
+        None = -1
     End Enum
 
     Public Enum SeaEvent

@@ -946,10 +946,10 @@ TMP_NEXT:
             End If
             'HP検証
             .Experience = tResult(0)
-            tResult(7) = CalcStat(ileMonsterID, tItem.Value2, tItem.Value5, GameLabels.SkillKind.攻撃力)
-            tResult(8) = CalcStat(ileMonsterID, tItem.Value2, tItem.Value6, GameLabels.SkillKind.命中)
-            tResult(11) = CalcStat(ileMonsterID, tItem.Value2, tItem.Value7, GameLabels.SkillKind.回避)
-            tResult(10) = CalcStat(ileMonsterID, tItem.Value2, tItem.Value8, GameLabels.SkillKind.防御)
+            tResult(7) = CalcStat(ileMonsterID, tItem.Value2, tItem.Value5, GameLabels.SkillKind.Attack)
+            tResult(8) = CalcStat(ileMonsterID, tItem.Value2, tItem.Value6, GameLabels.SkillKind.Accuracy)
+            tResult(11) = CalcStat(ileMonsterID, tItem.Value2, tItem.Value7, GameLabels.SkillKind.Evasion)
+            tResult(10) = CalcStat(ileMonsterID, tItem.Value2, tItem.Value8, GameLabels.SkillKind.Defense)
 
         End With
         Return tResult

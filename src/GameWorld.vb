@@ -187,21 +187,21 @@ Public Class GameWorld
                         Dim eve As GameLabels.StatusAilment = .Dexterity
                         Dim state As String = ""
                         Select Case eve
-                            Case GameLabels.StatusAilment.気絶
+                            Case GameLabels.StatusAilment.Fainted
                                 state = "気絶"
-                            Case GameLabels.StatusAilment.氷
+                            Case GameLabels.StatusAilment.Frozen
                                 state = "氷"
-                            Case GameLabels.StatusAilment.暗闇
+                            Case GameLabels.StatusAilment.Blinded
                                 state = "暗闇"
-                            Case GameLabels.StatusAilment.麻痺
+                            Case GameLabels.StatusAilment.Paralyzed
                                 state = "麻痺"
-                            Case GameLabels.StatusAilment.呪い
+                            Case GameLabels.StatusAilment.Cursed
                                 state = "呪い"
-                            Case GameLabels.StatusAilment.毒
+                            Case GameLabels.StatusAilment.Poisoned
                                 state = "毒"
-                            Case GameLabels.StatusAilment.流血
+                            Case GameLabels.StatusAilment.Bleeding
                                 state = "流血"
-                            Case GameLabels.StatusAilment.火傷
+                            Case GameLabels.StatusAilment.Burned
                                 state = "火傷"
                         End Select
                         Painter.AddTextItem(ret, GetCharacterName(.Wisdom) & "は" & state & "から回復した", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
@@ -217,13 +217,13 @@ Public Class GameWorld
         For Each lta As PlayerSave In memberList
             With lta
                 If .IsUnlocked = True Then
-                    If HasStatusEffect(.Health, GameLabels.StatusAilment.火傷) = False Then
+                    If HasStatusEffect(.Health, GameLabels.StatusAilment.Burned) = False Then
                         .AddTurns(CommonUtils.NextRandom(10, 20))
                         If .Turns > lta(0) Then
                             .Turns = lta(0)
                         End If
                     End If
-                    If HasStatusEffect(.Health, GameLabels.StatusAilment.毒) = False Then
+                    If HasStatusEffect(.Health, GameLabels.StatusAilment.Poisoned) = False Then
                         .SubtractExperience(CommonUtils.NextRandom(5, 15) + rand)
                     End If
                 End If
@@ -562,34 +562,34 @@ Public Class GameWorld
             If add_jt > 0 Then
 
                 '気絶していたらNG
-                If HasStatusEffect(id, GameLabels.StatusAilment.気絶) = True Then
+                If HasStatusEffect(id, GameLabels.StatusAilment.Fainted) = True Then
                     ret = False
                 Else
 
                     Select Case add_jt
                         Case GameLabels.ProjectKind.狩猟, GameLabels.ProjectKind.交渉
                             '流血状態なら不可
-                            If HasStatusEffect(id, GameLabels.StatusAilment.流血) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Bleeding) = True Then
                                 ret = False
                             End If
                         Case GameLabels.ProjectKind.献上, GameLabels.ProjectKind.遠征, GameLabels.ProjectKind.探索
                             '呪い状態なら不可
-                            If HasStatusEffect(id, GameLabels.StatusAilment.呪い) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Cursed) = True Then
                                 ret = False
                             End If
                         Case GameLabels.ProjectKind.配達
                             '麻痺状態なら不可
-                            If HasStatusEffect(id, GameLabels.StatusAilment.麻痺) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Paralyzed) = True Then
                                 ret = False
                             End If
                         Case GameLabels.ProjectKind.強行
                             '麻痺状態なら不可
-                            If HasStatusEffect(id, GameLabels.StatusAilment.麻痺) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Paralyzed) = True Then
                                 ret = False
                             End If
                         Case GameLabels.ProjectKind.設計, GameLabels.ProjectKind.建設
                             '暗闇なら不可
-                            If HasStatusEffect(id, GameLabels.StatusAilment.暗闇) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Blinded) = True Then
                                 ret = False
                             End If
                     End Select
@@ -630,25 +630,25 @@ Public Class GameWorld
         Dim stmin As Integer = 3
 
         Select Case eve
-            Case GameLabels.StatusAilment.火傷
+            Case GameLabels.StatusAilment.Burned
                 min = 3 + stmin
                 max = 6 + stmin
-            Case GameLabels.StatusAilment.毒
+            Case GameLabels.StatusAilment.Poisoned
                 min = 2 + stmin
                 max = 5 + stmin
-            Case GameLabels.StatusAilment.麻痺
+            Case GameLabels.StatusAilment.Paralyzed
                 min = 2 + stmin
                 max = 4 + stmin
-            Case GameLabels.StatusAilment.呪い
+            Case GameLabels.StatusAilment.Cursed
                 min = 2 + stmin
                 max = 6 + stmin
-            Case GameLabels.StatusAilment.暗闇
+            Case GameLabels.StatusAilment.Blinded
                 min = 2 + stmin
                 max = 3 + stmin
-            Case GameLabels.StatusAilment.流血
+            Case GameLabels.StatusAilment.Bleeding
                 min = 1 + stmin
                 max = 3 + stmin
-            Case GameLabels.StatusAilment.気絶
+            Case GameLabels.StatusAilment.Fainted
                 min = 1 + stmin
                 max = 5 + stmin
         End Select
@@ -1013,29 +1013,29 @@ Public Class GameWorld
                     'タイプ補正
                     Dim value As Integer = 0
                     Select Case p_n
-                        Case GameLabels.SkillKind.力
+                        Case GameLabels.SkillKind.Hp
                             value = mn_p.Stat5 + 6
-                        Case GameLabels.SkillKind.素早
+                        Case GameLabels.SkillKind.Attack
                             value = mn_p.Stat12
-                        Case GameLabels.SkillKind.魔力
+                        Case GameLabels.SkillKind.Speed
                             value = mn_p.Stat16
-                        Case GameLabels.SkillKind.細工
+                        Case GameLabels.SkillKind.Construction
                             value = mn_p.Stat7
-                        Case GameLabels.SkillKind.体力
+                        Case GameLabels.SkillKind.Defense
                             value = mn_p.Stat13
-                        Case GameLabels.SkillKind.瞬発
+                        Case GameLabels.SkillKind.Luck
                             value = mn_p.Stat11
-                        Case GameLabels.SkillKind.能力
+                        Case GameLabels.SkillKind.Management
                             value = mn_p.Stat9
-                        Case GameLabels.SkillKind.計算
+                        Case GameLabels.SkillKind.Negotiation
                             value = mn_p.Stat6
-                        Case GameLabels.SkillKind.水練
+                        Case GameLabels.SkillKind.Observation
                             value = mn_p.Stat10
-                        Case GameLabels.SkillKind.採取
+                        Case GameLabels.SkillKind.Research
                             value = mn_p.Stat8
-                        Case GameLabels.SkillKind.影響
+                        Case GameLabels.SkillKind.Evasion
                             value = mn_p.Stat14     '発生値
-                        Case GameLabels.SkillKind.耐久
+                        Case GameLabels.SkillKind.WorkPoints
                             value = mn_p.Stat15 + 3
                     End Select
                     value = (value * 10) + (30 - (mn_p.Stat3 \ 2)) + .GetToken(j)
@@ -1043,7 +1043,7 @@ Public Class GameWorld
                     Dim p_value As Integer = Fix(value / 35)
                     If p_value > 0 Then
                         .AddSkill(j, p_value)
-                        If p_n = GameLabels.SkillKind.力 Then
+                        If p_n = GameLabels.SkillKind.Hp Then
                             .AddTurns(p_value)
                             If mn(p_n) < .Turns Then
                                 .Turns = mn(p_n)
@@ -1205,7 +1205,7 @@ Public Class GameWorld
                 End If
 
                 If exc = True Then
-                    ApplyStatusEffect(.Health, GameLabels.StatusAilment.気絶)
+                    ApplyStatusEffect(.Health, GameLabels.StatusAilment.Fainted)
                 End If
 
                 If exc = True AndAlso IsNothing(c) = False Then
@@ -2783,7 +2783,7 @@ Public Class GameWorld
 
         If id > 0 Then
             Dim mn As PlayerSave = FindCharacter(id)
-            Dim eve As GameLabels.StatusAilment = GameLabels.StatusAilment.火傷
+            Dim eve As GameLabels.StatusAilment = GameLabels.StatusAilment.Burned
             Dim cure As Boolean = True
             Select Case kind
                 Case GameLabels.RecoveryKind.HealActionPower
@@ -2799,19 +2799,19 @@ Public Class GameWorld
                     ret = ret.Insert(ret.Count - 2, "が" & pro.BuyPrice) & "しました"
                     cure = False
                 Case GameLabels.RecoveryKind.HealPoison
-                    eve = GameLabels.StatusAilment.毒
+                    eve = GameLabels.StatusAilment.Poisoned
                 Case GameLabels.RecoveryKind.HealFaint
-                    eve = GameLabels.StatusAilment.気絶
+                    eve = GameLabels.StatusAilment.Fainted
                 Case GameLabels.RecoveryKind.HealDarkness
-                    eve = GameLabels.StatusAilment.暗闇
+                    eve = GameLabels.StatusAilment.Blinded
                 Case GameLabels.RecoveryKind.HealParalysis
-                    eve = GameLabels.StatusAilment.麻痺
+                    eve = GameLabels.StatusAilment.Paralyzed
                 Case GameLabels.RecoveryKind.HealCurse
-                    eve = GameLabels.StatusAilment.呪い
+                    eve = GameLabels.StatusAilment.Cursed
                 Case GameLabels.RecoveryKind.HealBleeding
-                    eve = GameLabels.StatusAilment.流血
+                    eve = GameLabels.StatusAilment.Bleeding
                 Case GameLabels.RecoveryKind.HealBurn
-                    eve = GameLabels.StatusAilment.火傷
+                    eve = GameLabels.StatusAilment.Burned
             End Select
 
             If cure = True Then
@@ -2847,7 +2847,7 @@ Public Class GameWorld
                     Dim check As Boolean = False
                     Select Case kind
                         Case GameLabels.RecoveryKind.HealPoison
-                            If HasStatusEffect(id, GameLabels.StatusAilment.毒) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Poisoned) = True Then
                                 check = True
                             End If
                         Case GameLabels.RecoveryKind.HealStamina
@@ -2855,23 +2855,23 @@ Public Class GameWorld
                                 check = True
                             End If
                         Case GameLabels.RecoveryKind.HealFaint
-                            If HasStatusEffect(id, GameLabels.StatusAilment.気絶) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Fainted) = True Then
                                 check = True
                             End If
                         Case GameLabels.RecoveryKind.HealDarkness
-                            If HasStatusEffect(id, GameLabels.StatusAilment.暗闇) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Blinded) = True Then
                                 check = True
                             End If
                         Case GameLabels.RecoveryKind.HealParalysis
-                            If HasStatusEffect(id, GameLabels.StatusAilment.麻痺) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Paralyzed) = True Then
                                 check = True
                             End If
                         Case GameLabels.RecoveryKind.HealCurse
-                            If HasStatusEffect(id, GameLabels.StatusAilment.呪い) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Cursed) = True Then
                                 check = True
                             End If
                         Case GameLabels.RecoveryKind.HealBleeding
-                            If HasStatusEffect(id, GameLabels.StatusAilment.流血) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Bleeding) = True Then
                                 check = True
                             End If
                         Case GameLabels.RecoveryKind.HealFatigue
@@ -2879,7 +2879,7 @@ Public Class GameWorld
                                 check = True
                             End If
                         Case GameLabels.RecoveryKind.HealBurn
-                            If HasStatusEffect(id, GameLabels.StatusAilment.火傷) = True Then
+                            If HasStatusEffect(id, GameLabels.StatusAilment.Burned) = True Then
                                 check = True
                             End If
                     End Select
@@ -3293,9 +3293,9 @@ Public Class GameWorld
                 For j As Integer = 0 To 11
                     Dim p_n As GameLabels.SkillKind = j
                     Dim value As Integer = 0
-                    If p_n = GameLabels.SkillKind.力 Then
+                    If p_n = GameLabels.SkillKind.Hp Then
                         value = 30 + pro.Stat3 \ 3
-                    ElseIf p_n = GameLabels.SkillKind.耐久 Then
+                    ElseIf p_n = GameLabels.SkillKind.WorkPoints Then
                         value = 10 + pro.Stat3 \ 6
                     Else
                         value = 1 + pro.Stat3 \ 10

@@ -449,6 +449,31 @@ Partial Public Class GraphicalReport
 
     End Sub
 
+    '表示中の文字列に行を追加し、1行ずつ流す（最後の行が最下段に来る）
+    Private Sub AppendText(ByRef Text_ As String)
+
+        Dim Lines() As String = Text_.Replace(vbCrLf, vbNullChar).Split(CChar(vbNullChar))
+
+        Dim g As Graphics = Graphics.FromImage(DisplayBox.Image)
+        g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+
+        For Counter As Integer = 0 To Lines.Length - 1
+            ReDim Preserve TextLines(Info.LineCount)
+            TextLines(Info.LineCount) = Lines(Counter)
+            Info.LineCount += 1
+
+            If Info.LineCount <= Info.VisibleLines Then
+                ShowTextForImage(g, 0, Info.VisibleLines - Info.LineCount)
+            Else
+                ShowTextForImage(g, Info.LineCount - Info.VisibleLines, 0)
+            End If
+            Threading.Thread.Sleep(Info.Delay)
+        Next
+
+        g.Dispose()
+
+    End Sub
+
     '全体を表示し、必要ならスクロールバーを出す
     Private Sub ShowScrollableText(ByRef Text_ As String)
 

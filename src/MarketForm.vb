@@ -267,7 +267,7 @@ Public Class MarketForm
         Settle = New Collection
         ' The bonus is tried only while SaleBonusUsed is clear, the ailment is absent, and the
         ' seeded roll from 1 to 100 is 15 or less.
-        If Not Painter.WorldState.IsActive AndAlso Not Painter.Finance.HasStatusEffect(1, GameLabels.StatusAilment.交渉術) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal()) <= 15 Then
+        If Not Painter.WorldState.IsActive AndAlso Not Painter.Finance.HasStatusEffect(1, GameLabels.StatusAilment.Bleeding) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal()) <= 15 Then
             ' For example, a 1000J sale becomes 1200J. CInt rounds half to even, so 1003J
             ' times 1.2, which is 1203.6, becomes 1204J.
             Money = CInt(Money * 1.2)

@@ -74,7 +74,7 @@ Partial Public Class OverlayPictureBox
 
     ''' <summary>キャンバス上に描画</summary>
     Public Sub RedrawOverlay()
-        Me.emn()
+        Me.DrawCanvas()
     End Sub
     ''' <summary>コンストラクタ</summary>
     ''' <param name="target">追加するピクチャボックス</param>
@@ -119,10 +119,27 @@ Partial Public Class OverlayPictureBox
         End If
     End Sub
 
+    ''' <summary>通常時の描画: 親の画像を下敷きにし、IsActive なら main画像、そうでなければ背面画像を Offset の位置から描く</summary>
+    Private Sub DrawCanvas()
+        If Not IsNothing(Me.Image) Then
+            Using g = Graphics.FromImage(Me.Image)
+                With DirectCast(Me.Parent, PictureBox)
+                    g.DrawImage(.Image, 0, 0, New Rectangle(Me.Left, Me.Top, Me.Width, Me.Height), GraphicsUnit.Pixel)
+                End With
+                Dim src As Bitmap = Me.mainImage
+                If Me.activeFlag = False Then src = Me.backImage
+                If Not IsNothing(src) Then
+                    g.DrawImage(src, 0, 0, New Rectangle(Me.offsetX, Me.offsetY, Me.Width, Me.Height), GraphicsUnit.Pixel)
+                End If
+            End Using
+            Me.Refresh()
+        End If
+    End Sub
+
     ''' <summary>マウスが離れた時に再描画</summary>
     Private Sub OverlayPictureBox_MouseLeave(sender As Object, e As EventArgs) Handles Me.MouseLeave
         ' 再描画
-        Me.emn()
+        Me.DrawCanvas()
     End Sub
 
 End Class

@@ -1112,14 +1112,14 @@ Module Painter
             kinds(1) = GameLabels.SkillKind.Attack
             kinds(2) = GameLabels.SkillKind.Defense
             kinds(3) = GameLabels.SkillKind.Evasion
-            kinds(4) = GameLabels.SkillKind.Hit
+            kinds(4) = GameLabels.SkillKind.Hp
             kinds(5) = GameLabels.SkillKind.Speed
             kinds(6) = GameLabels.SkillKind.Luck
-            kinds(7) = GameLabels.SkillKind.Charm
-            kinds(8) = GameLabels.SkillKind.Wisdom
+            kinds(7) = GameLabels.SkillKind.Negotiation
+            kinds(8) = GameLabels.SkillKind.Research
             kinds(9) = GameLabels.SkillKind.Accuracy
-            kinds(10) = GameLabels.SkillKind.Endurance
-            kinds(11) = GameLabels.SkillKind.Sailing
+            kinds(10) = GameLabels.SkillKind.WorkPoints
+            kinds(11) = GameLabels.SkillKind.Observation
             Dim kind As GameLabels.SkillKind
             Dim k As Integer
             ' Index 0 (None) is skipped, so the top-left cell of the 3-column grid stays free
@@ -1659,7 +1659,7 @@ Module Painter
                                         ' Shield keeps frame 0 for the acting unit, and its
                                         ' skill icon appears only on step 0. From step 1 on,
                                         ' only the effect overlay below is shown.
-                                        If trap = GameLabels.TrapKind.Shield Then
+                                        If trap = GameLabels.TrapKind.BearTrap Then
                                             imageKey &= "0"
                                             If stepIndex > 0 Then
                                                 showIcon = False
@@ -1672,7 +1672,7 @@ Module Painter
                                             ' 0. On later steps it shows frame 0 and resets
                                             ' stepIndex to 0 for the rest of this call, which
                                             ' also keeps the effect pass below from running.
-                                            If trap = GameLabels.TrapKind.Split Then
+                                            If trap = GameLabels.TrapKind.TripStone Then
                                                 If stepIndex = 0 Then
                                                     imageKey &= "4"
                                                     px -= 50
@@ -1680,7 +1680,7 @@ Module Painter
                                                     imageKey &= "0"
                                                     stepIndex = 0
                                                 End If
-                                            ElseIf trap <> GameLabels.TrapKind.Shield Then
+                                            ElseIf trap <> GameLabels.TrapKind.BearTrap Then
                                                 imageKey &= "0"
                                             End If
                                         End If
@@ -1775,7 +1775,7 @@ Module Painter
                                     Dim w As Integer = 0
                                     Dim h As Integer = 0
                                     Select Case trap
-                                        Case GameLabels.TrapKind.Meteor
+                                        Case GameLabels.TrapKind.BigLandmine
                                             w = 800
                                             h = 630
                                             effectKey &= ("_" & (stepIndex - 1))
@@ -1785,7 +1785,7 @@ Module Painter
                                             ex -= ((w - 150) \ 2)
                                             ey = 0
 
-                                        Case GameLabels.TrapKind.Blast
+                                        Case GameLabels.TrapKind.BigRockfall
                                             w = 300
                                             h = 200
                                             ex += ((150 - w) \ 2)
@@ -1794,7 +1794,7 @@ Module Painter
                                             ' is 160 and step 6 reaches 400.
                                             ey = (ey + 0) \ 5 * (stepIndex - 1)
 
-                                        Case GameLabels.TrapKind.Arrow, GameLabels.TrapKind.Needle, GameLabels.TrapKind.Dart
+                                        Case GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.IronArrow, GameLabels.TrapKind.PoisonArrow
                                             ey += 70
                                             h = 20
                                             ' Projectiles fly in from the left. For steps 1 to 5
@@ -1816,7 +1816,7 @@ Module Painter
                                                 ex += 55
                                             End If
 
-                                        Case GameLabels.TrapKind.Wave
+                                        Case GameLabels.TrapKind.SleepGas
                                             w = 240
                                             h = 240
                                             ' Wave frames sit side by side in one strip of
@@ -1826,10 +1826,10 @@ Module Painter
                                             ex -= ((w - 150) \ 2)
                                             ey -= 30
 
-                                        Case GameLabels.TrapKind.Hidden
+                                        Case GameLabels.TrapKind.AlarmSwitch
                                             effectKey = ""
 
-                                        Case GameLabels.TrapKind.Burst
+                                        Case GameLabels.TrapKind.Landmine
                                             w = 192
                                             h = 192
                                             ' Burst frames are a grid of 192-pixel cells, 5 per
@@ -1839,10 +1839,10 @@ Module Painter
                                             srcY = h * ((stepIndex - 1) \ 5)
                                             ex -= ((w - 150) \ 2)
 
-                                        Case GameLabels.TrapKind.Split
+                                        Case GameLabels.TrapKind.TripStone
                                             effectKey = ""
 
-                                        Case GameLabels.TrapKind.Flame, GameLabels.TrapKind.Vortex
+                                        Case GameLabels.TrapKind.Curse, GameLabels.TrapKind.Confusion
                                             w = 240
                                             h = 240
                                             ' Flame and Vortex use the same 240-pixel strip
@@ -1852,7 +1852,7 @@ Module Painter
                                             ex -= ((w - 150) \ 2)
                                             ey -= 60
 
-                                        Case GameLabels.TrapKind.Spark
+                                        Case GameLabels.TrapKind.Rockfall
                                             w = 50
                                             h = 50
                                             ex += ((150 - w) \ 2)
@@ -1860,10 +1860,10 @@ Module Painter
                                             ' below the slot top: (ey + 100) \ 5 per step.
                                             ey = (ey + 100) \ 5 * (stepIndex - 1)
 
-                                        Case GameLabels.TrapKind.Silent
+                                        Case GameLabels.TrapKind.Summon
                                             effectKey = ""
 
-                                        Case GameLabels.TrapKind.Shield
+                                        Case GameLabels.TrapKind.BearTrap
                                             ' The 100x100 shield is centred in the 150-wide slot
                                             ' by moving 25 right, and is placed 50 down.
                                             w = 100

@@ -35,6 +35,16 @@ Partial Public Class PortRequests : Inherits ChoiceOverlay
     End Sub
 
     ''' <summary>
+    ''' 行から離れた時、ミニマップを現在地だけに戻す
+    ''' </summary>
+    Private Sub OnRowLeave()
+        Using g As Graphics = Graphics.FromImage(Me.DisplayBox.Image)
+            Call Painter.DrawMiniMap(g, Painter.LocalText.SumWidth("依頼リスト") + 60, 55, Painter.CompanyState.Rank, 0, "埠頭", 0)
+        End Using
+        Call Me.DisplayBox.Refresh()
+    End Sub
+
+    ''' <summary>
     ''' スクロール  選択が変わった時
     ''' </summary>
     Private Sub OnMouseRowChanged(ByVal item As Integer, ByVal index As Integer) Handles cList.MouseRowChanged

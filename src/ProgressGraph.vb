@@ -340,6 +340,10 @@ Partial Public Class ProgressGraph
 
         AddHandler Display.Click, AddressOf Display_Click
     End Sub
+    ''' <summary>クリックで Changed を通知します</summary>
+    Private Sub Display_Click(ByVal sender As Object, ByVal e As EventArgs)
+        RaiseEvent Changed()
+    End Sub
     ''' <summary>
     ''' Draw order is bar, then border, then caption, so the caption stays on top.
     ''' </summary>

@@ -39,6 +39,12 @@ Partial Public Class ProxyGatherPanel
         DisplayBox.Controls.Add(cList)
         AddHandler cList.RowSelected, AddressOf OnRowSelected
     End Sub
+    ''' <summary>
+    ''' 行のチェックに合わせて「依頼する」を押せるようにする
+    ''' </summary>
+    Private Sub OnRowSelected(ByVal SelectRow As Integer, ByVal DataCols As Integer)
+        SetConfirmEnabled(cList.IsRowChecked(SelectRow))
+    End Sub
     Private Sub RequestSelected() Handles MyBase.ChoiceSelected
         ' The ID column of the checked row names the item to gather.
         Dim id As Integer = cList.GetCellTextByHeader(cList.CheckedRowIndex, "ID")

@@ -214,7 +214,7 @@ Partial Public Class ResearchPanel
                 Dim def As Integer = 0
                 Dim np As New SelectionContext
                 np.Source = Painter.Finance
-                Dim nl As New GraphicsHelpers.ValueCallback(AddressOf np.hfw)
+                Dim nl As New GraphicsHelpers.ValueCallback(AddressOf np.OnSelected)
                 If PromptChoiceList("作成する薬を選択してください", col, "作成する薬", def, nl, "") = True Then
                     intManufacture = def
                     Call Me.setInfo()
@@ -227,6 +227,9 @@ Partial Public Class ResearchPanel
 
     Partial Friend Class SelectionContext
         Public Source As GameWorld
+        Public Sub OnSelected(ByVal str As String, ByVal nf As System.Delegate)
+            Source.ShowMaterialList(str, CType(nf, GraphicsHelpers.ListCallback))
+        End Sub
     End Class
 
 End Class

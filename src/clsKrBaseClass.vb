@@ -18,6 +18,46 @@ Partial Public Class CaptainCabinFirst
         MyBase.New(Disp, GameLabels.ProjectKind.Trade, "船長室", False, True)
     End Sub
     ''' <summary>
+    ''' 参加人数(1～5人)、必要行動力、合計能力、必要金額を表示し、足りなければ実行できなくする。
+    ''' </summary>
+    Private Sub RefreshCabin()
+        Dim NS As Integer = CountSelected()
+        Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
+        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, GameLabels.ProjectKind.Trade)
+        Dim Enable As Boolean = True
+        Dim sX As Integer = 20
+        Dim sY As Integer = 205
+        Dim SrcPos As New Rectangle(sX, sY, 200, 200)
+        Dim Labels As New Collection
+        Dim sP As GraphicsHelpers.TextLine
+
+        sP = New GraphicsHelpers.TextLine("参加人数 value人", NS, sX, sY, SrcPos.Width, 20)
+        If NS < 1 OrElse NS > 5 Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine("必要行動力　value", CP, sX, sY + 20, SrcPos.Width, 20)
+        If CP > Painter.CompanyState.Energy Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine("合計交渉能力　value", TotalSelectedValue(), sX, sY + 40, SrcPos.Width, 20)
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine("必要金額　valueJ", FCP, sX, sY + 60, SrcPos.Width, 20)
+        If FCP > Painter.CompanyState.Gold Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        DrawInfoPanel(Enable, SrcPos, Labels)
+    End Sub
+    ''' <summary>
     ''' Sends the selected crew on a trade run. Days and money are charged first, then the result is
     ''' scaled and applied, and then each member gets experience and fatigue.
     ''' </summary>
@@ -72,7 +112,7 @@ Partial Public Class CaptainCabinFirst
             End If
         Next
         PromptCollections(messages, rewards)
-        EndExecution()
+        eov()
     End Sub
     Private Sub CaptainCabinFirst_SelectionChanging(ByVal argIndex As Integer, ByVal argSelecting As Boolean, ByRef argCancel As Boolean, ByRef argHandled As Boolean) Handles MyBase.SelectionChanging
         ' Once more than four are selected, new selections are cancelled. Deselecting always goes
@@ -105,6 +145,46 @@ Partial Public Class CaptainCabinSecond
 
     Public Sub New(ByVal Disp As PictureBox)
         MyBase.New(Disp, GameLabels.ProjectKind.Survey, "船長室", False, True)
+    End Sub
+    ''' <summary>
+    ''' 参加人数(1～5人)、必要行動力、合計能力、必要金額を表示し、足りなければ実行できなくする。
+    ''' </summary>
+    Private Sub RefreshCabin()
+        Dim NS As Integer = CountSelected()
+        Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
+        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, GameLabels.ProjectKind.Survey)
+        Dim Enable As Boolean = True
+        Dim sX As Integer = 20
+        Dim sY As Integer = 205
+        Dim SrcPos As New Rectangle(sX, sY, 200, 200)
+        Dim Labels As New Collection
+        Dim sP As GraphicsHelpers.TextLine
+
+        sP = New GraphicsHelpers.TextLine("参加人数 value人", NS, sX, sY, SrcPos.Width, 20)
+        If NS < 1 OrElse NS > 5 Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine("必要行動力　value", CP, sX, sY + 20, SrcPos.Width, 20)
+        If CP > Painter.CompanyState.Energy Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine("合計経営能力　value", TotalSelectedValue(), sX, sY + 40, SrcPos.Width, 20)
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine("必要金額　valueJ", FCP, sX, sY + 60, SrcPos.Width, 20)
+        If FCP > Painter.CompanyState.Gold Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        DrawInfoPanel(Enable, SrcPos, Labels)
     End Sub
     ''' <summary>
     ''' Survey run. It follows the trade flow but has no building bonus.
@@ -149,7 +229,7 @@ Partial Public Class CaptainCabinSecond
             End If
         Next
         PromptCollections(messages, rewards)
-        EndExecution()
+        eov()
     End Sub
     Private Sub CaptainCabinSecond_SelectionChanging(ByVal argIndex As Integer, ByVal argSelecting As Boolean, ByRef argCancel As Boolean, ByRef argHandled As Boolean) Handles MyBase.SelectionChanging
         If CountSelected() > 4 Then
