@@ -24,6 +24,34 @@ Partial Public Class ArenaPanel
     Private mResultSize As Size
     Private Const ArenaName As String = "闘技場"
 
+    ''' <summary>
+    ''' Builds the hidden arena screen on owner, with the close button of the 800x450 result box
+    ''' at the box's bottom right.
+    ''' </summary>
+    Public Sub New(owner As PictureBox)
+        Disp = New PictureBox
+        With Disp
+            .Location = New Point(0, 0)
+            .Size = New Size(owner.Width, owner.Height)
+            .Image = CommonUtils.CreateBitmap(owner.Width, owner.Height)
+            .Enabled = False
+            .Visible = False
+        End With
+        owner.Controls.Add(Disp)
+
+        cBattle = New BattleSystem
+        mResultSize = New Size(800, 450)
+
+        cmdMenu = New HoverPictureBox(Disp)
+        With cmdMenu
+            .Location = New Point((Disp.Width + mResultSize.Width) \ 2 - 85, (Disp.Height + mResultSize.Height) \ 2 - 35)
+            .TextFont = Painter.MediumFont
+            .Text = "OK"
+            .ImageSize = New Size(75, 25)
+            .Visible = False
+        End With
+    End Sub
+
     Private Shared Sub mouse_event(dwFlags As Integer, dx As Integer, dy As Integer, cButtons As Integer, dwExtraInfo As Integer)
         GraphicsHelpers.ReleaseMouseAtCursor(dwFlags)
     End Sub

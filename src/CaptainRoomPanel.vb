@@ -237,7 +237,7 @@ Partial Public Class CaptainRoomPanel
 
     Private Sub execute() Handles MyBase.ChoiceSelected
         Painter.WorldState.ReassignShipment(ftSlot.Value1, intTrade, intPd, intSendTradeCategory)
-        erh()
+        HideOverlay()
     End Sub
 
     Partial Friend Class ProductionContext

@@ -47,7 +47,7 @@ Public Class CaptainRoomScreen
         End If
         Labels.Add(sP)
 
-        If _projectKind = GameLabels.ProjectKind._建設 AndAlso _counters.Value5 = 0 Then
+        If _projectKind = GameLabels.ProjectKind.Build AndAlso _counters.Value5 = 0 Then
             If _structureId = 0 Then
                 Enable = False
             Else
@@ -69,7 +69,7 @@ Public Class CaptainRoomScreen
                 End If
             End If
 
-        ElseIf _projectKind = GameLabels.ProjectKind._建設 Then
+        ElseIf _projectKind = GameLabels.ProjectKind.Build Then
             Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_structureId)
             Dim lbText_Use As GraphicsHelpers.TextLine
             sP = New GraphicsHelpers.TextLine("建設建物 " & BD.Label, sX, sY + 80, SrcPos.Width, 20)
@@ -79,7 +79,7 @@ Public Class CaptainRoomScreen
             lbText_Use = New GraphicsHelpers.TextLine("建設コスト " & _counters.Value11 & " / " & Painter.WorldState.GetBuildCost(_counters.Value5, 1), sX, sY + 100, SrcPos.Width, 20)
             Labels.Add(lbText_Use)
             '改修計画
-        ElseIf _projectKind = GameLabels.ProjectKind._改修 AndAlso _counters.Value11 = 0 Then
+        ElseIf _projectKind = GameLabels.ProjectKind.Renovate AndAlso _counters.Value11 = 0 Then
             Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_counters.Value5)
             Dim lbText_Use As GraphicsHelpers.TextLine
 
@@ -96,7 +96,7 @@ Public Class CaptainRoomScreen
             lbText_Use = New GraphicsHelpers.TextLine("改修コスト " & _counters.Value11 & " / " & Painter.WorldState.GetBuildCost(_counters.Value5, _counters.Value7 + 1), sX, sY + 120, SrcPos.Width, 20)
             Labels.Add(lbText_Use)
             '改修継続中
-        ElseIf _projectKind = GameLabels.ProjectKind._改修 Then
+        ElseIf _projectKind = GameLabels.ProjectKind.Renovate Then
             Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_counters.Value5)
             Dim lbText_Use As GraphicsHelpers.TextLine
 
@@ -105,7 +105,7 @@ Public Class CaptainRoomScreen
 
             lbText_Use = New GraphicsHelpers.TextLine("改修コスト " & _counters.Value11 & " / " & Painter.WorldState.GetBuildCost(_counters.Value5, _counters.Value7 + 1), sX, sY + 100, SrcPos.Width, 20)
             Labels.Add(lbText_Use)
-        ElseIf _projectKind = GameLabels.ProjectKind._修理 Then
+        ElseIf _projectKind = GameLabels.ProjectKind.Restore Then
             Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_counters.Value5)
             Dim lbText_Use As GraphicsHelpers.TextLine
 
@@ -139,7 +139,7 @@ Public Class CaptainRoomScreen
         lbName.Visible = False
         Select Case action
             Case GameLabels.ActionKind._建設
-                _projectKind = GameLabels.ProjectKind._建設
+                _projectKind = GameLabels.ProjectKind.Build
                 If _counters.Value5 = 0 Then
                     lbStructure.Visible = True
                     lbStructure.Text = "建設する建物"
@@ -152,16 +152,16 @@ Public Class CaptainRoomScreen
                     lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
                 End If
             Case GameLabels.ActionKind._改修
-                _projectKind = GameLabels.ProjectKind._改修
+                _projectKind = GameLabels.ProjectKind.Renovate
                 lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
             Case GameLabels.ActionKind._修理
-                _projectKind = GameLabels.ProjectKind._修理
+                _projectKind = GameLabels.ProjectKind.Restore
                 lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
         End Select
         UpdateInfo()
     End Sub
     Public Sub New(display As PictureBox)
-        MyBase.New(display, GameLabels.ProjectKind._建設, "船長室", False, True)
+        MyBase.New(display, GameLabels.ProjectKind.Build, "船長室", False, True)
         Me.lbStructure = New HoverPictureBox(Me.Display) With {.Location = New Point(170, 55), .ImageSize = New Size(200, 22), .TextFont = Painter.MediumFont}
         lbStructure.Visible = False
 
@@ -210,7 +210,7 @@ Public Class CaptainRoomScreen
 
         Painter.Config.PlaySound("建設")
         Select Case _projectKind
-            Case GameLabels.ProjectKind._建設
+            Case GameLabels.ProjectKind.Build
                 If _counters.Value5 = 0 Then
                     Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_structureId)
                     Painter.CompanyState.RemoveWorkshopLevel(_counters.Value7, BD.Rank)
@@ -218,14 +218,14 @@ Public Class CaptainRoomScreen
                 End If
                 Dim Suc As Boolean = Painter.WorldState.TryCompleteLevelUp(_counters.Value1, NS, TextList)
 
-            Case GameLabels.ProjectKind._改修
+            Case GameLabels.ProjectKind.Renovate
                 If _counters.Value11 = 0 Then
                     Dim BD As CharacterRecord2 = Painter.IslandCatalog.FindStage(_counters.Value5)
                     Painter.CompanyState.RemoveWorkshopLevel(_counters.Value7, BD.Rank)
                 End If
                 Dim Suc As Boolean = Painter.WorldState.TryCompleteLevelUp(_counters.Value1, NS, TextList)
 
-            Case GameLabels.ProjectKind._修理
+            Case GameLabels.ProjectKind.Restore
                 Painter.WorldState.ApplyRepair(_counters.Value1, NS, TextList)
         End Select
 
@@ -238,7 +238,7 @@ Public Class CaptainRoomScreen
             End If
         Next
         PromptCollections(TextList, SkillTextList)
-        Me.eov()
+        Me.EndExecution()
     End Sub
     Private Sub OnSelectionChanging(CharaIndex As Integer, Enable As Boolean, ByRef ForceEnter As Boolean, ByRef ForceExit As Boolean) Handles MyBase.SelectionChanging
         If CountSelected() > 4 Then

@@ -495,13 +495,21 @@ Partial Public Class ChoiceOverlay
         Select Case index
             Case 0
                 '港に戻る
-                erh()
+                HideOverlay()
             Case 1
 
                 '実行する
                 RaiseEvent ChoiceSelected()
         End Select
 
+    End Sub
+
+    ''' <summary>
+    ''' Hides the overlay and raises Dismissed, which leads the map view back to its Redraw.
+    ''' </summary>
+    Protected Sub HideOverlay()
+        DisplayBox.Visible = False
+        RaiseEvent Dismissed()
     End Sub
 
     '通常メニューMSG

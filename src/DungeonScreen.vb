@@ -37,6 +37,39 @@ Partial Public Class DungeonScreen
     Private WithEvents cmdMenu As HoverPictureBox
     Private windowSize As Size
 
+    ''' <summary>
+    ''' Builds the hidden exploration screen on owner, with the close button of the 800x450
+    ''' summary window at the window's bottom right.
+    ''' </summary>
+    Public Sub New(ByVal owner As PictureBox)
+        Me.Disp = New PictureBox
+        With Me.Disp
+            .Location = New Point(0, 0)
+            .Size = New Size(owner.Width, owner.Height)
+            .Image = CommonUtils.CreateBitmap(owner.Width, owner.Height)
+            .Enabled = False
+            .Visible = False
+        End With
+        owner.Controls.Add(Me.Disp)
+
+        Me.messages = New Collection
+        Me.foundItems = New Collection
+        Me.seedCounter = New ProtectedLong("王国見聞録Ⅲ")
+        Me.exploreCount = New ProtectedLong("王国見聞録Ⅲ")
+        Me.resourceCount = New ProtectedLong("王国見聞録Ⅲ")
+        Me.cBattle = New BattleSystem
+        Me.windowSize = New Size(800, 450)
+
+        Me.cmdMenu = New HoverPictureBox(Me.Disp)
+        With Me.cmdMenu
+            .Location = New Point((Me.Disp.Width + Me.windowSize.Width) \ 2 - 85, (Me.Disp.Height + Me.windowSize.Height) \ 2 - 35)
+            .TextFont = Painter.MediumFont
+            .Text = "OK"
+            .ImageSize = New Size(75, 25)
+            .Visible = False
+        End With
+    End Sub
+
     Private Sub AddMessage(ByVal text As String)
         ' Before:=1 inserts at the front, so item 1 is always the newest message, and DrawScreen
         ' shows it first and fully opaque.
@@ -671,10 +704,10 @@ Partial Public Class DungeonScreen
                         If .IsFlagSet(xx) = True Then Call Painter.Finance.ApplyStatusEffect(.Level, CType(xx, GameLabels.StatusAilment))
                     Next
 
-                    Call Painter.Finance.AddFatigue(.Level, Painter.Finance.RollOutput(GameLabels.ProjectKind.Exploration, Me.dungeonData.Value2, 1), temp2)
+                    Call Painter.Finance.AddFatigue(.Level, Painter.Finance.RollOutput(GameLabels.ProjectKind.Explore, Me.dungeonData.Value2, 1), temp2)
 
                     If returned = True Then
-                        Call Painter.Finance.GainExperience(.Level, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Exploration, Me.formationIndex, 0, 1), True, temp2)
+                        Call Painter.Finance.GainExperience(.Level, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Explore, Me.formationIndex, 0, 1), True, temp2)
                     Else
                         ' In a wipe, members get Exhaustion only in tiers above 2. Found items and
                         ' resources are never handed over in a wipe.

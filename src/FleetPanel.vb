@@ -441,15 +441,15 @@ Partial Public Class FleetPanel
         Me._projectKind = M
         ' Kinds not listed here leave _slotKind at its default value.
         Select Case Me._projectKind
-            Case GameLabels.ProjectKind.C_ビレッジ
+            Case GameLabels.ProjectKind.Research
                 Me._slotKind = GameLabels.SkillKind.Research
-            Case GameLabels.ProjectKind.C_ダンジョン
+            Case GameLabels.ProjectKind.Explore
                 Me._slotKind = GameLabels.SkillKind.Observation
-            Case GameLabels.ProjectKind.C_ガレオン
+            Case GameLabels.ProjectKind.Build
                 Me._slotKind = GameLabels.SkillKind.Construction
-            Case GameLabels.ProjectKind.C_ワールドマップ
+            Case GameLabels.ProjectKind.Manage
                 Me._slotKind = GameLabels.SkillKind.Management
-            Case GameLabels.ProjectKind.C_屋内
+            Case GameLabels.ProjectKind.Negotiate
                 Me._slotKind = GameLabels.SkillKind.Negotiation
         End Select
 
@@ -595,7 +595,7 @@ Partial Public Class FleetPanel
             ' Button 0 is "港に戻る" and button 1 is "実行する".
             Case 0
 
-                eov()
+                EndExecution()
 
             Case 1
                 RaiseEvent Executed()
@@ -649,6 +649,14 @@ Partial Public Class FleetPanel
             ' Unlike SelectionChanging, this passes the tile index.
             RaiseEvent SelectionChanged(ListIndex)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Hides the panel and raises Ready, which leads the map view back to its Redraw.
+    ''' </summary>
+    Protected Sub EndExecution()
+        Me.Display.Visible = False
+        RaiseEvent Ready()
     End Sub
 
     Private Sub ReturnToQueue(ByVal OLN As String)

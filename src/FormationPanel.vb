@@ -707,9 +707,9 @@ Public Class FormationPanel
     Public Sub Open(ByVal iLine As Integer, ByVal ExpType As GameLabels.ActionKind)
         Select Case ExpType
             Case GameLabels.ActionKind.Exploration
-                Call SetMode(GameLabels.ProjectKind.Exploration)
+                Call SetMode(GameLabels.ProjectKind.Explore)
             Case GameLabels.ActionKind.Tournament
-                Call SetMode(GameLabels.ProjectKind.Tournament)
+                Call SetMode(GameLabels.ProjectKind.Arena)
         End Select
 
         Call ResetView()
@@ -1073,7 +1073,7 @@ Public Class FormationPanel
 
     Public Sub New(ByVal picImage As PictureBox)
         '初期設定
-        MyBase.New(picImage, GameLabels.ProjectKind.Exploration, clThisWindowName, False, True)
+        MyBase.New(picImage, GameLabels.ProjectKind.Explore, clThisWindowName, False, True)
 
         fSelectLine = New FormationPanel2(Display)
         lblSelectLine = New HoverPictureBox(Display)

@@ -38,6 +38,16 @@ Partial Public Class FormationScreen
             Next
         End If
     End Sub
+    ' 選んだ仲間の武器・防具と攻撃の追加効果を表示する
+    Private Sub ShowMemberEquipment()
+        Dim mn As PlayerSave = Painter.Finance.FindCharacter(_memberId)
+        lbWeapon.Text = "武器　" & Painter.Finance.GetItemName(mn.Level)
+        lbArmer.Text = "防具　" & Painter.Finance.GetItemName(mn.Rank)
+        Dim details As Collection = Painter.Finance.BuildSkillDetails(_memberId)
+        For i As Integer = 0 To 2
+            Me.lbSkillSlots(i).Text = CType(details(i + 1), Row).GetText(0)
+        Next
+    End Sub
     Public Sub ClearSelection()
         Me.ResetView()
         Me.SetControlsEnabled(False)
@@ -106,7 +116,7 @@ Partial Public Class FormationScreen
             Dim ListTitle As String = "セット追加効果"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
                 Painter.Finance.SetSlotSkill(_memberId, SkillNum, TabNum)
-                ebd()
+                ShowMemberEquipment()
             End If
         Else
             PromptConfirm("", False)
@@ -125,7 +135,7 @@ Partial Public Class FormationScreen
         If _slotSelected(CharaIndex) Then
             _memberId = _slotIds(CharaIndex)
             Me.SetControlsEnabled(True)
-            ebd()
+            ShowMemberEquipment()
         Else
             _memberId = 0
             Me.SetControlsEnabled(False)
@@ -140,7 +150,7 @@ Partial Public Class FormationScreen
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
                 Painter.Finance.SetSecondaryWeapon(_memberId, SkillNum)
                 Me.RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
-                ebd()
+                ShowMemberEquipment()
             End If
         Else
             PromptConfirm("", False)
@@ -155,7 +165,7 @@ Partial Public Class FormationScreen
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
                 Painter.Finance.SetPrimaryWeapon(_memberId, SkillNum)
                 RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
-                ebd()
+                ShowMemberEquipment()
             End If
         Else
             PromptConfirm("", False)
@@ -170,7 +180,7 @@ Partial Public Class FormationScreen
             Dim ListTitle As String = "攻撃追加効果"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
                 Painter.Finance.LearnSkill(_memberId, SkillNum)
-                ebd()
+                ShowMemberEquipment()
                 RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
             End If
         Else
@@ -185,7 +195,7 @@ Partial Public Class FormationScreen
             Dim ListTitle As String = "攻撃追加効果"
             If PromptChoiceList(sText, SelectList, ListTitle, SkillNum, Nothing, "") Then
                 Painter.Finance.UpgradeSkill(_memberId, SkillNum)
-                ebd()
+                ShowMemberEquipment()
                 RefreshSlot(IndexOfSlot(_memberId), 0, Nothing)
             End If
         Else

@@ -593,7 +593,7 @@ Partial Public Class SelectableScrollList
         MyBase.New(dataPb, valueName, valueVisible, valueFormulaAutoFitName, valueDirectInputMode)
     End Sub
     Private Sub OnChoiceSelected() Handles MyBase.ChoiceSelected
-        erh()
+        HideOverlay()
     End Sub
     Private Sub OnRowClicked(ByVal MouseRow As Integer, ByVal DataCols As Integer) Handles MyBase.RowClicked
 

@@ -996,6 +996,7 @@ Public Class GameLabels
         Restore
         MedicineCraft
         Arena
+        _装備
     End Enum
 
     ''' <summary>

@@ -298,18 +298,18 @@ Public Class GameWorld
 
             Dim yu As ExtendedCounters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(gu, lv))
             Select Case t
-                Case GameLabels.ProjectKind.狩猟
+                Case GameLabels.ProjectKind.Explore
                     Dim wp As TenFieldRecord = Painter.IslandCatalog.FindCharacter(Painter.Expedition.FindEquipmentId(yu.Value1))
                     ret = ((wp.Value2 + 1) ^ 2) \ 500 + wp.Value3 * 100 * ((wp.Value2 + 0) ^ 2)
-                Case GameLabels.ProjectKind.献上
+                Case GameLabels.ProjectKind.Build
                     ret = (((yu.Value7 + 1) ^ 2) * 500) + (cb * 200)
-                Case GameLabels.ProjectKind.遠征
+                Case GameLabels.ProjectKind.Renovate
                     ret = ((yu.Value7 ^ 3) * 1000) + (cb * 200 * (yu.Value7 ^ 2))
-                Case GameLabels.ProjectKind.探索
+                Case GameLabels.ProjectKind.Restore
                     ret = ((yu.Value7 ^ 3) * 400) + (cb * 100 * (yu.Value7 ^ 2))
-                Case GameLabels.ProjectKind.配達
+                Case GameLabels.ProjectKind.Negotiate
                     ret = ((yu.Value7 ^ 3) * 600) + (cb * 200 * (yu.Value7 ^ 2))
-                Case GameLabels.ProjectKind.強行
+                Case GameLabels.ProjectKind.Manage
                     ret = ((yu.Value7 ^ 3) * 500) + (cb * 150 * (yu.Value7 ^ 2))
             End Select
 
@@ -324,13 +324,13 @@ Public Class GameWorld
     Public Function CalcFacilityValue(ByVal t As GameLabels.ProjectKind, ByVal lv As Integer, ByVal id As Integer) As Integer
         Dim ret As Integer = 0
 
-        If t = GameLabels.ProjectKind.設計 Then
+        If t = GameLabels.ProjectKind.Research Then
             If id <> 0 Then
                 Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
                 Dim tr As Integer = (pro.Duration + 1) ^ 3
                 ret = tr * 500 + lv * 300 * (pro.Duration + 1) ^ 2
             End If
-        ElseIf t = GameLabels.ProjectKind.建設 Then
+        ElseIf t = GameLabels.ProjectKind.MedicineCraft Then
             If id <> 0 Then
                 Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(id)
                 ret = (pro.TaxRate + 1) ^ 3 * 800 + (pro.TaxRate + 1) ^ 2 * lv * 400
@@ -350,29 +350,29 @@ Public Class GameWorld
 
         '通常BP獲得
         Select Case t
-            Case GameLabels.ProjectKind.狩猟
+            Case GameLabels.ProjectKind.Explore
                 ret = CommonUtils.NextRandom(12 + lv, 20 + (lv * 2))
-            Case GameLabels.ProjectKind.献上
+            Case GameLabels.ProjectKind.Build
                 ret = CommonUtils.NextRandom(12, 18)
-            Case GameLabels.ProjectKind.遠征
+            Case GameLabels.ProjectKind.Renovate
                 ret = CommonUtils.NextRandom(15 + (lv * 2), 25 + (lv * 2))
-            Case GameLabels.ProjectKind.探索
+            Case GameLabels.ProjectKind.Restore
                 ret = CommonUtils.NextRandom(9 + lv, 16 + (lv * 2))
-            Case GameLabels.ProjectKind.配達
+            Case GameLabels.ProjectKind.Negotiate
                 ret = CommonUtils.NextRandom(12 + lv, 22 + (lv * 2))
-            Case GameLabels.ProjectKind.強行
+            Case GameLabels.ProjectKind.Manage
                 ret = CommonUtils.NextRandom(10 + lv, 15 + (lv * 2))
-            Case GameLabels.ProjectKind.設計
+            Case GameLabels.ProjectKind.Research
                 ret = CommonUtils.NextRandom(13 + lv, 18 + (lv * 2))
-            Case GameLabels.ProjectKind.建設
+            Case GameLabels.ProjectKind.MedicineCraft
                 ret = CommonUtils.NextRandom(3 + lv, 6 + (lv * 1.5))
-            Case GameLabels.ProjectKind.交渉
+            Case GameLabels.ProjectKind.Arena
                 ret = CommonUtils.NextRandom(10, 15 + (lv * 3))
         End Select
 
         '必要BP減少
         Select Case t
-            Case GameLabels.ProjectKind.遠征, GameLabels.ProjectKind.献上, GameLabels.ProjectKind.設計, GameLabels.ProjectKind.配達, GameLabels.ProjectKind.強行, GameLabels.ProjectKind.探索, GameLabels.ProjectKind.建設
+            Case GameLabels.ProjectKind.Renovate, GameLabels.ProjectKind.Build, GameLabels.ProjectKind.Research, GameLabels.ProjectKind.Negotiate, GameLabels.ProjectKind.Manage, GameLabels.ProjectKind.Restore, GameLabels.ProjectKind.MedicineCraft
                 ret -= CommonUtils.NextRandom(apl, apl * 2)
         End Select
 
@@ -399,53 +399,53 @@ Public Class GameWorld
         '必要BP量と難易度（Lv)から試行可能回数を決定する。
         Select Case t
 
-            Case GameLabels.ProjectKind.狩猟
+            Case GameLabels.ProjectKind.Explore
                 Dim wp As TenFieldRecord = Painter.IslandCatalog.FindCharacter(i_id)
                 ret = ((wp.Value2 ^ 2) * 4) + ((6 - wp.Value3) * wp.Value2 * 3)
 
-            Case GameLabels.ProjectKind.交渉
+            Case GameLabels.ProjectKind.Arena
                 Dim per As Integer = Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear())
                 ret = ((i_id + 1) ^ 2) * 2
                 If lv > 0 Then
                     ret += (lv * (i_id + 1)) ^ 2 * (6 - per)
                 End If
 
-            Case GameLabels.ProjectKind.献上
+            Case GameLabels.ProjectKind.Build
                 Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 1.6 * pw * lg * size)
 
-            Case GameLabels.ProjectKind.遠征
+            Case GameLabels.ProjectKind.Renovate
                 Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 1.8 * pw * lg * size)
 
-            Case GameLabels.ProjectKind.探索
+            Case GameLabels.ProjectKind.Restore
                 Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 1.4 * pw * lg * size)
 
-            Case GameLabels.ProjectKind.配達
+            Case GameLabels.ProjectKind.Negotiate
                 Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 1.7 * pw * lg * size)
 
-            Case GameLabels.ProjectKind.強行
+            Case GameLabels.ProjectKind.Manage
                 Dim tr As CharacterRecord2 = Painter.IslandCatalog.FindStage(i_id)
                 Dim pw As Double = ((lv + 1) ^ 2) / 3
                 Dim lg As Double = Math.Log(tr.Rank)
                 ret = Fix(4 + 2 * pw * lg * size)
 
-            Case GameLabels.ProjectKind.設計
+            Case GameLabels.ProjectKind.Research
                 Dim tr As QuestRecord = Painter.IslandCatalog.FindBoss(i_id)
                 Dim pw As Double = ((tr.Duration + 1) ^ 2) / 3
                 ret = 6 + Fix(4 * pw * size)
 
-            Case GameLabels.ProjectKind.建設
+            Case GameLabels.ProjectKind.MedicineCraft
                 Dim tr As ShopRecord = Painter.IslandCatalog.FindCutscene(i_id)
                 Dim pw As Double = ((tr.TaxRate + 1) ^ 2) / 3
                 ret = 6 + Fix(5 * pw * size)
@@ -567,27 +567,27 @@ Public Class GameWorld
                 Else
 
                     Select Case add_jt
-                        Case GameLabels.ProjectKind.狩猟, GameLabels.ProjectKind.交渉
+                        Case GameLabels.ProjectKind.Explore, GameLabels.ProjectKind.Arena
                             '流血状態なら不可
                             If HasStatusEffect(id, GameLabels.StatusAilment.Bleeding) = True Then
                                 ret = False
                             End If
-                        Case GameLabels.ProjectKind.献上, GameLabels.ProjectKind.遠征, GameLabels.ProjectKind.探索
+                        Case GameLabels.ProjectKind.Build, GameLabels.ProjectKind.Renovate, GameLabels.ProjectKind.Restore
                             '呪い状態なら不可
                             If HasStatusEffect(id, GameLabels.StatusAilment.Cursed) = True Then
                                 ret = False
                             End If
-                        Case GameLabels.ProjectKind.配達
+                        Case GameLabels.ProjectKind.Negotiate
                             '麻痺状態なら不可
                             If HasStatusEffect(id, GameLabels.StatusAilment.Paralyzed) = True Then
                                 ret = False
                             End If
-                        Case GameLabels.ProjectKind.強行
+                        Case GameLabels.ProjectKind.Manage
                             '麻痺状態なら不可
                             If HasStatusEffect(id, GameLabels.StatusAilment.Paralyzed) = True Then
                                 ret = False
                             End If
-                        Case GameLabels.ProjectKind.設計, GameLabels.ProjectKind.建設
+                        Case GameLabels.ProjectKind.Research, GameLabels.ProjectKind.MedicineCraft
                             '暗闇なら不可
                             If HasStatusEffect(id, GameLabels.StatusAilment.Blinded) = True Then
                                 ret = False

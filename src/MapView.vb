@@ -371,6 +371,8 @@ Partial Public Class MapView
                 End If
             Case GameLabels.ActionKind.Govern
                 fGovernment.SetMode(cPRO)
+            Case GameLabels.ActionKind.Command
+                fDirection.ReloadPort()
         End Select
 
         ' iP marks paths where no sub-screen took over: cancelled, refused, not enough gold, or

@@ -50,6 +50,51 @@ Public Class MarketForm
     Private Const IMG_Y As Integer = 60
 
     ''' <summary>
+    ''' Builds the hidden market screen on owner: the cell grids for both modes and the four
+    ''' labels. Open shows it.
+    ''' </summary>
+    Public Sub New(ByVal owner As PictureBox)
+        Me.Display = New PictureBox
+        With Me.Display
+            .Location = New Point(0, 0)
+            .Size = New Size(owner.Width, owner.Height)
+            .Image = CommonUtils.CreateBitmap(owner.Width, owner.Height)
+            .Visible = False
+        End With
+        owner.Controls.Add(Me.Display)
+
+        ' Both grids are eight cells across from (240, 55), 110 px apart, five rows deep.
+        ReDim MemberImg(PERSON_COLUMNS * 5 - 1)
+        ReDim GoodsPoint(GOODS_COLUMNS * 5 - 1)
+        For i As Integer = 0 To MemberImg.Count - 1
+            MemberImg(i) = New Point(PERSON_IMG_W + (i Mod PERSON_COLUMNS) * (PERSON_CELL_W + PERSON_MARGIN_X), PERSON_IMG_H + (i \ PERSON_COLUMNS) * (PERSON_CELL_H + PERSON_MARGIN_Y))
+            GoodsPoint(i) = New Point(GOODS_IMG_W + (i Mod GOODS_COLUMNS) * (GOODS_CELL_W + GOODS_MARGIN_X), GOODS_IMG_H + (i \ GOODS_COLUMNS) * (GOODS_CELL_H + GOODS_MARGIN_Y))
+        Next
+
+        ' Back and command sit at the bottom corners as on the other screens; reset and sell-all
+        ' go under the total panel.
+        Dim labels() As Label = {New Label, New Label, New Label, New Label}
+        Dim texts() As String = {"港に戻る", "実行する", "リセット", "一括"}
+        Dim points() As Point = {New Point(20, 600), New Point(1000, 600), New Point(STATUS_X_DIV, 150), New Point(STATUS_X_DIV, 125)}
+        For i As Integer = 0 To labels.Count - 1
+            With labels(i)
+                .Location = points(i)
+                .Size = New Size(If(i < 2, 120, STATUS_BUTTON_SIZE), 20)
+                .TextAlign = ContentAlignment.MiddleCenter
+                .ForeColor = Color.White
+                .BackColor = Color.Transparent
+                .Font = Painter.BoldTitleFont
+                .Text = texts(i)
+            End With
+            Me.Display.Controls.Add(labels(i))
+        Next
+        CancelLabel = labels(0)
+        CommandLabel = labels(1)
+        InitLabel = labels(2)
+        lbAllSell = labels(3)
+    End Sub
+
+    ''' <summary>
     ''' Mouse-wheel adjustment of the hovered item. In buy mode it acts on a cargo slot
     ''' (selectBox 100 and up). In sell mode it acts on a stock entry (selectBox 0 and up).
     ''' </summary>

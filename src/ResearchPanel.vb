@@ -65,12 +65,12 @@ Partial Public Class ResearchPanel
         pcCol.Add(pmBudget)
         'アイテムの選択
         If intManufacture > 0 Then
-            If intBuildingCategory = GameLabels.ProjectKind.研究所 Then
+            If intBuildingCategory = GameLabels.ProjectKind.Research Then
                 '研究するアイテムの場合
                 Dim pmRos As TextLine
                 pmRos = New TextLine("研究 value％", Painter.Finance.GetResearchProgress(intManufacture), intLeft, intTop + (20 * 4), rct.Width, 20)
                 pcCol.Add(pmRos)
-            ElseIf intBuildingCategory = GameLabels.ProjectKind.工業所 Then
+            ElseIf intBuildingCategory = GameLabels.ProjectKind.MedicineCraft Then
                 '工業の場合は、生産するアイテムの情報を見る
                 Dim gsItem As ShopRecord = Painter.IslandCatalog.FindCutscene(intManufacture)
                 Dim pmNeedRosValue As TextLine
@@ -90,16 +90,16 @@ Partial Public Class ResearchPanel
         blBuildingMode = blMode
         intManufacture = 0
         If blBuildingMode = True Then
-            intBuildingCategory = GameLabels.ProjectKind.研究所
+            intBuildingCategory = GameLabels.ProjectKind.Research
         Else
-            intBuildingCategory = GameLabels.ProjectKind.工業所
+            intBuildingCategory = GameLabels.ProjectKind.MedicineCraft
         End If
         setInfo()
     End Sub
 
     'コンストラクタ
     Public Sub New(ByVal pcbImage As PictureBox)
-        MyBase.New(pcbImage, GameLabels.ProjectKind.研究所, "研究", False, True)
+        MyBase.New(pcbImage, GameLabels.ProjectKind.Research, "研究", False, True)
 
         Dim intBaseLeft As Integer = 20
         Dim intWidth As Integer = 400
@@ -179,7 +179,7 @@ Partial Public Class ResearchPanel
         Next
 
         PromptCollections(pcc, pcrs)
-        eov()
+        EndExecution()
     End Sub
 
     Private Sub isCreateCommandInfo(ByVal intIndex As Integer, ByVal blSelect As Boolean, ByRef blCheck As Boolean, ByRef blMember As Boolean) Handles MyBase.SelectionChanging

@@ -440,7 +440,7 @@ Partial Public Class ShipyardScreen
                             Painter.FleetState.ResetVesselCargo(s1.HitPoints)
                         End If
                     Next
-                    erh()
+                    HideOverlay()
                 End If
 
             Case GameLabels.ActionKind.購入
@@ -451,7 +451,7 @@ Partial Public Class ShipyardScreen
                     If Painter.FleetState.CanDeployVessel(it) Then
                         Painter.FleetState.DeployVessel(it, money)
                         PromptYesNo(Painter.FleetState.GetVesselName(it) & "を購入しました", False)
-                        erh()
+                        HideOverlay()
                     End If
 
 
@@ -474,7 +474,7 @@ Partial Public Class ShipyardScreen
                 Painter.CompanyState.AddGold(k, True)
 
                 PromptYesNo(i1 & "隻を" & k & "Jで売却しました", False)
-                erh()
+                HideOverlay()
             Case GameLabels.ActionKind.船室変更
                 If scrollShipIndex >= 0 Then
                     '新しい配置データを作成する
@@ -498,7 +498,7 @@ Partial Public Class ShipyardScreen
 
 
                     PromptYesNo(s1, False)
-                    erh()
+                    HideOverlay()
                 End If
         End Select
     End Sub

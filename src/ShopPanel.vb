@@ -25,6 +25,32 @@ Partial Public Class ShopPanel
     Private Const SummaryWidth As Integer = 200
     Private Const SummaryHeight As Integer = 60
 
+    ''' <summary>コンストラクタ</summary>
+    ''' <param name="owner">追加するピクチャボックス</param>
+    Public Sub New(ByVal owner As PictureBox)
+        MyBase.New(owner, "商店街", True, "破棄する", False)
+        Me.entries = New Collection
+        Me.hoverIndex = -1
+        ' Five rows of eight 100 px cells from (240, 55), 10 px apart, so the last row ends at y 595.
+        ReDim Me.positions(GridColumns * 5 - 1)
+        For i As Integer = 0 To Me.positions.Count - 1
+            Me.positions(i) = New Point(GridLeft + (i Mod GridColumns) * (CellWidth + GridMarginX), SummaryTop + (i \ GridColumns) * (CellHeight + GridMarginY))
+        Next
+        ' 一括ボタンは合計欄の下
+        Me.lbAllSell = New Label
+        With Me.lbAllSell
+            .Location = New Point(SummaryLeft, ButtonTop + SummaryHeight + 10)
+            .Size = New Size(SummaryWidth, RowHeight)
+            .TextAlign = ContentAlignment.MiddleCenter
+            .ForeColor = Color.White
+            .BackColor = Color.Transparent
+            .Font = Painter.BoldTitleFont
+            .Text = "一括"
+            .Visible = False
+        End With
+        Me.DisplayBox.Controls.Add(Me.lbAllSell)
+    End Sub
+
     ''' <summary>商店街マウスホイール照合</summary>
     ''' <param name="e">伝達マウスイベント引数</param>
     Public Sub AdjustCountByWheel(e As MouseEventArgs)
@@ -286,7 +312,7 @@ Partial Public Class ShopPanel
         End If
     End Sub
     ''' <summary>破棄の実行</summary>
-    Private Sub ExecuteDisposal()
+    Private Sub ExecuteDisposal() Handles MyBase.ChoiceSelected
         ' 数量
         Dim scount% = 0
         Dim mes As New Collection
@@ -310,7 +336,7 @@ Partial Public Class ShopPanel
         Painter.CompanyState.RemoveGold(scount, True)
         Me.ShowItemList(mes, mes2)
 
-        MyBase.erh()
+        MyBase.HideOverlay()
     End Sub
     ''' <summary>一括ボタンをクリックした時点</summary>
     ''' <param name="sender">イベント参照先オブジェクト</param>

@@ -111,7 +111,7 @@ Partial Public Class SmithyScreen
             ShowBackdrop(True)
             InitializeList()
         Else
-            erh()
+            HideOverlay()
         End If
 
     End Sub

@@ -15,7 +15,7 @@ Partial Public Class CaptainCabinFirst
     End Sub
 
     Public Sub New(ByVal Disp As PictureBox)
-        MyBase.New(Disp, GameLabels.ProjectKind.Trade, "船長室", False, True)
+        MyBase.New(Disp, GameLabels.ProjectKind.Negotiate, "船長室", False, True)
     End Sub
     ''' <summary>
     ''' 参加人数(1～5人)、必要行動力、合計能力、必要金額を表示し、足りなければ実行できなくする。
@@ -23,7 +23,7 @@ Partial Public Class CaptainCabinFirst
     Private Sub RefreshCabin()
         Dim NS As Integer = CountSelected()
         Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
-        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, GameLabels.ProjectKind.Trade)
+        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, GameLabels.ProjectKind.Negotiate)
         Dim Enable As Boolean = True
         Dim sX As Integer = 20
         Dim sY As Integer = 205
@@ -63,11 +63,11 @@ Partial Public Class CaptainCabinFirst
     ''' </summary>
     Private Sub CaptainCabinFirst_Executed() Handles MyBase.Executed
         Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
-        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Trade), True)
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Negotiate), True)
         Dim messages, rewards As Microsoft.VisualBasic.Collection
         Dim bonus, cost As Integer
         Dim total As Integer = TotalSelectedValue()
-        cost = Painter.Finance.RollOutput(GameLabels.ProjectKind.Trade, _counters.Value7, 1)
+        cost = Painter.Finance.RollOutput(GameLabels.ProjectKind.Negotiate, _counters.Value7, 1)
         messages = New Microsoft.VisualBasic.Collection
         Dim i As Integer
         Dim perk As GameLabels.Perk
@@ -107,12 +107,12 @@ Partial Public Class CaptainCabinFirst
         For j = 0 To 11
             If _slotSelected(j) Then
                 Dim crew As PlayerSave = Painter.Finance.FindCharacter(_slotIds(j))
-                Painter.Finance.GainExperience(crew.Health, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Trade, _counters.Value5, _counters.Value7, CountSelected()), True, rewards)
-                Painter.Finance.AddFatigue(crew.Health, Painter.Finance.RollOutput(GameLabels.ProjectKind.Trade, _counters.Value7, CountSelected()), rewards)
+                Painter.Finance.GainExperience(crew.Health, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Negotiate, _counters.Value5, _counters.Value7, CountSelected()), True, rewards)
+                Painter.Finance.AddFatigue(crew.Health, Painter.Finance.RollOutput(GameLabels.ProjectKind.Negotiate, _counters.Value7, CountSelected()), rewards)
             End If
         Next
         PromptCollections(messages, rewards)
-        eov()
+        EndExecution()
     End Sub
     Private Sub CaptainCabinFirst_SelectionChanging(ByVal argIndex As Integer, ByVal argSelecting As Boolean, ByRef argCancel As Boolean, ByRef argHandled As Boolean) Handles MyBase.SelectionChanging
         ' Once more than four are selected, new selections are cancelled. Deselecting always goes
@@ -144,7 +144,7 @@ Partial Public Class CaptainCabinSecond
     End Sub
 
     Public Sub New(ByVal Disp As PictureBox)
-        MyBase.New(Disp, GameLabels.ProjectKind.Survey, "船長室", False, True)
+        MyBase.New(Disp, GameLabels.ProjectKind.Manage, "船長室", False, True)
     End Sub
     ''' <summary>
     ''' 参加人数(1～5人)、必要行動力、合計能力、必要金額を表示し、足りなければ実行できなくする。
@@ -152,7 +152,7 @@ Partial Public Class CaptainCabinSecond
     Private Sub RefreshCabin()
         Dim NS As Integer = CountSelected()
         Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
-        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, GameLabels.ProjectKind.Survey)
+        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, GameLabels.ProjectKind.Manage)
         Dim Enable As Boolean = True
         Dim sX As Integer = 20
         Dim sY As Integer = 205
@@ -191,11 +191,11 @@ Partial Public Class CaptainCabinSecond
     ''' </summary>
     Private Sub CaptainCabinSecond_Executed() Handles MyBase.Executed
         Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
-        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Survey), True)
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Manage), True)
         Dim messages, rewards As Microsoft.VisualBasic.Collection
         Dim cost As Integer
         Dim total As Integer = TotalSelectedValue()
-        cost = Painter.Finance.RollOutput(GameLabels.ProjectKind.Survey, _counters.Value7, 1)
+        cost = Painter.Finance.RollOutput(GameLabels.ProjectKind.Manage, _counters.Value7, 1)
         messages = New Microsoft.VisualBasic.Collection
         Dim i As Integer
         Dim perk As GameLabels.Perk
@@ -224,12 +224,12 @@ Partial Public Class CaptainCabinSecond
         For j = 0 To 11
             If _slotSelected(j) Then
                 Dim crew As PlayerSave = Painter.Finance.FindCharacter(_slotIds(j))
-                Painter.Finance.GainExperience(crew.Health, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Survey, _counters.Value5, _counters.Value7, CountSelected()), True, rewards)
-                Painter.Finance.AddFatigue(crew.Health, Painter.Finance.RollOutput(GameLabels.ProjectKind.Survey, _counters.Value7, CountSelected()), rewards)
+                Painter.Finance.GainExperience(crew.Health, Painter.Finance.CalcUpgradeCost(GameLabels.ProjectKind.Manage, _counters.Value5, _counters.Value7, CountSelected()), True, rewards)
+                Painter.Finance.AddFatigue(crew.Health, Painter.Finance.RollOutput(GameLabels.ProjectKind.Manage, _counters.Value7, CountSelected()), rewards)
             End If
         Next
         PromptCollections(messages, rewards)
-        eov()
+        EndExecution()
     End Sub
     Private Sub CaptainCabinSecond_SelectionChanging(ByVal argIndex As Integer, ByVal argSelecting As Boolean, ByRef argCancel As Boolean, ByRef argHandled As Boolean) Handles MyBase.SelectionChanging
         If CountSelected() > 4 Then
