@@ -16,7 +16,7 @@ Public Class AntiqueShopPanel
             Me.exchangeItems(itemIndex).HoverEnabled = True
         Next
         Select Case Me.currentMode
-            Case GameLabels.ActionKind.buy_curios
+            Case GameLabels.ActionKind.Purchase
                 Me.SetConfirmButtonText("購入する")
                 Dim stock As ArrayList = Painter.WorldState.GetItemRows(Me.shopId)
 
@@ -25,7 +25,7 @@ Public Class AntiqueShopPanel
                     Me.cList.Visible = True
                 End If
 
-            Case GameLabels.ActionKind.change_material
+            Case GameLabels.ActionKind.Exchange
                 Me.SetConfirmButtonText("交換する")
                 Me.SetConfirmVisible(False)
                 Dim fee As Integer = 0
@@ -58,7 +58,7 @@ Public Class AntiqueShopPanel
                     Me.cList.Visible = True
                 End If
 
-            Case GameLabels.ActionKind.boat_sell
+            Case GameLabels.ActionKind.BuyBack
                 Me.SetConfirmButtonText("売却する")
 
                 Dim items As ArrayList = Painter.FleetState.BuildStockpileRows()
@@ -103,7 +103,7 @@ Public Class AntiqueShopPanel
         canConfirm = False
 
         Select Case Me.currentMode
-            Case GameLabels.ActionKind.buy_curios
+            Case GameLabels.ActionKind.Purchase
                 If Me.cList.Visible = False Then Exit Sub
 
                 Dim total As Integer = 0
@@ -123,7 +123,7 @@ Public Class AntiqueShopPanel
                 End If
                 lines.Add(totalLine)
 
-            Case GameLabels.ActionKind.change_material
+            Case GameLabels.ActionKind.Exchange
                 Dim noteLine As New GraphicsHelpers.TextLine("資源は即時交換です", baseX, baseY, 260, 20)
                 lines.Add(noteLine)
 
@@ -171,7 +171,7 @@ Public Class AntiqueShopPanel
                     canConfirm = True
                 End If
 
-            Case GameLabels.ActionKind.boat_sell
+            Case GameLabels.ActionKind.BuyBack
                 If Me.cList.Visible = False Then Exit Sub
 
                 Dim total As Integer = 0, price As Integer, count As Integer
@@ -285,7 +285,7 @@ Public Class AntiqueShopPanel
 
     Private Sub cList_RowSelected(ByVal rowIndex As Integer, ByVal column As Integer) Handles cList.RowSelected
         Select Case Me.currentMode
-            Case GameLabels.ActionKind.buy_curios
+            Case GameLabels.ActionKind.Purchase
                 Me.ShowSummary()
 
             Case GameLabels.ActionKind.sell
@@ -329,7 +329,7 @@ Public Class AntiqueShopPanel
                 End If
 
                 If value > 0 Then Me.ShowSummary()
-            Case GameLabels.ActionKind.boat_sell
+            Case GameLabels.ActionKind.BuyBack
                 Dim owned, selling, value As Integer
                 Select Case column
                     Case 5
@@ -370,7 +370,7 @@ Public Class AntiqueShopPanel
     Private Sub Overlay_ChoiceSelected() Handles MyBase.ChoiceSelected
         Dim message As String = ""
         Select Case Me.currentMode
-            Case GameLabels.ActionKind.buy_curios
+            Case GameLabels.ActionKind.Purchase
                 Dim paid As Integer = 0
                 Dim itemId As Integer
 
@@ -383,7 +383,7 @@ Public Class AntiqueShopPanel
                 Next
                 message = paid & "J支払いました"
 
-            Case GameLabels.ActionKind.change_material
+            Case GameLabels.ActionKind.Exchange
 
 
             Case GameLabels.ActionKind.sell
@@ -402,7 +402,7 @@ Public Class AntiqueShopPanel
                 Next
                 message = "買い取って貰いました"
 
-            Case GameLabels.ActionKind.boat_sell
+            Case GameLabels.ActionKind.BuyBack
                 Dim earned As Integer = 0
 
                 Dim count As Integer

@@ -17,7 +17,7 @@ Public Class BankPanel
         Next
 
         Select Case Me.currentMode
-            Case GameLabels.ActionKind.bank
+            Case GameLabels.ActionKind.Borrow
                 For grade = 1 To 5
                     With menuItems(grade - 1)
                         .Text = Painter.CompanyState.Level * 2000 * grade & "Jを借りる　季節ごとに" & (Painter.CompanyState.Level * 2000 * grade * (1 + (grade * 10 / 100)) / (grade + 1)) & "Jを" & grade + 1 & "回払い"
@@ -29,7 +29,7 @@ Public Class BankPanel
                     Me.menuItems(grade).Visible = False
                 Next
 
-            Case GameLabels.ActionKind.bank_return
+            Case GameLabels.ActionKind.Repay
                 Me.loans = Painter.CompanyState.GetLoanOptions()
 
                 If Me.loans.Count > 0 Then
@@ -47,7 +47,7 @@ Public Class BankPanel
                     Next
                 End If
 
-            Case GameLabels.ActionKind.change_material
+            Case GameLabels.ActionKind.Exchange
                 Dim manyCount As Integer = 3
                 Dim oneCount As Integer = 1
 
@@ -117,14 +117,14 @@ Public Class BankPanel
 
         If menuItems(index).HoverEnabled Then
             Select Case Me.currentMode
-                Case GameLabels.ActionKind.bank
+                Case GameLabels.ActionKind.Borrow
                     amount = Painter.CompanyState.Level * 2000 * (index + 1)
                     If Me.PromptYesNo(amount & "Jを借りますか?", True) = False Then Exit Sub
 
                     Painter.CompanyState.AddLoan(index)
                     Me.HideOverlay()
 
-                Case GameLabels.ActionKind.bank_return
+                Case GameLabels.ActionKind.Repay
                     Dim loan As Row = CType(loans.Item(index + 1), Row)
                     Dim repaid As Integer = Painter.CompanyState.RepayLoan(CInt(loan.GetText(1)))
 
@@ -142,7 +142,7 @@ Public Class BankPanel
                         End If
                     End If
 
-                Case GameLabels.ActionKind.change_material
+                Case GameLabels.ActionKind.Exchange
                     Painter.CompanyState.UpgradeFacility(index)
 
                     If Me.PromptYesNo("", True) Then

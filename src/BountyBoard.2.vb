@@ -231,7 +231,7 @@ Partial Public Class BountyBoard
             Call ResetLoot()
         End If
 
-        If Me.Stamina > 0 AndAlso HasBuildingOfCategory(Painter.CompanyState.Rank, GameLabels.FacilityType.出港中) = True Then
+        If Me.Stamina > 0 AndAlso HasBuildingOfCategory(Painter.CompanyState.Rank, GameLabels.FacilityType.Harbor) = True Then
             Call DrainStamina(1)
         End If
 
@@ -263,7 +263,7 @@ Partial Public Class BountyBoard
                         Dim 商品情報 As CharacterRecord2 = Painter.IslandCatalog.FindStage(商品ライン.Value5)
                         Dim 商品種別 As GameLabels.FacilityType = 商品情報.Level
                         Select Case 商品種別
-                            Case GameLabels.FacilityType.種資源
+                            Case GameLabels.FacilityType.TouristSite
                                 Select Case CType(商品情報.Score, GameLabels.ShopGoods)
                                     Case GameLabels.ShopGoods.Hammer
                                         出力変数.AddToWins(商品ライン.Value7 * 商品情報.Cost)

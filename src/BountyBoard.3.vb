@@ -408,9 +408,9 @@ Partial Public Class BountyBoard
                 ' Only Construct and Remove mission types can match. Any other type returns False.
                 Select Case CType(lcData.TriggerX, GameLabels.FacilityAction)      '対象届出区分チェック
                     Case GameLabels.FacilityAction.Renovation
-                        If action = GameLabels.ActionKind.Construct Then ldRet = True
-                    Case GameLabels.FacilityAction.ComplaintResolution
-                        If action = GameLabels.ActionKind.Remove Then ldRet = True
+                        If action = GameLabels.ActionKind.Renovate Then ldRet = True
+                    Case GameLabels.FacilityAction.Management
+                        If action = GameLabels.ActionKind.Manage Then ldRet = True
                 End Select
             End If
         End If
@@ -592,7 +592,7 @@ Partial Public Class BountyBoard
                     '手付き施設
                     Dim lcV As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                     Select Case CType(lcV.Level, GameLabels.FacilityType)
-                        Case GameLabels.FacilityType.Battery, GameLabels.FacilityType.Fort, GameLabels.FacilityType.Tower, GameLabels.FacilityType.Gate, GameLabels.FacilityType.Barracks, GameLabels.FacilityType.Armory, GameLabels.FacilityType.Outpost, GameLabels.FacilityType.Bastion
+                        Case GameLabels.FacilityType.Mine, GameLabels.FacilityType.Farm, GameLabels.FacilityType.Orchard, GameLabels.FacilityType.Ranch, GameLabels.FacilityType.GatheringHut, GameLabels.FacilityType.Factory, GameLabels.FacilityType.ProcessingPlant, GameLabels.FacilityType.Workshop
                             '対象施設
                             If 0 < .Value8 Then
                                 Dim lcKaryoku As ProfileRecord
@@ -633,7 +633,7 @@ Partial Public Class BountyBoard
                     '手付き施設
                     Dim lcV As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                     Select Case CType(lcV.Level, GameLabels.FacilityType)
-                        Case GameLabels.FacilityType.Battery, GameLabels.FacilityType.Fort, GameLabels.FacilityType.Tower, GameLabels.FacilityType.Gate, GameLabels.FacilityType.Barracks, GameLabels.FacilityType.Armory, GameLabels.FacilityType.Outpost, GameLabels.FacilityType.Bastion
+                        Case GameLabels.FacilityType.Mine, GameLabels.FacilityType.Farm, GameLabels.FacilityType.Orchard, GameLabels.FacilityType.Ranch, GameLabels.FacilityType.GatheringHut, GameLabels.FacilityType.Factory, GameLabels.FacilityType.ProcessingPlant, GameLabels.FacilityType.Workshop
                             '対象施設
                             If 0 < .Value8 Then
                                 Dim lcKaryoku As ProfileRecord

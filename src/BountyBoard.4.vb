@@ -16,98 +16,98 @@ Partial Public Class BountyBoard
         If キャラ.Flag1 = False And キャラ.Value5 = 0 Then
             '雇用時(まだどこにも所属していない)
             '雇用
-            AppendEntry(戻り値, GameLabels.ActionKind.雇用)
+            AppendEntry(戻り値, GameLabels.ActionKind.Purchase)
         ElseIf キャラ.Flag1 = True And キャラ.Value5 = 0 Then
             '待機中(所属を解除した（以降で雇用、配属が可能）)
             '配属
-            AppendEntry(戻り値, GameLabels.ActionKind.配属)
+            AppendEntry(戻り値, GameLabels.ActionKind.Sell)
             '離職
-            AppendEntry(戻り値, GameLabels.ActionKind.離職)
+            AppendEntry(戻り値, GameLabels.ActionKind.Build)
         End If
         If キャラ.Value5 > 0 And キャラ.Flag1 = False Then
             '建設中
             Dim 仕事 As CharacterRecord2 = Painter.IslandCatalog.FindStage(キャラ.Value5)
             Dim 建設種別 As GameLabels.FacilityType = 仕事.Level
             Select Case 建設種別
-                Case GameLabels.FacilityType.倉庫の管理
-                    AppendEntry(戻り値, GameLabels.ActionKind.雇用)
-                    AppendEntry(戻り値, GameLabels.ActionKind.配属)
-                    AppendEntry(戻り値, GameLabels.ActionKind.補給)
-                    AppendEntry(戻り値, GameLabels.ActionKind.売却)
-                Case GameLabels.FacilityType.船の運用
+                Case GameLabels.FacilityType.Market
+                    AppendEntry(戻り値, GameLabels.ActionKind.Purchase)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Sell)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Discard)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Lottery)
+                Case GameLabels.FacilityType.Labyrinth
                     Dim 船ID As Integer = Painter.Expedition.FindEquipmentId(キャラ.Value1)
                     If Painter.Expedition.IsExplorerFound(船ID) = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.進水)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Explore)
                     Else
-                        AppendEntry(戻り値, GameLabels.ActionKind.乗船)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Permit)
                     End If
-                Case GameLabels.FacilityType.建物の建築
+                Case GameLabels.FacilityType.Bank
                     If Painter.CompanyState.GetLoanCount < 3 Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.建築)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Borrow)
                     End If
                     If Painter.CompanyState.GetLoanCount > 0 Or Painter.CompanyState.HasPaidOffDebt = False Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.改築)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Repay)
                     End If
-                    AppendEntry(戻り値, GameLabels.ActionKind.撤去)
-                Case GameLabels.FacilityType.商品の生産
-                    AppendEntry(戻り値, GameLabels.ActionKind.生産)
-                    AppendEntry(戻り値, GameLabels.ActionKind.輸送)
-                    AppendEntry(戻り値, GameLabels.ActionKind.雇用)
-                    AppendEntry(戻り値, GameLabels.ActionKind.配属)
-                    If IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.製造) = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.製造)
-                    ElseIf IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.製作) = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.製作)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Exchange)
+                Case GameLabels.FacilityType.Shipyard
+                    AppendEntry(戻り値, GameLabels.ActionKind.Repair)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Change)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Purchase)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Sell)
+                    If IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.Renovate) = True Then
+                        AppendEntry(戻り値, GameLabels.ActionKind.Renovate)
+                    ElseIf IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.Manage) = True Then
+                        AppendEntry(戻り値, GameLabels.ActionKind.Manage)
                     End If
-                Case GameLabels.FacilityType.クエストの受注
+                Case GameLabels.FacilityType.Arena
                     ' When hww is True no action is added, even if cid is also True.
                     If Painter.Expedition.AutoExplore = True Then
 
                     ElseIf Painter.Expedition.IsRankUnlocked = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.出航)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Register)
                     End If
-                Case GameLabels.FacilityType.ダンジョン生産
+                Case GameLabels.FacilityType.Smithy
                     If Painter.Finance.HasActiveProjects = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.生産)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Repair)
                     End If
                     If Painter.Finance.HasCompletedResearch = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.入荷)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Create)
                     End If
-                    If IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.製造) = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.製造)
-                    ElseIf IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.製作) = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.製作)
+                    If IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.Renovate) = True Then
+                        AppendEntry(戻り値, GameLabels.ActionKind.Renovate)
+                    ElseIf IsCurrentTarget(キャラ.Value1, GameLabels.ActionKind.Manage) = True Then
+                        AppendEntry(戻り値, GameLabels.ActionKind.Manage)
                     End If
-                Case GameLabels.FacilityType.ダンジョン探索
+                Case GameLabels.FacilityType.AgencyOffice
                     If Painter.Finance.IsProxyFree(キャラ.Value1) = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.探索)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Request)
                     End If
-                Case GameLabels.FacilityType.メンバー雇用
-                    AppendEntry(戻り値, GameLabels.ActionKind.冒険)
-                    AppendEntry(戻り値, GameLabels.ActionKind.雇用)
-                    AppendEntry(戻り値, GameLabels.ActionKind.撤去)
+                Case GameLabels.FacilityType.AntiqueShop
+                    AppendEntry(戻り値, GameLabels.ActionKind.BuyBack)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Purchase)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Exchange)
                     If Painter.FleetState.HasStockpile = True Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.配属)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Sell)
                     End If
-                Case GameLabels.FacilityType.メンバー加入
-                    AppendEntry(戻り値, GameLabels.ActionKind.乗船)
+                Case GameLabels.FacilityType.Government
+                    AppendEntry(戻り値, GameLabels.ActionKind.Permit)
                     If Painter.CompanyState.GetPurchaseCount < 3 Then
-                        AppendEntry(戻り値, GameLabels.ActionKind.採用)
+                        AppendEntry(戻り値, GameLabels.ActionKind.Invest)
                     End If
-                Case GameLabels.FacilityType.研究実施
-                    AppendEntry(戻り値, GameLabels.ActionKind.研究)
+                Case GameLabels.FacilityType.Harbor
+                    AppendEntry(戻り値, GameLabels.ActionKind.Depart)
                     ' Exit For keeps the explore action to a single entry, however many
                     ' decorations match igu.
                     For Each e As AttributeStats In _decorations
                         With e
                             If .Attribute05 = Painter.CompanyState.Rank Then
-                                AppendEntry(戻り値, GameLabels.ActionKind.探索)
+                                AppendEntry(戻り値, GameLabels.ActionKind.Request)
                                 Exit For
                             End If
                         End With
                     Next
-                Case GameLabels.FacilityType.航海
-                    AppendEntry(戻り値, GameLabels.ActionKind.探索)
+                Case GameLabels.FacilityType.Tavern
+                    AppendEntry(戻り値, GameLabels.ActionKind.Request)
                 ' Other facility types get actions only when the current commission targets this
                 ' slot (StartDay is compared with the slot id), or when the site found by
                 ' FindSiteId is already claimed.
@@ -118,17 +118,17 @@ Partial Public Class BountyBoard
                         If 依頼.StartDay = キャラ.Value1 Then
                             '依頼内容(対象）だった場合
                             Select Case 依頼.TriggerX
+                                Case GameLabels.FacilityAction.ComplaintResolution
+                                    AppendEntry(戻り値, GameLabels.ActionKind.Negotiate)
                                 Case GameLabels.FacilityAction.Restoration
-                                    AppendEntry(戻り値, GameLabels.ActionKind.修理)
-                                Case GameLabels.FacilityAction.Management
-                                    AppendEntry(戻り値, GameLabels.ActionKind.生産)
+                                    AppendEntry(戻り値, GameLabels.ActionKind.Repair)
                             End Select
                         End If
                     End If
                     Dim t5 As Integer = FindSiteId(キャラ.Value1, 1)
                     If t5 > 0 Then
                         If IsClaimed(t5) = True Then
-                            AppendEntry(戻り値, GameLabels.ActionKind.雇用)
+                            AppendEntry(戻り値, GameLabels.ActionKind.Purchase)
                         End If
                     End If
             End Select
@@ -145,31 +145,31 @@ Partial Public Class BountyBoard
             ' level threshold.
             If キャラ.Value7 > 0 Then
                 If HasExpSurplus(キャラ.Value1) = True Then
-                    AppendEntry(戻り値, GameLabels.ActionKind.製作)
+                    AppendEntry(戻り値, GameLabels.ActionKind.Manage)
                 End If
             End If
             ' Value9 is raised by ApplyBuildingDecay and lowered by ApplyWorkerSatisfaction. Any
             ' remainder shows this action.
             If キャラ.Value9 > 0 Then
-                AppendEntry(戻り値, GameLabels.ActionKind.修理)
+                AppendEntry(戻り値, GameLabels.ActionKind.Negotiate)
             End If
             ' Value12 is raised by ApplyBuildingWear and lowered by ApplyRepair.
             If キャラ.Value12 > 0 Then
-                AppendEntry(戻り値, GameLabels.ActionKind.生産)
+                AppendEntry(戻り値, GameLabels.ActionKind.Repair)
             End If
-            If 建設種別 <> GameLabels.FacilityType.補給品の生産 Then
-                AppendEntry(戻り値, GameLabels.ActionKind.輸送)
+            If 建設種別 <> GameLabels.FacilityType.TouristSite Then
+                AppendEntry(戻り値, GameLabels.ActionKind.Change)
             End If
             ' True only for levels 1 to 4 with zero wear and experience at or over the threshold.
             If IsUpgradeAffordable(キャラ.Value1) = True Then
-                AppendEntry(戻り値, GameLabels.ActionKind.製造)
+                AppendEntry(戻り値, GameLabels.ActionKind.Renovate)
             End If
             If キャラ.Value7 > 0 Then
-                AppendEntry(戻り値, GameLabels.ActionKind.運営)
+                AppendEntry(戻り値, GameLabels.ActionKind.Demolish)
             End If
             ' True only at level 0 while build progress is below the level 1 cost.
             If IsBuildAffordable(キャラ.Value1) = True Then
-                AppendEntry(戻り値, GameLabels.ActionKind.離職)
+                AppendEntry(戻り値, GameLabels.ActionKind.Build)
             End If
         End If
 EndProcedure:
@@ -305,7 +305,7 @@ EndProcedure:
                             Dim x As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                             Dim 建設種別 As GameLabels.FacilityType = x.Level
                             Select Case 建設種別
-                                Case GameLabels.FacilityType.商品の生産
+                                Case GameLabels.FacilityType.Shipyard
                                     Dim 情報 As Collection = Painter.IslandCatalog.KeyList
                                     For Each s As FourIntRecord In 情報
                                         If s.Value2 = キャラID Then
@@ -316,7 +316,7 @@ EndProcedure:
                                             End If
                                         End If
                                     Next
-                                Case GameLabels.FacilityType.ダンジョン生産
+                                Case GameLabels.FacilityType.Smithy
                                     Dim 情報 As Collection = Painter.IslandCatalog.GateList
                                     For Each k As ThreeIntRecord In 情報
                                         ' Matches on the slot's Value2. Exit For limits this to
@@ -493,7 +493,7 @@ EndProcedure:
                     Dim 種別 As GameLabels.FacilityType = .Level
                     ' A shipbuilding facility is listed only if this slot kind has none yet and
                     ' fbf(Speed) reaches the Defense value from the catalog.
-                    If 種別 = GameLabels.FacilityType.船の造船 Then
+                    If 種別 = GameLabels.FacilityType.Mine Then
                         If 建設可能 = True Then
                             建設可能 = False
                             If HasBuildingOfCategory(キャラ.Value2, 種別) = False Then
@@ -511,7 +511,7 @@ EndProcedure:
                     ' id. The check applies only to unlocked entries.
                     If 建設可能 = True Then
                         If .IsUnlocked = True Then
-                            If 種別 = GameLabels.FacilityType.補給品の生産 Then
+                            If 種別 = GameLabels.FacilityType.TouristSite Then
                                 建設可能 = False
                                 If HasBuildingOfType(.Number) = False Then
                                     建設可能 = True
@@ -767,15 +767,15 @@ EndProcedure:
             Dim 仕事種別 As GameLabels.FacilityType = 仕事.Level
             Select Case 仕事種別
                 ' Ship operation replaces the whole name with the ship label.
-                Case GameLabels.FacilityType.船の運用
+                Case GameLabels.FacilityType.Labyrinth
                     Dim t1 As Integer = Painter.Expedition.FindEquipmentId(キャラID)
                     Dim i1 As TenFieldRecord = Painter.IslandCatalog.FindCharacter(t1)
                     戻り値 = i1.Label
                 ' Recruitment and quest facilities drop the person name. Other facilities append
                 ' their label.
-                Case GameLabels.FacilityType.メンバー加入
+                Case GameLabels.FacilityType.Government
                     戻り値 = 仕事.Label
-                Case GameLabels.FacilityType.クエストの受注
+                Case GameLabels.FacilityType.Arena
                     戻り値 = GetUnitName(キャラ.Value2) + "の" + 仕事.Label
                 Case Else
                     戻り値 += 仕事.Label

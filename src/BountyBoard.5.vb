@@ -351,7 +351,7 @@ Partial Public Class BountyBoard
                             If rU2.Endurance <> item.RecordId Then
                                 br = False
                             End If
-                        ElseIf pT = GameLabels.FacilityType.Plantation Then
+                        ElseIf pT = GameLabels.FacilityType.Orchard Then
                             If .Resistance <> itm1.Value4 Then
                                 br = False
                             End If
@@ -692,7 +692,7 @@ Partial Public Class BountyBoard
                     Dim pT As GameLabels.FacilityType
                     pT = rU1.Level
                     Select Case pT
-                        Case GameLabels.FacilityType.Farm, GameLabels.FacilityType.Ranch, GameLabels.FacilityType.Fishery, GameLabels.FacilityType.Plantation, GameLabels.FacilityType.Workshop, GameLabels.FacilityType.Factory, GameLabels.FacilityType.Brewery
+                        Case GameLabels.FacilityType.Farm, GameLabels.FacilityType.Ranch, GameLabels.FacilityType.GatheringHut, GameLabels.FacilityType.Orchard, GameLabels.FacilityType.Workshop, GameLabels.FacilityType.Factory, GameLabels.FacilityType.ProcessingPlant
                         Case Else
                             Continue For
                     End Select

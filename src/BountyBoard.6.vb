@@ -76,11 +76,11 @@ Partial Public Class BountyBoard
             Dim radder As Double = 1
             ' A value outside these cases keeps the multiplier at 1.
             Select Case Painter.CompanyState.Climate
-                Case GameLabels.QualityRank.蒼都 : radder = 0.85
-                Case GameLabels.QualityRank.ナシュア : radder = 2.0
-                Case GameLabels.QualityRank.フェシル : radder = 1.4
-                Case GameLabels.QualityRank.ヴォラ : radder = 1.0
-                Case GameLabels.QualityRank.カナン : radder = 0.6
+                Case GameLabels.QualityRank.Bad : radder = 0.85
+                Case GameLabels.QualityRank.Highest : radder = 2.0
+                Case GameLabels.QualityRank.Good : radder = 1.4
+                Case GameLabels.QualityRank.Normal : radder = 1.0
+                Case GameLabels.QualityRank.Lowest : radder = 0.6
             End Select
             ' Adds 0.8 - Morale / 10 on top of the regional value. Morale 3 adds 0.5, Morale 8
             ' adds nothing, and Morale above 8 lowers the multiplier.
@@ -267,7 +267,7 @@ Partial Public Class BountyBoard
                 nyusyokks.Add(ad)
 
 
-                If tategata = GameLabels.FacilityType.舞台 Then
+                If tategata = GameLabels.FacilityType.Mine Then
                     Dim dls As Collection = Painter.IslandCatalog.WeaponList()
 
                     For Each fna As UnitRecord2 In dls
@@ -470,14 +470,14 @@ Partial Public Class BountyBoard
                         ' jumps to morou and the plot is skipped. Entries are returned in _plots
                         ' order, unsorted.
                         Select Case tat
-                            Case GameLabels.FacilityType.生産施設
-                            Case GameLabels.FacilityType.運上所
-                            Case GameLabels.FacilityType.修練場
-                            Case GameLabels.FacilityType.闘技場
-                            Case GameLabels.FacilityType.運上所麻
-                            Case GameLabels.FacilityType.市場
-                            Case GameLabels.FacilityType.遺跡
-                            Case GameLabels.FacilityType.土地
+                            Case GameLabels.FacilityType.Factory
+                            Case GameLabels.FacilityType.Bank
+                            Case GameLabels.FacilityType.Workshop
+                            Case GameLabels.FacilityType.Arena
+                            Case GameLabels.FacilityType.Government
+                            Case GameLabels.FacilityType.Market
+                            Case GameLabels.FacilityType.Labyrinth
+                            Case GameLabels.FacilityType.Farm
                             Case Else
                                 GoTo morou
 
@@ -509,13 +509,13 @@ morou:
         Dim elk As CharacterRecord2 = Painter.IslandCatalog.FindStage(kojid)
         Dim tat As GameLabels.FacilityType = elk.Level
         Select Case tat
-            Case GameLabels.FacilityType.仁, GameLabels.FacilityType.生産施設, GameLabels.FacilityType.修練場, _
-                GameLabels.FacilityType.闘技場, GameLabels.FacilityType.市場, GameLabels.FacilityType.遺跡, _
-                GameLabels.FacilityType.土地, GameLabels.FacilityType.商家
+            Case GameLabels.FacilityType.Tavern, GameLabels.FacilityType.Factory, GameLabels.FacilityType.Workshop, _
+                GameLabels.FacilityType.Arena, GameLabels.FacilityType.Market, GameLabels.FacilityType.Labyrinth, _
+                GameLabels.FacilityType.Farm, GameLabels.FacilityType.AntiqueShop
                 ans = True
             ' These two types accept a placement only when reigif is True. Types not listed return
             ' False.
-            Case GameLabels.FacilityType.運上所, GameLabels.FacilityType.運上所麻
+            Case GameLabels.FacilityType.Bank, GameLabels.FacilityType.Government
                 If reigif = True Then ans = True
         End Select
 
@@ -888,7 +888,7 @@ morou:
                     Dim sis As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
 
                     Dim syid As GameLabels.FacilityType = sis.Level
-                    If syid = GameLabels.FacilityType.遺跡 Then
+                    If syid = GameLabels.FacilityType.Labyrinth Then
                         'ランダムな遺跡を決定
                         Dim izej As Integer() = CommonUtils.CreateRandomArray(21, 1, 1000000, Painter.CompanyState.GetSeedTotal + .Value1 + Me.ItemEntries.Count)
 
@@ -927,7 +927,7 @@ morou:
                                         Dim tniou As QuestRecord = shnt(CommonUtils.NextRandom(1, shnt.Count))
                                         rarakas = tniou.QuestId
                                         ransus = 1
-                                        soujyo1 = Painter.Finance.GetCost(GameLabels.ActionKind.生産費, rarakas) \ 2
+                                        soujyo1 = Painter.Finance.GetCost(GameLabels.ActionKind.Create, rarakas) \ 2
                                     End If
                                 Case 7 '宝玉
 

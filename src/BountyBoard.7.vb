@@ -223,7 +223,7 @@ Partial Public Class BountyBoard
                         Dim facility As GameLabels.FacilityType = character.Level
 
                         If CanPlace(.Value5, False) = False _
-                            AndAlso facility <> GameLabels.FacilityType.未来研究所 Then
+                            AndAlso facility <> GameLabels.FacilityType.Government Then
 
                             Dim cells As New Row(12)
 
@@ -432,7 +432,7 @@ Partial Public Class BountyBoard
                         Dim character As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                         Dim facility As GameLabels.FacilityType = character.Level
 
-                        If facility = GameLabels.FacilityType.闘技場 AndAlso .Value7 = arenaLevel Then
+                        If facility = GameLabels.FacilityType.Arena AndAlso .Value7 = arenaLevel Then
 
                             arenaName = GetUnitName(.Value2) & "の闘技場"
                             Exit For
@@ -729,7 +729,7 @@ Partial Public Class BountyBoard
 
                 Select Case facility
 
-                    Case GameLabels.FacilityType.商館, GameLabels.FacilityType.地下都市
+                    Case GameLabels.FacilityType.Harbor, GameLabels.FacilityType.Labyrinth
                         level = ((.EndDay - 1) \ 2 + 1)
 
                 End Select

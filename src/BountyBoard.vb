@@ -302,7 +302,7 @@ Partial Public Class BountyBoard
                         ' Only characters whose Level is this facility type earn experience. Every
                         ' other case records nothing for the plot.
                         Select Case character.Level
-                            Case GameLabels.FacilityType.一字一句を確かめる
+                            Case GameLabels.FacilityType.AgencyOffice
                                 Dim rate As Double = 0 '確率を決定する
                                 Dim exp As Integer = 0 'EXPを決定する
                                 For Each uaVari2 As ItemRecord2 In Painter.IslandCatalog.VehicleList

@@ -347,7 +347,7 @@ Partial Public Class CaptainRoom
                             End If
 
                             Select Case CType(Painter.IslandCatalog.FindStage(hd.Charm).Level, GameLabels.FacilityType)
-                                Case GameLabels.FacilityType.TileRestricted
+                                Case GameLabels.FacilityType.Orchard
                                     painting &= vbCrLf & Painter.Labels.TerrainTypeLabel(CType(hd.Resistance, GameLabels.TerrainType)) & "タイルのみ"
                             End Select
 
@@ -506,7 +506,7 @@ Partial Public Class CaptainRoom
 
                         Dim data As CharacterRecord2 = Painter.IslandCatalog.FindStage(id)
                         Select Case CType(data.Level, GameLabels.FacilityType)
-                            Case GameLabels.FacilityType.SeasonalSupply
+                            Case GameLabels.FacilityType.TouristSite
                                 painting.Clear()
                                 Dim t As GameLabels.ShopGoods = CType(data.Score, GameLabels.ShopGoods)
                                 Dim h As String = "季節の終わりに"

@@ -138,7 +138,7 @@ Public Class CaptainRoomScreen
         lbNameChange.Visible = False
         lbName.Visible = False
         Select Case action
-            Case GameLabels.ActionKind._建設
+            Case GameLabels.ActionKind.Build
                 _projectKind = GameLabels.ProjectKind.Build
                 If _counters.Value5 = 0 Then
                     lbStructure.Visible = True
@@ -151,10 +151,10 @@ Public Class CaptainRoomScreen
                     _structureId = _counters.Value5
                     lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
                 End If
-            Case GameLabels.ActionKind._改修
+            Case GameLabels.ActionKind.Renovate
                 _projectKind = GameLabels.ProjectKind.Renovate
                 lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
-            Case GameLabels.ActionKind._修理
+            Case GameLabels.ActionKind.Repair
                 _projectKind = GameLabels.ProjectKind.Restore
                 lbName.Text = Painter.WorldState.GetSlotDisplayName(_counters.Value1)
         End Select

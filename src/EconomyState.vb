@@ -1295,84 +1295,84 @@ Partial Public Class EconomyState
             Dim lChanged As Boolean = False
             Select Case Climate
 
-                Case GameLabels.QualityRank.AbareNeko
+                Case GameLabels.QualityRank.Lowest
                     If lIntArray(0) <= 40 Then
-                        Climate = GameLabels.QualityRank.Kaizokusenn
+                        Climate = GameLabels.QualityRank.Bad
                         lChanged = True
                     ElseIf lIntArray(0) > 70 Then
                         If lIntArray(0) <= 80 Then
-                            Climate = GameLabels.QualityRank.RaitoUinngu
+                            Climate = GameLabels.QualityRank.Good
                             lChanged = True
                         Else
-                            Climate = GameLabels.QualityRank.Yuusei
+                            Climate = GameLabels.QualityRank.Normal
                             lChanged = True
                         End If
                     End If
 
 
-                Case GameLabels.QualityRank.Kaizokusenn
+                Case GameLabels.QualityRank.Bad
                     If lIntArray(0) <= 25 Then
-                        Climate = GameLabels.QualityRank.AbareNeko
+                        Climate = GameLabels.QualityRank.Lowest
                         lChanged = True
                     ElseIf lIntArray(0) > 60 Then
                         If lIntArray(0) <= 70 Then
-                            Climate = GameLabels.QualityRank.RaitoUinngu
+                            Climate = GameLabels.QualityRank.Good
                             lChanged = True
                         ElseIf lIntArray(0) = 80 Then
-                            Climate = GameLabels.QualityRank.Daitenguuka
+                            Climate = GameLabels.QualityRank.Highest
                             lChanged = True
                         Else
-                            Climate = GameLabels.QualityRank.Yuusei
+                            Climate = GameLabels.QualityRank.Normal
                             lChanged = True
                         End If
                     End If
 
 
-                Case GameLabels.QualityRank.Yuusei
+                Case GameLabels.QualityRank.Normal
                     If lIntArray(0) > 50 Then
                         If lIntArray(0) <= 70 Then
-                            Climate = GameLabels.QualityRank.Kaizokusenn
+                            Climate = GameLabels.QualityRank.Bad
                             lChanged = True
                         ElseIf lIntArray(0) <= 90 Then
-                            Climate = GameLabels.QualityRank.RaitoUinngu
+                            Climate = GameLabels.QualityRank.Good
                             lChanged = True
                         ElseIf lIntArray(0) <= 95 Then
-                            Climate = GameLabels.QualityRank.AbareNeko
+                            Climate = GameLabels.QualityRank.Lowest
                             lChanged = True
                         Else
-                            Climate = GameLabels.QualityRank.Daitenguuka
+                            Climate = GameLabels.QualityRank.Highest
                             lChanged = True
                         End If
                     End If
 
 
-                Case GameLabels.QualityRank.RaitoUinngu
+                Case GameLabels.QualityRank.Good
                     If lIntArray(0) <= 30 Then
-                        Climate = GameLabels.QualityRank.Daitenguuka
+                        Climate = GameLabels.QualityRank.Highest
                         lChanged = True
                     ElseIf lIntArray(0) > 60 Then
                         If lIntArray(0) <= 70 Then
-                            Climate = GameLabels.QualityRank.Kaizokusenn
+                            Climate = GameLabels.QualityRank.Bad
                             lChanged = True
                         ElseIf lIntArray(0) <= 80 Then
-                            Climate = GameLabels.QualityRank.AbareNeko
+                            Climate = GameLabels.QualityRank.Lowest
                             lChanged = True
                         Else
-                            Climate = GameLabels.QualityRank.Yuusei
+                            Climate = GameLabels.QualityRank.Normal
                             lChanged = True
                         End If
                     End If
 
-                Case GameLabels.QualityRank.Daitenguuka
+                Case GameLabels.QualityRank.Highest
                     If lIntArray(0) <= 40 Then
-                        Climate = GameLabels.QualityRank.RaitoUinngu
+                        Climate = GameLabels.QualityRank.Good
                         lChanged = True
                     ElseIf lIntArray(0) > 70 Then
                         If lIntArray(0) <= 80 Then
-                            Climate = GameLabels.QualityRank.Kaizokusenn
+                            Climate = GameLabels.QualityRank.Bad
                             lChanged = True
                         Else
-                            Climate = GameLabels.QualityRank.Yuusei
+                            Climate = GameLabels.QualityRank.Normal
                             lChanged = True
                         End If
                     End If
@@ -1384,7 +1384,7 @@ Partial Public Class EconomyState
             If lChanged = True Then
                 If GetYear() < 3 OrElse (GetYear() >= 18 AndAlso GetYear() <= 20 AndAlso IsUnlockedLate = False) Then
                     Select Case Climate
-                        Case GameLabels.QualityRank.AbareNeko, GameLabels.QualityRank.Kaizokusenn
+                        Case GameLabels.QualityRank.Lowest, GameLabels.QualityRank.Bad
                             lChanged = False
                             Climate = lReturn.Penalty
                     End Select

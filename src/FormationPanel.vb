@@ -200,9 +200,9 @@ Public Class FormationPanel
             Next
             '費用チェック
             Select Case opeExpedition
-                Case GameLabels.ActionKind.Exploration
+                Case GameLabels.ActionKind.Explore
                     If Painter.Expedition.CalcUpgradeCost(iSelectMaze) > Painter.CompanyState.Gold Then valid = False
-                Case GameLabels.ActionKind.Tournament
+                Case GameLabels.ActionKind.Register
                     If Painter.Expedition.GetPriceTier(iSelectRank) > Painter.CompanyState.Gold Then valid = False
             End Select
             If Painter.CompanyState.Energy < Painter.Finance.GetSlotBonus(Painter.Expedition.GetLocationTier(iExpeditionID)) Then valid = False
@@ -423,7 +423,7 @@ Public Class FormationPanel
             Next i
 
             Select Case opeExpedition
-                Case GameLabels.ActionKind.Exploration
+                Case GameLabels.ActionKind.Explore
                     ' The displayed stealth value is 6 minus Value11, so 1 shows as 5.
                     clWk2 = New GraphicsHelpers.TextLine("陣形速度 " & ip.Value9 & " 罠回避 " & ip.Value10 & " 隠密 " & (6 - ip.Value11), X + 2, Y + 20, W, 20)
                     clList.Add(clWk2)
@@ -672,9 +672,9 @@ Public Class FormationPanel
 
         data = 0
         Select Case opeExpedition
-            Case GameLabels.ActionKind.Exploration
+            Case GameLabels.ActionKind.Explore
                 data = Painter.Expedition.Supplies
-            Case GameLabels.ActionKind.Tournament
+            Case GameLabels.ActionKind.Register
                 data = Painter.Expedition.Hammers
         End Select
 
@@ -706,9 +706,9 @@ Public Class FormationPanel
     ''' </summary>
     Public Sub Open(ByVal iLine As Integer, ByVal ExpType As GameLabels.ActionKind)
         Select Case ExpType
-            Case GameLabels.ActionKind.Exploration
+            Case GameLabels.ActionKind.Explore
                 Call SetMode(GameLabels.ProjectKind.Explore)
-            Case GameLabels.ActionKind.Tournament
+            Case GameLabels.ActionKind.Register
                 Call SetMode(GameLabels.ProjectKind.Arena)
         End Select
 
@@ -717,10 +717,10 @@ Public Class FormationPanel
         iSelectLine = iLine
         opeExpedition = ExpType
         Select Case opeExpedition
-            Case GameLabels.ActionKind.Exploration
+            Case GameLabels.ActionKind.Explore
                 iSelectMaze = Painter.Expedition.FindEquipmentId(iLine)
                 iExpeditionID = Painter.Expedition.GetMemberRank(iSelectMaze)
-            Case GameLabels.ActionKind.Tournament
+            Case GameLabels.ActionKind.Register
                 Dim cfBase As ExtendedCounters
                 ' The rank comes from the bounty's Value7. The formation comes from the Expedition
                 ' default property, indexed by rank and party class.
@@ -749,9 +749,9 @@ Public Class FormationPanel
             CommonUtils.DrawText(Gra, "表示速度", Painter.MediumFont, New RectangleF(440, 580, 80, 30), Color.White, StringAlignment.Near, StringAlignment.Center, False)
 
             Select Case opeExpedition
-                Case GameLabels.ActionKind.Exploration
+                Case GameLabels.ActionKind.Explore
                     Call DrawExpedition(Gra)
-                Case GameLabels.ActionKind.Tournament
+                Case GameLabels.ActionKind.Register
                     Call DrawExpeditionRank(Gra)
             End Select
         End Using
@@ -980,7 +980,7 @@ Public Class FormationPanel
         ' updated.
         Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(cgl.Value2))
         Select Case opeExpedition
-            Case GameLabels.ActionKind.Exploration
+            Case GameLabels.ActionKind.Explore
                 cProgress = Painter.Expedition.GetExplorer(iSelectMaze)
                 With cProgress
                     .Duration = iExpeditionID
@@ -988,7 +988,7 @@ Public Class FormationPanel
 
                 Painter.CompanyState.RemoveGold(Painter.Expedition.CalcUpgradeCost(iSelectMaze), True)
                 RaiseEvent MazeSelected(iSelectMaze, cEX, GetPartyMember())
-            Case GameLabels.ActionKind.Tournament
+            Case GameLabels.ActionKind.Register
                 cStatus = Painter.Expedition.GetPlot(iSelectRank, Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear()))
                 ' Records the formation used for this rank and marks a rank entry as pending
                 ' before paying.
@@ -1132,11 +1132,11 @@ Public Class FormationPanel
         r = CInt(CType(sender, Global.System.Windows.Forms.PictureBox).Tag)
 
         Select Case opeExpedition
-            Case GameLabels.ActionKind.Exploration
+            Case GameLabels.ActionKind.Explore
                 ' The label's Tag (0 to 4) is stored directly as the speed; exploration and
                 ' tournament each keep their own setting.
                 Painter.Expedition.Supplies = r
-            Case GameLabels.ActionKind.Tournament
+            Case GameLabels.ActionKind.Register
                 Painter.Expedition.Hammers = r
         End Select
 
@@ -1183,13 +1183,13 @@ Public Class FormationPanel
 
     Private Sub lblSelectLine_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lblSelectLine.MouseClick
         '
-        If opeExpedition = GameLabels.ActionKind.Exploration Then
+        If opeExpedition = GameLabels.ActionKind.Explore Then
             Dim cfMaze As TenFieldRecord
             cfMaze = Painter.IslandCatalog.FindCharacter(iSelectMaze)
             ' Exploration passes the maze's Value3, the same figure shown as 大きさ. A tournament
             ' passes the party class and True as the last argument.
             Call fSelectLine.ShowFormation(cfMaze.Value3, iExpeditionID, False)
-        ElseIf opeExpedition = GameLabels.ActionKind.Tournament Then
+        ElseIf opeExpedition = GameLabels.ActionKind.Register Then
             Dim cfty As ExtendedCounters
             cfty = Painter.WorldState.FindSlot(iSelectLine)
             Call fSelectLine.ShowFormation(Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear()), iExpeditionID, True)

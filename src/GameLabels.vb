@@ -1122,8 +1122,8 @@ Public Class GameLabels
     End Enum
 
     ''' <summary>
-    ''' TrapKind values run from Rockfall 1 to Curse 14. There is no separate marker for harmless
-    ''' traps.
+    ''' TrapKind values run from Rockfall 1 to Curse 14. None (0) marks an avoided trap, so a
+    ''' triggered trap is always above zero.
     ''' </summary>
     Public Enum TrapKind
         Rockfall = 1
@@ -1277,6 +1277,11 @@ Public Class GameLabels
         Rain
         Snow
         Storm
+        アダマンタイト = 1
+        ミスリル = 2
+        ゴールド = 3
+        シルバー = 4
+        伝説 = 5
     End Enum
 
     ''' <summary>

@@ -1986,7 +1986,7 @@ Public Class GameWorld
         Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
 
         Painter.CompanyState.RemoveWorkshopLevel(pro.Duration, pro.TimeLimit)               '持っている分を返却
-        Painter.CompanyState.RemoveGold(GetCost(GameLabels.ActionKind.品目開発, id), True)
+        Painter.CompanyState.RemoveGold(GetCost(GameLabels.ActionKind.Create, id), True)
         ReduceSecondaryStock(id)
         AddFacility(id)
     End Sub
@@ -1995,7 +1995,7 @@ Public Class GameWorld
         Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
 
         Painter.CompanyState.RemoveWorkshopLevel(pro.Duration, (pro.TimeLimit * 2))         '持っている分を返却
-        Painter.CompanyState.RemoveGold(GetCost(GameLabels.ActionKind.品目強化, id), True)  '現在の研究ＮＯを消す
+        Painter.CompanyState.RemoveGold(GetCost(GameLabels.ActionKind.Renovate, id), True)  '現在の研究ＮＯを消す
         AddFacility(id)
     End Sub
 
@@ -2004,7 +2004,7 @@ Public Class GameWorld
 
         Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
 
-        If Painter.CompanyState.GetWorkshopLevel(pro.Duration) >= pro.TimeLimit AndAlso GetCost(GameLabels.ActionKind.品目開発, id) <= Painter.CompanyState.Gold Then
+        If Painter.CompanyState.GetWorkshopLevel(pro.Duration) >= pro.TimeLimit AndAlso GetCost(GameLabels.ActionKind.Create, id) <= Painter.CompanyState.Gold Then
             ret = True
         End If
 
@@ -2016,7 +2016,7 @@ Public Class GameWorld
 
         Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(id)
 
-        If Painter.CompanyState.GetWorkshopLevel(pro.Duration) >= (pro.TimeLimit * 2) AndAlso Painter.CompanyState.Gold >= GetCost(GameLabels.ActionKind.品目強化, id) Then
+        If Painter.CompanyState.GetWorkshopLevel(pro.Duration) >= (pro.TimeLimit * 2) AndAlso Painter.CompanyState.Gold >= GetCost(GameLabels.ActionKind.Renovate, id) Then
             ret = True
         End If
 
@@ -2027,9 +2027,9 @@ Public Class GameWorld
         Dim ret As Integer = 0
 
         Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(prd)
-        If en = GameLabels.ActionKind.品目開発 Then
+        If en = GameLabels.ActionKind.Create Then
             ret = (pro.Reward ^ 2) * 50 + (pro.Duration + 1) ^ 2 * 5000
-        ElseIf en = GameLabels.ActionKind.品目強化 Then
+        ElseIf en = GameLabels.ActionKind.Renovate Then
             ret = (pro.Reward ^ 2) * 100 + (pro.Duration + 1) ^ 2 * 10000
         End If
 
@@ -2079,7 +2079,7 @@ Public Class GameWorld
                                     add.SetAltText(7, "ffd700")
                             End Select
                         End If
-                        Dim p_gt As Integer = GetCost(GameLabels.ActionKind.品目開発, .Hp)
+                        Dim p_gt As Integer = GetCost(GameLabels.ActionKind.Create, .Hp)
                         add.SetText(8, p_gt)
                         If Painter.CompanyState.Gold < p_gt Then
                             add.SetAltText(8, "ff0000")
@@ -2168,7 +2168,7 @@ Public Class GameWorld
                                     add.SetAltText(6, "ffd700")
                             End Select
                         End If
-                        Dim p_gt As Integer = GetCost(GameLabels.ActionKind.品目強化, .Hp)
+                        Dim p_gt As Integer = GetCost(GameLabels.ActionKind.Renovate, .Hp)
                         add.SetText(7, p_gt)
                         If Painter.CompanyState.Gold < p_gt Then
                             add.SetAltText(7, "ff0000")

@@ -24,7 +24,7 @@ Public Class GovernmentOffice
         Next
 
         Select Case Me.currentMode
-            Case GameLabels.ActionKind.Govern
+            Case GameLabels.ActionKind.Invest
                 Dim island As Integer = Painter.CompanyState.Rank
                 Dim counters As ProfileCounters = Painter.WorldState.GetCounters(island)
                 Dim cost As Integer = Painter.WorldState.GetMonthlyInvestment(island)
@@ -39,7 +39,7 @@ Public Class GovernmentOffice
                     .RenderOverlay()
                 End With
 
-            Case GameLabels.ActionKind.Petition
+            Case GameLabels.ActionKind.Permit
                 '迷宮の探索許可 (ランク3以上の迷宮はチケットが要る)
                 Dim row As Integer = 0
                 For Each m As TenFieldRecord In Painter.IslandCatalog.CharacterList
@@ -123,13 +123,13 @@ Public Class GovernmentOffice
         Dim grade As Integer = 0
         Dim count As Integer = 0
         Select Case Me.currentMode
-            Case GameLabels.ActionKind.Govern
+            Case GameLabels.ActionKind.Invest
                 Dim island As Integer = Painter.CompanyState.Rank
                 If Me.PromptYesNo(Painter.WorldState.GetMonthlyInvestment(island) & "Jを投資しますか?", True) = False Then Exit Sub
 
                 Me.PromptYesNo(Painter.WorldState.ApplyInvestment(island), False)
 
-            Case GameLabels.ActionKind.Petition
+            Case GameLabels.ActionKind.Permit
                 If index < CategoryFirst Then
                     Dim id As Integer = explorerIds(index)
                     Dim name As String = Painter.IslandCatalog.FindCharacter(id).Label

@@ -20,7 +20,7 @@ Public Class HarborPanel
         Next
 
         Select Case mKind
-            Case GameLabels.ActionKind.PortChange
+            Case GameLabels.ActionKind.Request
 
                 mEntries = Painter.WorldState.GetRequestsByRegion(Painter.CompanyState.Rank)
                 If mEntries.Count > 0 Then
@@ -89,7 +89,7 @@ Public Class HarborPanel
         Dim hz As AttributeStats = mEntries(num + 1)
 
         Select Case mKind
-            Case Is <> GameLabels.ActionKind.PortChange
+            Case Is <> GameLabels.ActionKind.Request
                 Using g1 As Graphics = Graphics.FromImage(DisplayBox.Image)
                     Painter.DrawMiniMap(g1, mPanels(0).Left, 430, Painter.CompanyState.Rank, hz.Attribute05, "埠頭", 0)
                 End Using
@@ -101,7 +101,7 @@ Public Class HarborPanel
         Dim hz As AttributeStats = mEntries(num + 1)
 
         Select Case mKind
-            Case Is <> GameLabels.ActionKind.PortChange
+            Case Is <> GameLabels.ActionKind.Request
                 Using g1 As Graphics = Graphics.FromImage(DisplayBox.Image)
                     Painter.DrawMiniMap(g1, mPanels(0).Left, 430, 0, 0, "埠頭", 0)
                 End Using
@@ -113,7 +113,7 @@ Public Class HarborPanel
         Dim hz As AttributeStats = mEntries(num + 1)
 
         Select Case mKind
-            Case GameLabels.ActionKind.PortChange
+            Case GameLabels.ActionKind.Request
                 Dim zr As String
                 zr = Painter.WorldState.CompleteRequest(hz.Attribute01)
                 ' Only a non-empty message from ChangePort is shown, after which the backdrop and

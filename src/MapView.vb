@@ -205,11 +205,11 @@ Partial Public Class MapView
                         End If
                     End If
                 End If
-            Case GameLabels.ActionKind.Dispose
+            Case GameLabels.ActionKind.Discard
                 fDestruction.Reload()
                 ' Mouse wheel input goes to the disposal panel until Redraw clears this flag.
                 bKILLQUEST = True
-            Case GameLabels.ActionKind.Buy
+            Case GameLabels.ActionKind.Purchase
                 ' A Value5 of zero means the tile holds no facility, so Buy acts on the bare tile.
                 ' Otherwise the facility type decides which screen opens.
                 If cPORT.Value5 = 0 Then
@@ -293,9 +293,9 @@ Partial Public Class MapView
                         fAntiqueshop.EnterMode(cPRO, bSelectedShip)
                     End If
                 End If
-            Case GameLabels.ActionKind.Prepare
+            Case GameLabels.ActionKind.Explore
                 fPreparationLine.Open(cPORT.Value1, cPRO)
-            Case GameLabels.ActionKind.Build, GameLabels.ActionKind.Upgrade
+            Case GameLabels.ActionKind.Build, GameLabels.ActionKind.Renovate
                 fConstruct.Open(bSelectedShip, cPRO)
             Case GameLabels.ActionKind.Repair
                 Dim cFAC As GameLabels.FacilityType
@@ -317,10 +317,10 @@ Partial Public Class MapView
                     iP = True
                 End If
             ' Locked actions only show the trial-edition notice.
-            Case GameLabels.ActionKind.Locked
+            Case GameLabels.ActionKind.Lottery
                 ShowConfirm("体験版では実行できません", False)
                 iP = True
-            Case GameLabels.ActionKind.Trade
+            Case GameLabels.ActionKind.Change
                 Dim cFAC As GameLabels.FacilityType
                 Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 cFAC = CType(cREC.Level, GameLabels.FacilityType)
@@ -329,9 +329,9 @@ Partial Public Class MapView
                 Else
                     fChangeTradeitem.SetTrade(bSelectedShip)
                 End If
-            Case GameLabels.ActionKind.Deposit
+            Case GameLabels.ActionKind.Borrow
                 fBank.SetMode(cPRO)
-            Case GameLabels.ActionKind.Withdraw
+            Case GameLabels.ActionKind.Repay
                 fBank.SetMode(cPRO)
             Case GameLabels.ActionKind.Exchange
                 Dim cFAC As GameLabels.FacilityType
@@ -342,11 +342,11 @@ Partial Public Class MapView
                 ElseIf cFAC = GameLabels.FacilityType.AntiqueShop Then
                     fAntiqueshop.EnterMode(cPRO, bSelectedShip)
                 End If
-            Case GameLabels.ActionKind.Forge
+            Case GameLabels.ActionKind.Create
                 fBlacksmith.Open(cPRO, cPORT.Value1)
-            Case GameLabels.ActionKind.Organize
+            Case GameLabels.ActionKind.Register
                 fPreparationLine.Open(cPORT.Value1, cPRO)
-            Case GameLabels.ActionKind.Visit
+            Case GameLabels.ActionKind.Request
                 Dim cFAC As GameLabels.FacilityType
                 Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 cFAC = CType(cREC.Level, GameLabels.FacilityType)
@@ -354,22 +354,22 @@ Partial Public Class MapView
                     fRecieve.ShowPort(cPRO, bSelectedShip)
                 ElseIf cFAC = GameLabels.FacilityType.Tavern Then
                     fPub.Show(cPRO, bSelectedShip)
-                ElseIf cFAC = GameLabels.FacilityType.Agency Then
+                ElseIf cFAC = GameLabels.FacilityType.AgencyOffice Then
                     fAgent.BeginProxyRequest(cPORT.Value1)
                 End If
-            Case GameLabels.ActionKind.Appraise
+            Case GameLabels.ActionKind.BuyBack
                 fAntiqueshop.EnterMode(cPRO, bSelectedShip)
-            Case GameLabels.ActionKind.Petition
+            Case GameLabels.ActionKind.Permit
                 Dim cFAC As GameLabels.FacilityType
                 Dim cREC As CharacterRecord2 = Painter.IslandCatalog.FindStage(cPORT.Value5)
                 cFAC = CType(cREC.Level, GameLabels.FacilityType)
-                If cFAC = GameLabels.FacilityType.GovernmentOffice Then
+                If cFAC = GameLabels.FacilityType.Government Then
                     fGovernment.SetMode(cPRO)
-                ElseIf cFAC = GameLabels.FacilityType.Castle Then
+                ElseIf cFAC = GameLabels.FacilityType.Labyrinth Then
                     ShowConfirm("体験版では実行できません", False)
                     iP = True
                 End If
-            Case GameLabels.ActionKind.Govern
+            Case GameLabels.ActionKind.Invest
                 fGovernment.SetMode(cPRO)
             Case GameLabels.ActionKind.Command
                 fDirection.ReloadPort()

@@ -308,7 +308,7 @@ Module Painter
             Dim kind As GameLabels.FacilityType = CType(stage.Level, GameLabels.FacilityType)
 
             Select Case kind
-                Case GameLabels.FacilityType.Dungeon
+                Case GameLabels.FacilityType.Labyrinth
                     Dim explorerId As Integer = Expedition.FindEquipmentId(current.Value1)
                     Dim site As TenFieldRecord = IslandCatalog.FindCharacter(explorerId)
                     Dim explorer As ResourceBlock = Expedition.GetExplorer(explorerId)
@@ -392,7 +392,7 @@ Module Painter
 
                 Select Case kind
 
-                    Case GameLabels.FacilityType.Dungeon
+                    Case GameLabels.FacilityType.Labyrinth
                         Dim explorerId As Integer = Expedition.FindEquipmentId(slotKey)
                         Dim site As TenFieldRecord = IslandCatalog.FindCharacter(explorerId)
                         Dim explorer As ResourceBlock = Expedition.GetExplorer(explorerId)
@@ -439,7 +439,7 @@ Module Painter
                         Dim weaponGroup As GameLabels.WeaponGroup = Finance.GetFacilityKind(current.Value2)
                         AddTextItem(lines, "作成アイテム " & Labels.WeaponGroupLabel(weaponGroup), -10000, "", "", x, y + 20, 60, 15, StringAlignment.Near)
 
-                    Case GameLabels.FacilityType.Storage
+                    Case GameLabels.FacilityType.Market
 
                     Case Else
                         ' When exk returns False, the slot is shown as a buyout target. Its
@@ -526,10 +526,10 @@ Module Painter
 
                     ' Shops show profit in J whatever Value8 holds. Other buildings show
                     ' output only when they have a product.
-                    If current.Value8 > 0 AndAlso buildKind <> GameLabels.FacilityType.Shop Then
+                    If current.Value8 > 0 AndAlso buildKind <> GameLabels.FacilityType.Tavern Then
                         Dim outputLine As TextLine = New TextLine("生産量 " & current.GetExtraValue(0) & "個", x, y + 95, 200, 15)
                         lines.Add(outputLine)
-                    ElseIf buildKind = GameLabels.FacilityType.Shop Then
+                    ElseIf buildKind = GameLabels.FacilityType.Tavern Then
                         Dim profitLine As TextLine = New TextLine("利益 " & current.GetExtraValue(0) & "J", x, y + 95, 200, 15)
                         lines.Add(profitLine)
                     End If
@@ -976,7 +976,7 @@ Module Painter
                     text &= CStr(turn Mod 8 + 1)
                     text &= "turn " & CStr(slot.GetExtraValue(n))
                     ' Shop history is shown as money (J); every other kind as a count (個).
-                    If kind = GameLabels.FacilityType.Shop Then
+                    If kind = GameLabels.FacilityType.Tavern Then
                         text &= "J"
                     Else
                         text &= "個"

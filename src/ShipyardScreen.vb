@@ -112,7 +112,7 @@ Partial Public Class ShipyardScreen
 
         money = 0
         Select Case currentAction
-            Case GameLabels.ActionKind.修理
+            Case GameLabels.ActionKind.Repair
                 SetConfirmButtonText("修理する")
 
                 For i = 0 To shipSelected.Count - 1
@@ -124,7 +124,7 @@ Partial Public Class ShipyardScreen
                         End If
                     End If
                 Next
-            Case GameLabels.ActionKind.購入
+            Case GameLabels.ActionKind.Purchase
                 SetConfirmButtonText("購入する")
 
                 Dim sList As ArrayList = Painter.FleetState.BuildVesselRows(currentPartyId)
@@ -136,10 +136,10 @@ Partial Public Class ShipyardScreen
                     money = Painter.FleetState.PickUnassignedHarborId()
                     lbMoney.Text = Painter.FleetState.GetHarborLabel(money)
                 End If
-            Case GameLabels.ActionKind.売却
+            Case GameLabels.ActionKind.Sell
                 SetConfirmButtonText("売却する")
 
-            Case GameLabels.ActionKind.船室変更
+            Case GameLabels.ActionKind.Change
                 SetConfirmButtonText("変更する")
 
                 isHullScrollShown = False
@@ -161,6 +161,38 @@ Partial Public Class ShipyardScreen
     End Function
 
 
+    ''' <summary>画面を描き直し、契約状態に応じて金額を表示して確定ボタンを切り替える</summary>
+    Private Sub RedrawScreen()
+        RenderBackground()
+        Dim canExecute As Boolean = False
+        Using g As Graphics = Graphics.FromImage(DisplayBox.Image)
+            Select Case currentAction
+                Case GameLabels.ActionKind.Repair
+                    Dim cost As Integer = CalcRepairCost()
+                    CommonUtils.DrawText(g, "修理費 " & Painter.FleetState.ToCapacityUnits(cost) & "J", Painter.MediumFont, New RectangleF(HullDrawLeft, HullDrawTop, 400, 22), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                    canExecute = cost > 0
+                Case GameLabels.ActionKind.Purchase
+                    canExecute = cList.IsRowChecked(cList.CheckedRowIndex)
+                Case GameLabels.ActionKind.Sell
+                    Dim price As Integer = 0
+                    For i As Integer = 0 To shipSelected.Count - 1
+                        If shipSelected(i) Then
+                            price += Painter.FleetState.CalculateCargoCapacity(Painter.FleetState.GetVesselIdAtOrder(i + 1))
+                            canExecute = True
+                        End If
+                    Next
+                    CommonUtils.DrawText(g, "売却額 " & price & "J", Painter.MediumFont, New RectangleF(HullDrawLeft, HullDrawTop + 160, 400, 22), Color.White, StringAlignment.Near, StringAlignment.Center, False)
+                Case GameLabels.ActionKind.Change
+                    If scrollShipIndex >= 0 Then
+                        Painter.DrawShipCard(g, Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), HullDrawLeft, HullDrawTop, selectedCabinId)
+                        canExecute = True
+                    End If
+            End Select
+        End Using
+        SetConfirmEnabled(canExecute)
+        DisplayBox.Refresh()
+    End Sub
+
     ''' <summary>処理の初期化</summary>
     ''' <param name="action">契約状態</param>
     ''' <param name="partyId">割り込みがある場合、対象パーティのID</param>
@@ -170,7 +202,7 @@ Partial Public Class ShipyardScreen
         currentPartyId = partyId
         ResetState()
         RefreshButtons()
-        edk()
+        RedrawScreen()
     End Sub
 #End Region
 
@@ -307,7 +339,7 @@ Partial Public Class ShipyardScreen
                 Painter.FleetState.SetModuleEquipped(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), i + 1, j)
 
                 Painter.FleetState.RecalculateVesselStats(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1))
-                edk()
+                RedrawScreen()
             End If
         Else
             Dim itemId As Integer = Painter.FleetState.GetModuleEquipped(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), i + 1)
@@ -315,7 +347,7 @@ Partial Public Class ShipyardScreen
                 If PromptYesNo("", True) Then
                     Painter.FleetState.SetModuleEquipped(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1), i + 1, 0)
                     Painter.FleetState.RecalculateVesselStats(Painter.FleetState.GetVesselIdAtOrder(scrollShipIndex + 1))
-                    edk()
+                    RedrawScreen()
                 End If
             Else
                 PromptYesNo("", False)
@@ -335,9 +367,9 @@ Partial Public Class ShipyardScreen
         Using newCanvas As Graphics = Graphics.FromImage(DisplayBox.Image)
             With s
                 Select Case currentAction
-                    Case GameLabels.ActionKind.購入
+                    Case GameLabels.ActionKind.Purchase
                         Painter.DrawShipCard(newCanvas, .HitPoints, 400, 380, 0, "造船所", Nothing, 0, Nothing)
-                    Case GameLabels.ActionKind.売却
+                    Case GameLabels.ActionKind.Sell
                         Painter.DrawShipCard(newCanvas, .HitPoints, 210, 55, 0, "造船所", Nothing, 0, Nothing)
                 End Select
             End With
@@ -348,9 +380,9 @@ Partial Public Class ShipyardScreen
         Dim i As Integer = DirectCast(sender, PictureBox).Tag
         Using newCanvas As Graphics = Graphics.FromImage(DisplayBox.Image)
             Select Case currentAction
-                Case GameLabels.ActionKind.購入
+                Case GameLabels.ActionKind.Purchase
                     newCanvas.DrawImage(Painter.ImageStore.GetBitmap("造船所"), 400, 380, New Rectangle(400, 380, 200, 150), GraphicsUnit.Pixel)
-                Case GameLabels.ActionKind.売却
+                Case GameLabels.ActionKind.Sell
                     newCanvas.DrawImage(Painter.ImageStore.GetBitmap("造船所"), 210, 55, New Rectangle(210, 55, 200, 150), GraphicsUnit.Pixel)
             End Select
         End Using
@@ -361,7 +393,7 @@ Partial Public Class ShipyardScreen
     Private Sub ShipButton_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs)
         Dim i As Integer = DirectCast(sender, PictureBox).Tag
         Select Case currentAction
-            Case GameLabels.ActionKind.修理
+            Case GameLabels.ActionKind.Repair
 
                 If shipSelected(i) = True Then
                     shipSelected(i) = False
@@ -374,14 +406,14 @@ Partial Public Class ShipyardScreen
                 End If
 
                 RefreshButtons()
-                edk()
-            Case GameLabels.ActionKind.購入
+                RedrawScreen()
+            Case GameLabels.ActionKind.Purchase
 
-            Case GameLabels.ActionKind.売却
+            Case GameLabels.ActionKind.Sell
                 shipSelected(i) = Not shipSelected(i)
                 RefreshButtons()
-                edk()
-            Case GameLabels.ActionKind.船室変更
+                RedrawScreen()
+            Case GameLabels.ActionKind.Change
                 Dim flg As Boolean = False
                 If isHullScrollShown Then
                     If PromptYesNo("", True) Then flg = True
@@ -407,7 +439,7 @@ Partial Public Class ShipyardScreen
                         End If
                     Next
                     RefreshButtons()
-                    edk()
+                    RedrawScreen()
 
                 End If
 
@@ -424,7 +456,7 @@ Partial Public Class ShipyardScreen
     Private Sub ExecuteAction() Handles MyBase.ChoiceSelected
 
         Select Case currentAction
-            Case GameLabels.ActionKind.修理
+            Case GameLabels.ActionKind.Repair
 
                 Dim cTotal As Integer = CalcRepairCost()
 
@@ -443,7 +475,7 @@ Partial Public Class ShipyardScreen
                     HideOverlay()
                 End If
 
-            Case GameLabels.ActionKind.購入
+            Case GameLabels.ActionKind.Purchase
                 Dim id As Integer = cList.CheckedRowIndex
 
                 If cList.IsRowChecked(id) = True Then
@@ -457,7 +489,7 @@ Partial Public Class ShipyardScreen
 
                 End If
 
-            Case GameLabels.ActionKind.売却
+            Case GameLabels.ActionKind.Sell
 
                 Dim k As Integer = 0
                 Dim i1 As Integer = 0
@@ -475,7 +507,7 @@ Partial Public Class ShipyardScreen
 
                 PromptYesNo(i1 & "隻を" & k & "Jで売却しました", False)
                 HideOverlay()
-            Case GameLabels.ActionKind.船室変更
+            Case GameLabels.ActionKind.Change
                 If scrollShipIndex >= 0 Then
                     '新しい配置データを作成する
                     Dim k As Integer = 0
@@ -507,7 +539,7 @@ Partial Public Class ShipyardScreen
     Private Sub Disp2_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Disp2.MouseClick
         If selectedCabinId > 0 Then
             Select Case currentAction
-                Case GameLabels.ActionKind.船室変更
+                Case GameLabels.ActionKind.Change
                     'パーティを選択
                     Dim fOK As Boolean = True
                     For Each entry As CabinEntry In cabinEntries
@@ -542,7 +574,7 @@ Partial Public Class ShipyardScreen
     Private Sub Disp2_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Disp2.MouseMove
         If Not IsNothing(cabinEntries) Then
             Select Case currentAction
-                Case GameLabels.ActionKind.船室変更
+                Case GameLabels.ActionKind.Change
                     Dim locUkIdAsClick As Integer = -1
                     For Each entry As CabinEntry In cabinEntries
                         With entry
@@ -561,13 +593,13 @@ Partial Public Class ShipyardScreen
                         If locUkIdAsClick <> selectedCabinId Then
                             '違うパーティならば選択位置移動
                             selectedCabinId = locUkIdAsClick
-                            edk()
+                            RedrawScreen()
                         End If
                     Else
                         '選択解除
                         If selectedCabinId >= 0 Then
                             selectedCabinId = -1
-                            edk()
+                            RedrawScreen()
                         End If
                     End If
             End Select
@@ -584,7 +616,7 @@ Partial Public Class ShipyardScreen
 
 #Region "独立した処理・場所の移動"
     Private Sub cList_RowSelected(ByVal y As Integer, ByVal m As Integer) Handles cList.RowSelected
-        edk()
+        RedrawScreen()
     End Sub
 #End Region
 

@@ -22,7 +22,7 @@ Partial Public Class SmithyScreen
         '初期化
         cList.Visible = False
         Select Case currentAction
-            Case GameLabels.ActionKind.修理
+            Case GameLabels.ActionKind.Repair
                 SetConfirmButtonText("修理する")
 
                 Dim uList As ArrayList = Painter.Finance.GetBuildMenu(workerId)
@@ -34,7 +34,7 @@ Partial Public Class SmithyScreen
                 End If
 
 
-            Case GameLabels.ActionKind.生産
+            Case GameLabels.ActionKind.Create
                 SetConfirmButtonText("作成する")
 
                 Dim uList As ArrayList = Painter.Finance.GetUpgradeMenu(workerId)
@@ -93,12 +93,12 @@ Partial Public Class SmithyScreen
         Dim message As String = ""
         Painter.Config.PlaySound("作成")
         Select Case currentAction
-            Case GameLabels.ActionKind.修理
+            Case GameLabels.ActionKind.Repair
                 Dim i As Integer = cList.GetCellTextByHeader(cList.CheckedRowIndex, "ID")
                 Painter.Finance.BuildFacility(i)
                 message = Painter.Finance.GetItemName(i) & "を修理してもらいました"
                 message &= vbCrLf & "引き続き修理しますか?"
-            Case GameLabels.ActionKind.生産
+            Case GameLabels.ActionKind.Create
                 Dim i As Integer = cList.GetCellTextByHeader(cList.CheckedRowIndex, "ID")
                 Painter.Finance.UpgradeFacility(i)
                 message = Painter.Finance.GetItemName(i) & "を作成してもらいました"

@@ -79,7 +79,7 @@ Public Class StatBlock
 
     ''' <summary>
     ''' Changes the store through ProtectedLong itself instead of reading SeventhStat and setting it
-    ''' again. Only SeventhStat and NinthStat have both add and remove; EighthStat has remove only.
+    ''' again.
     ''' </summary>
     Public Sub AddSeventhStat(ByVal amount As Integer)
         storyFlagValue.Increase(amount)
@@ -97,6 +97,10 @@ Public Class StatBlock
             abilityFlagValue.SetValue(value)
         End Set
     End Property
+
+    Public Sub AddEighthStat(ByVal amount As Integer)
+        abilityFlagValue.Increase(amount)
+    End Sub
 
     Public Sub RemoveEighthStat(ByVal amount As Integer)
         abilityFlagValue.Decrease(amount)
