@@ -815,6 +815,8 @@ Module CommonUtils
     Public Sub DrawText(ByRef canvas As Graphics, ByRef text As String, ByRef font As Font, bounds As RectangleF, ByRef textColor As Color, Optional alignment As StringAlignment = StringAlignment.[Near], Optional lineAlignment As StringAlignment = StringAlignment.Center, Optional noWrap As Boolean = False)
         Dim brush As SolidBrush
         Dim textFormat As StringFormat
+        ' .NET Framework の DrawString は空の文字列なら何も描かずに戻る(フォントを見る前に)。Mono は先にフォントを見るので、ここで同じにする
+        If String.IsNullOrEmpty(text) Then Exit Sub
         brush = New SolidBrush(textColor)
         textFormat = New StringFormat
         textFormat.Alignment = alignment

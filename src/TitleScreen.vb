@@ -236,7 +236,7 @@ Public Class TitleScreen
             ' on loading.
             nForm.Show()
             Application.DoEvents()
-            f.Dispose()
+            ' f は表示中のラベルが使い続ける (Mono のラベルは描くたびにこの Font で描く) ので、ここでは破棄しない
         Else
             MsgBox("タイトル画像が見つかりません")
             fc = False
