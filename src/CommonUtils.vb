@@ -496,7 +496,8 @@ Module CommonUtils
         Dim brush As SolidBrush
         Dim alphaValue As Integer
         overlay = New Bitmap(extent.Width, extent.Height)
-        overlay.SetResolution(target.HorizontalResolution, target.VerticalResolution)
+        ' Mono の New Bitmap は解像度が0のままで、0を渡すと SetResolution が例外になる
+        If target.HorizontalResolution > 0 Then overlay.SetResolution(target.HorizontalResolution, target.VerticalResolution)
         alphaValue = CInt(Fix(strength / 100 * 255))
         overlayColor = New Color
         overlayColor = Color.FromArgb(alphaValue, tint.R, tint.G, tint.B)
@@ -546,7 +547,7 @@ Module CommonUtils
         overlay = New Bitmap(extent.Width, extent.Height)
         savedHorizontal = source.HorizontalResolution
         savedVertical = source.VerticalResolution
-        sourceBitmap.SetResolution(target.HorizontalResolution, target.VerticalResolution)
+        If target.HorizontalResolution > 0 Then sourceBitmap.SetResolution(target.HorizontalResolution, target.VerticalResolution)
         overlayColor = Color.FromArgb(alphaValue, tint.R, tint.G, tint.B)
         brush = New SolidBrush(overlayColor)
         Using overlayGraphics As Graphics = Graphics.FromImage(overlay)
@@ -558,7 +559,7 @@ Module CommonUtils
             targetGraphics.DrawImage(overlay, 0, 0, overlayRect, GraphicsUnit.Pixel)
         End Using
         overlay.Dispose()
-        sourceBitmap.SetResolution(savedHorizontal, savedVertical)
+        If savedHorizontal > 0 Then sourceBitmap.SetResolution(savedHorizontal, savedVertical)
     End Sub
 
     Public Sub BlendImageWithMatrix(ByRef source As Image, ByRef target As Bitmap, ByRef position As Point, ByRef extent As Size, ByRef tint As Color, ByRef strength As Integer)

@@ -130,7 +130,7 @@ Partial Public Module GraphicsHelpers
     ''' covers an earlier one where they overlap. pic_base.Image must be set.
     ''' </summary>
     Public Function CaptureControlsImage(ByRef pic_base As PictureBox) As Bitmap
-        Dim bmp_result As New Bitmap(pic_base.Width, pic_base.Height)
+        Dim bmp_result As Bitmap = CommonUtils.CreateBitmap(pic_base.Width, pic_base.Height)
         Dim g As Graphics = Graphics.FromImage(bmp_result)
         g.DrawImage(pic_base.Image, 0, 0, New Rectangle(0, 0, pic_base.Width, pic_base.Height), GraphicsUnit.Pixel)
         Dim ctl As Control

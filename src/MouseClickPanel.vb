@@ -67,13 +67,14 @@ Public Class MouseClickPanel
                 AddResultLine(cCOM, cVAL, "季節の維持費", "-" & total.ToString("#,0") & "J")
                 AddResultLine(cCOM, cVAL, "　利子 " & bill.Second & "J　借入金の返済 " & bill.Third & "J", "")
                 AddResultLine(cCOM, cVAL, "　土地 " & bill.Fourth & "J　船 " & bill.Fifth & "J　施設 " & bill.Sixth & "J", "")
-                .RemoveGold(total)
-                .ClearFinishedLoans()
-                If .Gold < 0 Then
+                ' Gold cannot go below zero, so the bill is compared before it is paid.
+                If total > .Gold Then
                     gameOver = True
                     Painter.AddTextItem(cCOM, "維持費を払えず、商人許可証を失いました", -10000, "ff0000")
                     Painter.AddTextItem(cVAL, "")
                 End If
+                .RemoveGold(total)
+                .ClearFinishedLoans()
             End If
 
             '暦を進める(宝くじ、行動力、航海の遅れ、景気)

@@ -1,0 +1,46 @@
+Imports Game
+
+' EconomyState: gold, the calendar and the debt.
+Public Class EconomyTests
+    <Fact>
+    Public Sub SpendingMoreGoldThanHeldLeavesZero()
+        TestGame.NewGame()
+        Dim company As EconomyState = Painter.CompanyState
+        Assert.Equal(1000, company.Gold)
+        company.RemoveGold(400, False)
+        Assert.Equal(600, company.Gold)
+        company.RemoveGold(1500, False)
+        Assert.Equal(0, company.Gold)
+    End Sub
+
+    <Fact>
+    Public Sub TurnEndRollsOverSeasonAndYear()
+        TestGame.NewGame()
+        Dim company As EconomyState = Painter.CompanyState
+        company.Turns = 7
+        company.ProcessTurn(0)
+        Assert.Equal(8, company.Turns)
+        Assert.Equal(1, company.GetTurnOfYear())
+        Assert.Equal(2, company.GetSeasonIndex())
+        Assert.Equal(1, company.GetYear())
+
+        company.Turns = 31
+        company.ProcessTurn(0)
+        Assert.Equal(2, company.GetYear())
+        Assert.Equal(1, company.GetSeasonIndex())
+    End Sub
+
+    <Fact>
+    Public Sub RepayingTheDebtNeedsTheWholeMillion()
+        TestGame.NewGame()
+        Dim company As EconomyState = Painter.CompanyState
+        company.Gold = 999999
+        Assert.Equal(0, company.RepayLoan(100))
+        Assert.False(company.HasPaidOffDebt)
+
+        company.Gold = 1000005
+        Assert.Equal(1000000, company.RepayLoan(100))
+        Assert.Equal(5, company.Gold)
+        Assert.True(company.HasPaidOffDebt)
+    End Sub
+End Class
