@@ -543,11 +543,11 @@ Partial Public Class FleetManager
 
                             .ShopIndex = 100
                             If .IsUpperRow = True Then
-                                .PosX = panel_x + 50
-                                .PosY = (((4 - record.Attack) + crewItem.SectionNo - 1) * 50) + 40 + (210 * (i - 1))
+                                .PosY = panel_x + 50
+                                .PosX = (((4 - record.Attack) + crewItem.SectionNo - 1) * 50) + 40 + (210 * (i - 1))
                             Else
-                                .PosX = panel_x + 100
-                                .PosY = (((4 - record.Defense) + crewItem.SectionNo - 1) * 50) + 40 + (210 * (i - 1))
+                                .PosY = panel_x + 100
+                                .PosX = (((4 - record.Defense) + crewItem.SectionNo - 1) * 50) + 40 + (210 * (i - 1))
                             End If
                             offers.Add(slot, "ID" & .Id)
                             buf += 1
