@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports Game
 
@@ -19,6 +20,7 @@ Public Module TestGame
     Public Sub LoadData()
         If Not loaded Then
             Assert.True(Painter.IslandCatalog.LoadGameData(GameDataKey()))
+            Painter.Session = New XmlSettingsStore
             BaseViews.LayoutInit()
             DataSeeder.SeedGameData()
             loaded = True
@@ -39,4 +41,27 @@ Public Module TestGame
         Painter.FleetState.InitializeFleets()
         Painter.Finance.InitializeWorld()
     End Sub
+    ' Answers the yes/no prompts that a screen shows through its PopupDialog (the WithEvents
+    ' field cMSG of the declaring class) with 「はい」, as a click on the dialog's OK label would:
+    ' from a timer, while the screen waits for the answer.
+    Public Function AnswerYes(screen As Object, declaring As Type) As System.Windows.Forms.Timer
+        Dim field As FieldInfo = declaring.GetField("_cMSG", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog As Object = field.GetValue(screen)
+                                   If dialog IsNot Nothing Then
+                                       dialog.GetType().GetMethod("lblOK_Click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dialog, {Nothing, EventArgs.Empty})
+                                   End If
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
+    Public Function Invoke(target As Object, name As String, ParamArray args() As Object) As Object
+        Return target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
+    End Function
+
+    Public Function Field(target As Object, name As String) As Object
+        Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).GetValue(target)
+    End Function
 End Module
