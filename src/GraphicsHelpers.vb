@@ -7,8 +7,8 @@ Partial Public Module GraphicsHelpers
     ' User32 の mouse_event (カーソル位置での左ボタンの押下と解放) の代わり。Mono にはないので、
     ' 解放の分として、カーソルの下のコントロールが握っているマウスのキャプチャを放させる。
     Public Sub ReleaseMouseAtCursor(ByVal dwFlags As Integer)
-        If (dwFlags And &H4) = 0 OrElse Form.ActiveForm Is Nothing Then Exit Sub
-        Dim c As Control = Form.ActiveForm
+        If (dwFlags And &H4) = 0 OrElse Painter.MainForm Is Nothing Then Exit Sub
+        Dim c As Control = Painter.MainForm
         Do While c IsNot Nothing
             c.Capture = False
             c = c.GetChildAtPoint(c.PointToClient(Cursor.Position))
@@ -458,6 +458,9 @@ Partial Public Module GraphicsHelpers
                 .Image = imgBase
                 .Enabled = True
             End With
+            ' Mono raises Click before the pressed control lets the mouse go, and the callers wait
+            ' for the answer inside their Click handlers, so the buttons below need the mouse back.
+            ReleaseMouseAtCursor(&H4)
             'フォームに入れる
             frm.Controls.Add(Me.Disp)
 
