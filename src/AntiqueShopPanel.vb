@@ -47,7 +47,7 @@ Public Class AntiqueShopPanel
                     Me.exchangeItems(i).Visible = True
                 Next
 
-            Case GameLabels.ActionKind.sell
+            Case GameLabels.ActionKind.BuyBack
                 Me.SetConfirmButtonText("売却する")
 
                 Dim items As ArrayList = Painter.Finance.GetItemList()
@@ -58,7 +58,7 @@ Public Class AntiqueShopPanel
                     Me.cList.Visible = True
                 End If
 
-            Case GameLabels.ActionKind.BuyBack
+            Case GameLabels.ActionKind.Sell
                 Me.SetConfirmButtonText("売却する")
 
                 Dim items As ArrayList = Painter.FleetState.BuildStockpileRows()
@@ -127,7 +127,7 @@ Public Class AntiqueShopPanel
                 Dim noteLine As New GraphicsHelpers.TextLine("資源は即時交換です", baseX, baseY, 260, 20)
                 lines.Add(noteLine)
 
-            Case GameLabels.ActionKind.sell
+            Case GameLabels.ActionKind.BuyBack
                 If Me.cList.Visible = False Then Exit Sub
 
                 Dim gains(4) As Integer
@@ -171,7 +171,7 @@ Public Class AntiqueShopPanel
                     canConfirm = True
                 End If
 
-            Case GameLabels.ActionKind.BuyBack
+            Case GameLabels.ActionKind.Sell
                 If Me.cList.Visible = False Then Exit Sub
 
                 Dim total As Integer = 0, price As Integer, count As Integer
@@ -271,13 +271,13 @@ Public Class AntiqueShopPanel
         End If
     End Sub
     Private Sub cList_RowLeave() Handles cList.RowLeave
-        If Me.currentMode = GameLabels.ActionKind.sell Then
+        If Me.currentMode = GameLabels.ActionKind.BuyBack Then
             Me.ShowItemDetail(0)
         End If
     End Sub
 
     Private Sub cList_MouseRowChanged(ByVal rowIndex As Integer, ByVal column As Integer) Handles cList.MouseRowChanged
-        If Me.currentMode = GameLabels.ActionKind.sell Then
+        If Me.currentMode = GameLabels.ActionKind.BuyBack Then
             Dim itemId As Integer = CInt(cList.GetCellTextByHeader(rowIndex, "ID"))
             Me.ShowItemDetail(itemId)
         End If
@@ -288,7 +288,7 @@ Public Class AntiqueShopPanel
             Case GameLabels.ActionKind.Purchase
                 Me.ShowSummary()
 
-            Case GameLabels.ActionKind.sell
+            Case GameLabels.ActionKind.BuyBack
                 Dim owned, selling, value As Integer
                 Select Case column
                     Case 4
@@ -329,7 +329,7 @@ Public Class AntiqueShopPanel
                 End If
 
                 If value > 0 Then Me.ShowSummary()
-            Case GameLabels.ActionKind.BuyBack
+            Case GameLabels.ActionKind.Sell
                 Dim owned, selling, value As Integer
                 Select Case column
                     Case 5
@@ -386,7 +386,7 @@ Public Class AntiqueShopPanel
             Case GameLabels.ActionKind.Exchange
 
 
-            Case GameLabels.ActionKind.sell
+            Case GameLabels.ActionKind.BuyBack
                 Dim count As Integer
                 Dim kind As GameLabels.ItemCondition
                 Dim itemId As Integer
@@ -402,7 +402,7 @@ Public Class AntiqueShopPanel
                 Next
                 message = "買い取って貰いました"
 
-            Case GameLabels.ActionKind.BuyBack
+            Case GameLabels.ActionKind.Sell
                 Dim earned As Integer = 0
 
                 Dim count As Integer

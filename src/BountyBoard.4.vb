@@ -106,6 +106,10 @@ Partial Public Class BountyBoard
                             End If
                         End With
                     Next
+                    ' Offers waiting to be accepted are on the same harbor board (HarborPanel).
+                    If _offers.Count > 0 AndAlso 戻り値.Count = 1 Then AppendEntry(戻り値, GameLabels.ActionKind.Request)
+                    ' Remote production and transport orders (PortProduction) are given at the harbor.
+                    AppendEntry(戻り値, GameLabels.ActionKind.Command)
                 Case GameLabels.FacilityType.Tavern
                     AppendEntry(戻り値, GameLabels.ActionKind.Request)
                 ' Other facility types get actions only when the current commission targets this

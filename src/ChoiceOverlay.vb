@@ -468,7 +468,7 @@ Partial Public Class ChoiceOverlay
             menuButtons(i) = New HoverLabel
             With menuButtons(i)
                 .Location = New Point(dui(i), bg)
-                .Size = New Size(wq, 20)
+                .Size = New Size(wq, 25)
                 .TextAlign = ContentAlignment.MiddleCenter
                 .ForeColor = Color.White
                 .BackColor = Color.Transparent

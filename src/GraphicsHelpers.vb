@@ -11,7 +11,7 @@ Partial Public Module GraphicsHelpers
         Dim c As Control = Painter.MainForm
         Do While c IsNot Nothing
             c.Capture = False
-            c = c.GetChildAtPoint(c.PointToClient(Cursor.Position))
+            c = c.GetChildAtPoint(c.PointToClient(Cursor.Position), GetChildAtPointSkip.Invisible Or GetChildAtPointSkip.Disabled)
         Loop
     End Sub
 
@@ -459,8 +459,8 @@ Partial Public Module GraphicsHelpers
                 .Enabled = True
             End With
             ' Mono raises Click before the pressed control lets the mouse go, and the callers wait
-            ' for the answer inside their Click handlers, so the buttons below need the mouse back.
-            ReleaseMouseAtCursor(&H4)
+            ' for the answer inside their Click handlers: taking the mouse and letting it go frees it.
+            frm.Capture = True : frm.Capture = False
             'フォームに入れる
             frm.Controls.Add(Me.Disp)
 

@@ -5,6 +5,8 @@ Public Class HarborPanel
     Private mPortIndex As Integer
 
     Private mEntries As Collection
+    ''' <summary>Entries before this index are accepted requests to deliver here; the rest are offers.</summary>
+    Private mDeliveries As Integer
     ''' <summary>
     ''' Upper bound 10, so there are eleven panels. RefreshPanels fills them in collection order,
     ''' one per port entry.
@@ -23,16 +25,22 @@ Public Class HarborPanel
             Case GameLabels.ActionKind.Request
 
                 mEntries = Painter.WorldState.GetRequestsByRegion(Painter.CompanyState.Rank)
+                mDeliveries = mEntries.Count
+                ' The offers to accept follow the deliveries on the same board.
+                For Each k As AttributeStats In Painter.WorldState.GetOffers()
+                    mEntries.Add(k)
+                Next
                 If mEntries.Count > 0 Then
                     Dim cnt As Integer = 0
                     For Each k As AttributeStats In mEntries
+                        If cnt > mPanels.Count - 1 Then Exit For
                         With mPanels(cnt)
                             ' The panel bitmap is redrawn from the part of DisplayBox.Image
                             ' beneath it, then the entry is drawn on top, so nothing from the
                             ' previous entry remains.
                             Using gr As Graphics = Graphics.FromImage(mPanels(cnt).Image)
                                 gr.DrawImage(DisplayBox.Image, 0, 0, New Rectangle(.Left, .Top, .Width, .Height), GraphicsUnit.Pixel)
-                                Painter.DrawDeliveryPanel(gr, k, True)
+                                Painter.DrawDeliveryPanel(gr, k, cnt < mDeliveries)
                             End Using
                             .Refresh()
                             .Visible = True
@@ -76,6 +84,7 @@ Public Class HarborPanel
                 ' Tag is the zero-based panel index. The handlers add one because Collection items
                 ' start at 1.
                 .Tag = i
+                .Visible = False
 
                 AddHandler .MouseEnter, AddressOf Panel_MouseEnter
                 AddHandler .MouseLeave, AddressOf Panel_MouseLeave
@@ -114,8 +123,14 @@ Public Class HarborPanel
 
         Select Case mKind
             Case GameLabels.ActionKind.Request
-                Dim zr As String
-                zr = Painter.WorldState.CompleteRequest(hz.Attribute01)
+                Dim zr As String = ""
+                If num < mDeliveries Then
+                    zr = Painter.WorldState.CompleteRequest(hz.Attribute01)
+                ElseIf PromptYesNo(Painter.WorldState.DescribeOffer(hz) & vbCrLf & "この依頼を請けますか？", True) Then
+                    ' ResolveOffer takes the offer's zero-based place in GetOffers and charges its fee.
+                    Painter.WorldState.ResolveOffer(num - mDeliveries)
+                    zr = "依頼を請けました"
+                End If
                 ' Only a non-empty message from ChangePort is shown, after which the backdrop and
                 ' panels are redrawn to reflect the change.
                 If zr <> "" Then

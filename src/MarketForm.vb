@@ -79,7 +79,7 @@ Public Class MarketForm
         For i As Integer = 0 To labels.Count - 1
             With labels(i)
                 .Location = points(i)
-                .Size = New Size(If(i < 2, 120, STATUS_BUTTON_SIZE), 20)
+                .Size = New Size(If(i < 2, 120, STATUS_BUTTON_SIZE), 25)
                 .TextAlign = ContentAlignment.MiddleCenter
                 .ForeColor = Color.White
                 .BackColor = Color.Transparent

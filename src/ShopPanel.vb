@@ -40,7 +40,7 @@ Partial Public Class ShopPanel
         Me.lbAllSell = New Label
         With Me.lbAllSell
             .Location = New Point(SummaryLeft, ButtonTop + SummaryHeight + 10)
-            .Size = New Size(SummaryWidth, RowHeight)
+            .Size = New Size(SummaryWidth, 25)
             .TextAlign = ContentAlignment.MiddleCenter
             .ForeColor = Color.White
             .BackColor = Color.Transparent
