@@ -888,7 +888,7 @@ morou:
                     Dim sis As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
 
                     Dim syid As GameLabels.FacilityType = sis.Level
-                    If syid = GameLabels.FacilityType.Labyrinth Then
+                    If syid = GameLabels.FacilityType.AntiqueShop Then
                         'ランダムな遺跡を決定
                         Dim izej As Integer() = CommonUtils.CreateRandomArray(21, 1, 1000000, Painter.CompanyState.GetSeedTotal + .Value1 + Me.ItemEntries.Count)
 

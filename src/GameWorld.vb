@@ -2043,7 +2043,7 @@ Public Class GameWorld
 
         For Each lta As VitalStats In itemList
             With lta
-                If .Energy > 0 Then
+                If .Morale > 0 Then
                     Dim add As New Row(9)
                     Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.Hp)
                     Dim check As Boolean = False

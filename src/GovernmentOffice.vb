@@ -1,6 +1,7 @@
 ''' <summary>
 ''' 行政府。Invest は島への投資(BountyBoard.ApplyInvestment、1回の Lv は設定の「一度に投資するLv」)、
-''' Permit はチケットで交易品の種類ごとの Lv を上げてもらう許可(EconomyState.CompleteQuest)。
+''' Permit はチケットで交易品の種類ごとの Lv を上げてもらう許可(EconomyState.CompleteQuest)と、
+''' 船団の規模(会社の Lv、EconomyState.ApplyLevelBonus)を上げてもらう許可。
 ''' 迷宮の探索許可は迷宮タイルの Permit で、体験版では実行できない(MapView)。
 ''' </summary>
 Public Class GovernmentOffice
@@ -8,9 +9,9 @@ Public Class GovernmentOffice
     Private currentMode As GameLabels.ActionKind
     ''' <summary>
     ''' Item 0 is the investment in Invest mode. In Permit mode item i is goods category i + 1
-    ''' (GameLabels.TagKind 1 to 14).
+    ''' (GameLabels.TagKind 1 to 14), and item 14 is the fleet's size (the company level).
     ''' </summary>
-    Private menuItems(13) As HoverPictureBox
+    Private menuItems(14) As HoverPictureBox
 
     Private Sub RefreshItems()
         For index = 0 To Me.menuItems.Count - 1
@@ -54,6 +55,19 @@ Public Class GovernmentOffice
                     End With
                 Next
 
+                Dim levelGrade As Integer = 0
+                Dim levelCount As Integer = 0
+                Painter.CompanyState.ComputeLevelBonus(levelGrade, levelCount)
+                With menuItems(14)
+                    .Text = "船団規模 Lv" & Painter.CompanyState.Level & "　" & Painter.Labels.TicketGradeLabel(CType(levelGrade, GameLabels.TicketGrade)) & levelCount & "枚で許可"
+                    If Painter.CompanyState(levelGrade) < levelCount Then
+                        .TextColor = Color.Red
+                        .HoverEnabled = False
+                    End If
+                    .Visible = True
+                    .RenderOverlay()
+                End With
+
         End Select
     End Sub
     Public Sub SetMode(ByVal mode As GameLabels.ActionKind)
@@ -96,6 +110,12 @@ Public Class GovernmentOffice
                 Me.PromptYesNo(Painter.WorldState.ApplyInvestment(island), False)
 
             Case GameLabels.ActionKind.Permit
+                If index = 14 Then
+                    If Me.PromptYesNo("船団の規模を上げてもらいますか?", True) = False Then Exit Sub
+                    Painter.CompanyState.ApplyLevelBonus()
+                    Me.PromptYesNo("船団規模がLv" & Painter.CompanyState.Level & "になりました", False)
+                    Exit Select
+                End If
                 Dim category As Integer = index + 1
                 Dim label As String = Painter.Labels.TagKindLabel(CType(category, GameLabels.TagKind))
                 Dim grade As Integer = 0

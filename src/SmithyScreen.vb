@@ -115,6 +115,20 @@ Partial Public Class SmithyScreen
         End If
 
     End Sub
+
+    ''' <summary>チェックした品物の資源とお金が足りるときだけ実行できる</summary>
+    Private Sub OnRowSelected(ByVal SelectRow As Integer, ByVal DataCols As Integer) Handles cList.RowSelected
+        Dim canExecute As Boolean = False
+        If cList.IsRowChecked(SelectRow) Then
+            Dim i As Integer = cList.GetCellTextByHeader(SelectRow, "ID")
+            If currentAction = GameLabels.ActionKind.Repair Then
+                canExecute = Painter.Finance.CanBuild(i)
+            Else
+                canExecute = Painter.Finance.CanUpgrade(i)
+            End If
+        End If
+        SetConfirmEnabled(canExecute)
+    End Sub
 #End Region
 
 

@@ -43,4 +43,30 @@ Public Class EconomyTests
         Assert.Equal(5, company.Gold)
         Assert.True(company.HasPaidOffDebt)
     End Sub
+
+    <Fact>
+    Public Sub ALoanIsLentByTheCompanysLevelAndRepaidWithTenPercent()
+        TestGame.NewGame()
+        Dim company As EconomyState = Painter.CompanyState
+        company.AddLoan(0)
+        Assert.Equal(3000, company.Gold)
+        Assert.Equal(1, company.GetLoanCount())
+        Assert.Equal(2200, company.RepayLoan(1))
+        Assert.Equal(800, company.Gold)
+        Assert.Equal(0, company.GetLoanCount())
+    End Sub
+
+    <Fact>
+    Public Sub ThreeTicketsOfAGradeAreExchangedForOneOfTheNext()
+        TestGame.NewGame()
+        Dim company As EconomyState = Painter.CompanyState
+        company.AddUpgradeLevel(0, 2)
+        company.UpgradeFacility(0)
+        Assert.Equal(2, company(0))
+        company.AddUpgradeLevel(0, 1)
+        company.UpgradeFacility(0)
+        Assert.Equal(0, company(0))
+        Assert.Equal(1, company(1))
+        Assert.Equal(0, company.Gold)
+    End Sub
 End Class

@@ -56,13 +56,13 @@ Public Class ScreenTests
         Dim office As New GovernmentOffice(Display())
         Dim company As EconomyState = Painter.CompanyState
         company.Gold = 100000
-        Dim level As Integer = Painter.WorldState.GetCounters(13).Value3
+        Dim investLevel As Integer = Painter.WorldState.GetCounters(13).Value3
         Dim cost As Integer = Painter.WorldState.GetMonthlyInvestment(13)
         Dim items() As HoverPictureBox = CType(TestGame.Field(office, "menuItems"), HoverPictureBox())
         Using TestGame.AnswerYes(office, GetType(ChoiceOverlay))
             office.SetMode(GameLabels.ActionKind.Invest)
             TestGame.Invoke(office, "MenuItem_MouseClick", items(0), New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
-            Assert.Equal(level + Painter.WorldState.GetInvestmentCount, Painter.WorldState.GetCounters(13).Value3)
+            Assert.Equal(investLevel + Painter.WorldState.GetInvestmentCount, Painter.WorldState.GetCounters(13).Value3)
             Assert.Equal(100000 - cost, company.Gold)
 
             Dim grade As Integer = 0
@@ -74,6 +74,14 @@ Public Class ScreenTests
             TestGame.Invoke(office, "MenuItem_MouseClick", items(0), New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
             Assert.Equal(permit + 1, company.GetCapacity(1))
             Assert.Equal(0, company(grade))
+
+            ' The fleet's size, which a second ship needs
+            Dim level As Integer = company.Level
+            company.ComputeLevelBonus(grade, count)
+            company.AddUpgradeLevel(grade, count)
+            office.SetMode(GameLabels.ActionKind.Permit)
+            TestGame.Invoke(office, "MenuItem_MouseClick", items(14), New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
+            Assert.Equal(level + 1, company.Level)
         End Using
     End Sub
 End Class
