@@ -515,7 +515,7 @@ Partial Public Class FleetPanel
                 BT_Button(i) = New Label
                 With BT_Button(i)
                     .Location = New Point(x(i), y)
-                    .Size = New Size(w, 20)
+                    .Size = New Size(w, 28) ' Mono のラベルは高さに収まらない行を描かないので、16pt の太字が入る高さ
                     .TextAlign = ContentAlignment.MiddleCenter
                     .ForeColor = Color.White
                     .BackColor = Color.Transparent

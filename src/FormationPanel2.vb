@@ -264,7 +264,7 @@ Public Class FormationPanel2
 
             With Controls(j)
                 .Location = New Point(XXX(j), Y)
-                .Size = New Size(YY, 20)
+                .Size = New Size(YY, 28) ' Mono のラベルは高さに収まらない行を描かないので、16pt の太字が入る高さ
                 .TextAlign = ContentAlignment.MiddleCenter
                 .ForeColor = Color.White
                 .BackColor = Color.Transparent

@@ -30,4 +30,41 @@ Public Class WorldTests
         world.SetFacilityLevel(13, 10)
         Assert.Equal(cap - 10, world.GetCounters(13).Value4)
     End Sub
+
+    <Fact>
+    Public Sub AnAcceptedLetterIsDeliveredForItsReward()
+        TestGame.NewGame()
+        Dim world As BountyBoard = Painter.WorldState
+        Painter.CompanyState.Seed = 2
+        world.RegenerateOffers()
+        Dim index As Integer = -1
+        For i As Integer = 1 To world.GetOffers().Count
+            Dim offer As AttributeStats = CType(world.GetOffers()(i), AttributeStats)
+            If offer.Attribute02 = 0 AndAlso offer.Attribute03 = GameLabels.RewardItem.Letter Then
+                index = i - 1
+                Exit For
+            End If
+        Next
+        Assert.True(index >= 0)
+
+        world.ResolveOffer(index)
+        Assert.Equal(500, Painter.CompanyState.Gold)
+        Assert.Equal(1, world.GetRequestCount())
+        Assert.Equal("手紙を渡しました" & vbNewLine & "報酬としてＤ資源25個を貰いました", world.CompleteRequest(1))
+        Assert.Equal(25, Painter.CompanyState.GetWorkshopLevel(0))
+        Assert.Equal(0, world.GetRequestCount())
+    End Sub
+
+    <Fact>
+    Public Sub ABuiltFarmIsRunAndDemolishedBackToOwnedLand()
+        TestGame.NewGame()
+        Dim world As BountyBoard = Painter.WorldState
+        Dim key As Integer = world.GetSlotKey(13, 8)
+        world.Activate(key)
+        world.SetSlotBuilding(key, 2, 1)
+        Assert.True(world.TryCompleteLevelUp(key, 10))
+        Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Manage, GameLabels.ActionKind.Change, GameLabels.ActionKind.Demolish}, Actions(13, 8))
+        world.ResetSlot(key)
+        Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Sell, GameLabels.ActionKind.Build}, Actions(13, 8))
+    End Sub
 End Class
