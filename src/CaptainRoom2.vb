@@ -86,7 +86,7 @@ Public Class CaptainRoom2 : Inherits ChoiceOverlay
         Me.lbBGM = New Label
         With Me.lbBGM
             .Location = New Point(300, 130)
-            .Size = New Size(50, 20)
+            .Size = New Size(50, 25)
             .Font = Painter.HeadingFont
             .TextAlign = ContentAlignment.TopCenter
             .BackColor = Color.Transparent
@@ -99,7 +99,7 @@ Public Class CaptainRoom2 : Inherits ChoiceOverlay
         Me.lbSE = New Label
         With Me.lbSE
             .Location = New Point(300, 180)
-            .Size = New Size(50, 20)
+            .Size = New Size(50, 25)
             .Font = Painter.HeadingFont
             .TextAlign = ContentAlignment.TopCenter
             .BackColor = Color.Transparent
@@ -112,7 +112,7 @@ Public Class CaptainRoom2 : Inherits ChoiceOverlay
         Me.lbInvestment = New Label
         With Me.lbInvestment
             .Location = New Point(300, 280)
-            .Size = New Size(50, 20)
+            .Size = New Size(50, 25)
             .Font = Painter.HeadingFont
             .TextAlign = ContentAlignment.TopCenter
             .BackColor = Color.Transparent

@@ -199,7 +199,7 @@ Public Class TitleScreen
                 ' The slider spans x 50 to 300, so the value sits just to its right, in the same
                 ' row (530 for BGM, 580 for SE).
                 .Location = New Point(300, 530)
-                .Size = New Size(50, 20)
+                .Size = New Size(50, 25)
                 .Font = Painter.HeadingFont
                 .TextAlign = ContentAlignment.TopCenter
                 .BackColor = Color.Transparent
@@ -211,7 +211,7 @@ Public Class TitleScreen
             lblSE = New System.Windows.Forms.Label()
             With lblSE
                 .Location = New Point(300, 580)
-                .Size = New Size(50, 20)
+                .Size = New Size(50, 25)
                 .Font = Painter.HeadingFont
                 .TextAlign = ContentAlignment.TopCenter
                 .BackColor = Color.Transparent
