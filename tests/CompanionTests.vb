@@ -56,4 +56,37 @@ Public Class CompanionTests
         Assert.Equal(stock + 10, world.GetStock(1))
         Assert.True(world.IsProxyFree(5))
     End Sub
+
+    <Fact>
+    Public Sub ResearchThatReachesAHundredUnlocksItsRecipe()
+        TestGame.NewGame()
+        Dim world As GameWorld = Painter.Finance
+        world.AddFacility(1, 5)
+        Dim messages As New Collection
+        world.ProgressResearch(1, 40, messages)
+        Assert.Equal(40, world.GetResearchProgress(1))
+        Assert.Empty(world.GetCraftMenu())
+        world.ProgressResearch(1, 1000, messages)
+        Assert.Equal(100, world.GetResearchProgress(1))
+        Assert.Equal(3, world.GetStock(1))
+        Assert.Single(world.GetCraftMenu())
+    End Sub
+
+    <Fact>
+    Public Sub TheSmithyRepairsABrokenItemForResourcesAndGold()
+        TestGame.NewGame()
+        Dim world As GameWorld = Painter.Finance
+        Dim company As EconomyState = Painter.CompanyState
+        world.AddBrokenItem(2, 1)
+        Assert.False(world.CanBuild(2))
+        company.Gold = 100000
+        company.AddWorkshopLevel(0, 100)
+        Assert.True(world.CanBuild(2))
+        Dim cost As Integer = world.GetCost(GameLabels.ActionKind.Create, 2)
+        Dim stock As Integer = world.GetStock(2)
+        world.BuildFacility(2)
+        Assert.Equal(stock + 1, world.GetStock(2))
+        Assert.Equal(0, world.GetSecondaryStock(2))
+        Assert.Equal(100000 - cost, company.Gold)
+    End Sub
 End Class
