@@ -308,6 +308,14 @@ Partial Public Class ArenaPanel
         mWaiting = False
     End Sub
 
+    ' 戦闘の一コマごとに出場者の HP と WP を描き直して見せ、戦闘側の待ち時間だけ待つ(迷宮の DungeonScreen と同じ)
+    Private Sub cBattle_StepProgressed(wait As Integer, ByRef g As Graphics) Handles cBattle.StepProgressed
+        DrawUnits(g)
+        Disp.Refresh()
+        Threading.Thread.Sleep(wait)
+        Application.DoEvents()
+    End Sub
+
     Public Delegate Sub FinishedHandler()
     Public Delegate Sub ResultShowingHandler()
     Public Delegate Sub ResultClosedHandler()

@@ -555,8 +555,6 @@ Partial Public Module GraphicsHelpers
             End If
 
             '表示開始
-            ' Mono ではクリックの処理中もクリックされたコントロールがマウスを握っているので、放させる
-            GraphicsHelpers.ReleaseMouseAtCursor(&H4)
             With Me.Disp
                 .Visible = True
                 .BringToFront()

@@ -28,4 +28,33 @@ Public Class TurnResultTests
         Assert.True(company.Gold >= gold + energy * 50 - 1000)
         Assert.Equal(company.GetCapacity(15), company.Energy)
     End Sub
+
+    <Fact>
+    Public Sub EightTurnsBringTheSeasonsBillAndAnUnpaidBillEndsTheGame()
+        TestGame.NewGame()
+        Painter.MainForm = New Form
+        Dim box As New PictureBox With {.Size = New Size(1120, 630), .Image = CommonUtils.CreateBitmap(1120, 630)}
+        Painter.MainForm.Controls.Add(box)
+        Dim result As New MouseClickPanel(box)
+        Dim over As Integer = 0
+        AddHandler result.Pressed, Sub() over += 1
+        Dim company As EconomyState = Painter.CompanyState
+
+        Using TestGame.AnswerYes(result, GetType(ChoiceOverlay))
+            For turn As Integer = 1 To 8
+                result.ShowResult(Nothing)
+            Next
+            Assert.Equal(8, company.Turns)
+            Assert.Equal(2, company.GetSeasonIndex())
+            Assert.Equal(0, over)
+
+            ' The next bill is due on turn 16, with no gold and no energy left to pay it.
+            company.Turns = 15
+            company.Gold = 0
+            company.Energy = 0
+            Assert.True(company.CalculateScore() > 0)
+            result.ShowResult(Nothing)
+        End Using
+        Assert.Equal(1, over)
+    End Sub
 End Class
