@@ -201,7 +201,7 @@ Public Class VoyageMapView
                 menu(ir) = New Label
                 With menu(ir)
                     .Location = New Point(mx(ir), my)
-                    .Size = New Size(cw, 20)
+                    .Size = New Size(cw, 28)
                     .TextAlign = ContentAlignment.MiddleCenter
                     .ForeColor = Color.White
                     .BackColor = Color.Transparent

@@ -21,6 +21,7 @@ Public Module TestGame
         If Not loaded Then
             Assert.True(Painter.IslandCatalog.LoadGameData(GameDataKey()))
             Painter.Session = New XmlSettingsStore
+            Assert.True(New MarkdownDocument().DirectGraphInstall())
             BaseViews.LayoutInit()
             DataSeeder.SeedGameData()
             loaded = True
