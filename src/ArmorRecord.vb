@@ -15,14 +15,14 @@ Public Class ArmorRecord
     ''' 該当IDが無いときFind側が返す空のレコードも、全項目0として読めるようにする
     ''' </summary>
     Public Sub New()
-        Initialize("王国見聞録Ⅲ")
+        Initialize(Painter.GameTitle)
     End Sub
     ''' <summary>
     ''' 例: "1,10,5,0,0,3,0,0" は船種1。数値でない列はCIntで例外になる。
     ''' </summary>
     Public Sub Parse(ByVal line As String)
         Dim parts() As String
-        Initialize("王国見聞録Ⅲ")
+        Initialize(Painter.GameTitle)
         parts = line.Split(","c)
         _shipClass.SetValue(CInt(parts(0)))
         _buildingLevel.SetValue(CInt(parts(1)))

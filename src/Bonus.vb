@@ -12,14 +12,14 @@ Public Class Bonus
     ''' 該当IDが無いときFind側が返す空のレコードも、全項目0として読めるようにする
     ''' </summary>
     Public Sub New()
-        Initialize("王国見聞録Ⅲ")
+        Initialize(Painter.GameTitle)
     End Sub
     ''' <summary>
     ''' 同じ船種の行が複数あってよい。IDだけは重複できない。
     ''' </summary>
     Public Sub Parse(ByVal line As String)
         Dim parts() As String
-        Initialize("王国見聞録Ⅲ")
+        Initialize(Painter.GameTitle)
         parts = line.Split(","c)
         _id.SetValue(CInt(parts(0)))
         _shipClass.SetValue(CInt(parts(1)))

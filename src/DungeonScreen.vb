@@ -54,9 +54,9 @@ Partial Public Class DungeonScreen
 
         Me.messages = New Collection
         Me.foundItems = New Collection
-        Me.seedCounter = New ProtectedLong("王国見聞録Ⅲ")
-        Me.exploreCount = New ProtectedLong("王国見聞録Ⅲ")
-        Me.resourceCount = New ProtectedLong("王国見聞録Ⅲ")
+        Me.seedCounter = New ProtectedLong(Painter.GameTitle)
+        Me.exploreCount = New ProtectedLong(Painter.GameTitle)
+        Me.resourceCount = New ProtectedLong(Painter.GameTitle)
         Me.cBattle = New BattleSystem
         Me.windowSize = New Size(800, 450)
 

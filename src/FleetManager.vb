@@ -629,7 +629,7 @@ Partial Public Class FleetManager
     End Function
     Private Sub AddWorkingCrew(ByRef rc As Collection, ByVal crewItem As Crew, ByVal fun_no As Integer, ByVal idx As Integer)
         ' 積荷1件を売却候補にする(売値は今いる島で、仕入れた島との関係から決まる)
-        Dim entry As New StockEntry("王国見聞録Ⅲ")
+        Dim entry As New StockEntry(Painter.GameTitle)
         With entry
             .Index = idx
             .ShipId = fun_no

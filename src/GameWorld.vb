@@ -2404,7 +2404,7 @@ Public Class GameWorld
         Next
         '無かったら新規追加
         If ret = False Then
-            Dim add As New VitalStats("王国見聞録Ⅲ")
+            Dim add As New VitalStats(Painter.GameTitle)
             With add
                 .Hp = id
                 .Morale = num

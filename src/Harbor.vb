@@ -8,14 +8,14 @@ Public Class Harbor
     ''' 該当IDが無いときFind側が返す空のレコードも、全項目0として読めるようにする
     ''' </summary>
     Public Sub New()
-        Initialize("王国見聞録Ⅲ")
+        Initialize(Painter.GameTitle)
     End Sub
     ''' <summary>
     ''' 名前の列にカンマは使えない。
     ''' </summary>
     Public Sub Parse(ByVal line As String)
         Dim parts() As String
-        Initialize("王国見聞録Ⅲ")
+        Initialize(Painter.GameTitle)
         parts = line.Split(","c)
         _harborId.SetValue(CInt(parts(0)))
         _name = parts(1)

@@ -12,14 +12,14 @@ Public Class RecipeDiscovery
     ''' 該当IDが無いときFind側が返す空のレコードも、全項目0として読めるようにする
     ''' </summary>
     Public Sub New()
-        Initialize("王国見聞録Ⅲ")
+        Initialize(Painter.GameTitle)
     End Sub
     ''' <summary>
     ''' 研究IDの並びは GameWorld.CheckRecipeDiscovery の判定順と同じ。
     ''' </summary>
     Public Sub Parse(ByVal line As String)
         Dim parts() As String
-        Initialize("王国見聞録Ⅲ")
+        Initialize(Painter.GameTitle)
         parts = line.Split(","c)
         _id.SetValue(CInt(parts(0)))
         _iss.SetValue(CInt(parts(1)))
