@@ -163,7 +163,7 @@ Partial Public Class BountyBoard
             '新発生罹患
             If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal) <= 20 Then
                 Dim 病名 As GameLabels.DisasterKind = 0
-                ' When fda is 4 the disease is always 不治, whatever the seeded roll.
+                ' In the fourth season (GetSeasonIndex 4) the disease is always HeavySnow, whatever the seeded roll.
                 If Painter.CompanyState.GetSeasonIndex = 4 Then
                     病名 = GameLabels.DisasterKind.HeavySnow
                 Else
@@ -708,7 +708,7 @@ Partial Public Class BountyBoard
 
         With 手紙受取者
             ' Attribute02 = 0 is a plain request described by its fields. Otherwise Attribute02 is
-            ' an event id looked up through bvn.
+            ' an event id looked up through FindMount.
             If .Attribute02 = 0 Then
                 Dim 手紙対象 As GameLabels.RewardItem = .Attribute03
                 Dim 手紙内容 As String = Me.DescribeRequest(手紙対象, .Attribute06, .Attribute10)

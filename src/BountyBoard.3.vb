@@ -123,8 +123,8 @@ Partial Public Class BountyBoard
                         Case GameLabels.RewardItem.Letter
                             '坂・段
                             .Attribute11 = Painter.CompanyState.Level * 500
-                            ' (igo - 1) \ 5 is the grade and (igo - 1) Mod 5 + 1 is the step
-                            ' within it. Example: igo 13 gives grade 2 and step 3, so Attribute10
+                            ' (Level - 1) \ 5 is the grade and (Level - 1) Mod 5 + 1 is the step
+                            ' within it. Example: Level 13 gives grade 2 and step 3, so Attribute10
                             ' is drawn up to 3 and Attribute09 is 25 times it.
                             .Attribute06 = (Painter.CompanyState.Level - 1) \ 5
                             .Attribute10 = CommonUtils.NextRandom(1, (Painter.CompanyState.Level - 1) Mod 5 + 1)
@@ -211,7 +211,7 @@ Partial Public Class BountyBoard
                                 Dim lnPer As Integer = (Painter.CompanyState.Level - 1) Mod 5 + 1
                                 Dim lnRand As Integer = CommonUtils.NextRandom(1, lnPer)
                                 .Attribute10 = lnRand * 20
-                                ' Example: igo 13 gives 2 + 31 = 33.
+                                ' Example: Level 13 gives 2 + 31 = 33.
                                 .Attribute08 = (Painter.CompanyState.Level - 1) \ 5 + 31
                                 .Attribute09 = lnRand               '高さ
                             Else
@@ -251,8 +251,8 @@ Partial Public Class BountyBoard
                         Case GameLabels.RewardItem.Lumber
                             '桟橋
                             .Attribute11 = Painter.CompanyState.Level * 100
-                            ' igo ^ 2 is a Double, but it is a whole number, so \ divides cleanly.
-                            ' Example: igo 10 gives (100\4+1)*20 = 520.
+                            ' Level ^ 2 is a Double, but it is a whole number, so \ divides cleanly.
+                            ' Example: Level 10 gives (100\4+1)*20 = 520.
                             .Attribute10 = Fix(((Painter.CompanyState.Level ^ 2) \ 4 + 1) * 20)
                             .Attribute07 = GameLabels.InventoryKind.Hammer     'ミッション
                             .Attribute09 = Painter.CompanyState.Level
@@ -262,7 +262,7 @@ Partial Public Class BountyBoard
                             '火事
                             .Attribute11 = Painter.CompanyState.Level * 150
                             Dim lnLabo As Integer = (Painter.CompanyState.Level - 1) \ 5          '等級
-                            ' Example: igo 13 gives lnLabo 2, so 4^2*2 = 32, plus 2*2^2.4 (about
+                            ' Example: Level 13 gives lnLabo 2, so 4^2*2 = 32, plus 2*2^2.4 (about
                             ' 10.56), plus 13, about 55.6. For igo 1 to 5, lnLabo is 0, so only
                             ' igo remains.
                             .Attribute10 = ((lnLabo + 2) ^ 2) * lnLabo + ((Painter.CompanyState.Level - 1) Mod 5) * ((lnLabo) ^ 2.4) + Painter.CompanyState.Level

@@ -60,7 +60,7 @@ Partial Public Class BountyBoard
                         AppendEntry(戻り値, GameLabels.ActionKind.Manage)
                     End If
                 Case GameLabels.FacilityType.Arena
-                    ' When hww is True no action is added, even if cid is also True.
+                    ' When AutoExplore is True no action is added, even if IsRankUnlocked is also True.
                     If Painter.Expedition.AutoExplore = True Then
 
                     ElseIf Painter.Expedition.IsRankUnlocked = True Then
@@ -229,8 +229,8 @@ EndProcedure:
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetLevelExpThreshold(種類 As Integer, レベル As Integer) As Integer
-        ' Integer = Nothing is 0, which is what is returned when btk has no row for this type and
-        ' level. The first matching row wins. btk columns: Value2 type, Value3 level, Value4 build
+        ' Integer = Nothing is 0, which is what is returned when TowerList has no row for this type and
+        ' level. The first matching row wins. TowerList columns: Value2 type, Value3 level, Value4 build
         ' cost, Value5 requirement, Value6 experience threshold, Value7 dissatisfaction cap.
         Dim 戻り値 As Integer = Nothing
         Dim 一覧 As Collection = Painter.IslandCatalog.TowerList
@@ -363,7 +363,7 @@ EndProcedure:
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function GetBuildCost(職種 As Integer, レベル As Integer) As Integer
-        ' Returns 0 when btk has no row for this type and level.
+        ' Returns 0 when TowerList has no row for this type and level.
         Dim 戻り値 As Integer = Nothing
         Dim 一覧 As Collection = Painter.IslandCatalog.TowerList
         For Each ch As SevenIntRecord In 一覧
@@ -496,7 +496,7 @@ EndProcedure:
                     End Select
                     Dim 種別 As GameLabels.FacilityType = .Level
                     ' A shipbuilding facility is listed only if this slot kind has none yet and
-                    ' fbf(Speed) reaches the Defense value from the catalog.
+                    ' GetCapacity(Speed) reaches the Defense value from the catalog.
                     If 種別 = GameLabels.FacilityType.Mine Then
                         If 建設可能 = True Then
                             建設可能 = False

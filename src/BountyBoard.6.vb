@@ -211,7 +211,7 @@ Partial Public Class BountyBoard
     End Sub
 
     ''' <summary>
-    ''' Adds the id of each catalog item that is not yet unlocked and whose fbf(Speed) reaches its
+    ''' Adds the id of each catalog item that is not yet unlocked and whose GetCapacity(Speed) reaches its
     ''' Defense. It also sets that item's Flag1, so the same item is reported by one call only.
     ''' </summary>
     Public Sub CollectUnlockedItems(ByRef nyusyokks As Collection)
@@ -533,7 +533,7 @@ morou:
         Dim ps As ProfileCounters = Me.GetCounters(syid)
         Dim elk As UnitRecord2 = Painter.IslandCatalog.FindWeapon(syid)
 
-        ' The amount passed to fau is computed for CompanyState.Rank, not for syid.
+        ' The amount passed to RemoveGold is computed for CompanyState.Rank, not for syid.
         Painter.CompanyState.RemoveGold(Painter.WorldState.GetMonthlyInvestment(Painter.CompanyState.Rank), True)
 
         ' The level before AddToValue3 is kept here, and the loop below counts upward from it.
@@ -603,8 +603,8 @@ morou:
         '貰える金額は
         'キャラのレベル(rank+Lv)×遺跡レベル(rank+1)に依存
         For i As Integer = 1 To itoukc
-            ' Each step i adds (Charisma + i) × 1000 × (Value3 + i) × fdd. Charisma 2, Value3 4,
-            ' fdd 1 and a count of 2 give 15000 + 24000 = 39000. A count of zero gives 0.
+            ' Each step i adds (Charisma + i) × 1000 × (Value3 + i) × GetMoodMultiplier. Charisma 2, Value3 4,
+            ' GetMoodMultiplier 1 and a count of 2 give 15000 + 24000 = 39000. A count of zero gives 0.
             result += Fix((elk.Charisma + i) * 1000 * (ps.Value3 + i) * Painter.CompanyState.GetMoodMultiplier)
         Next
 
@@ -933,7 +933,7 @@ morou:
 
                                     namae = GameLabels.LootKind.Hammer
 
-                                    ' Example: igo 2 and a roll of 3 give 60 gems worth 24000.
+                                    ' Example: Level 2 and a roll of 3 give 60 gems worth 24000.
                                     ransus = Painter.CompanyState.Level * 10 * CommonUtils.NextRandom(1, 5)
 
                                     soujyo1 = ransus * 400

@@ -568,7 +568,7 @@ Public Class ScrollableList
         RaiseEvent RowClicked(MouseRow, DataCols)
         ' ValueChanged fires only when LoadItems was given a row name.
         If _subcategory <> "" Then
-            ' The aik result is lowered by one before it is used as the cell column. For example,
+            ' The FindColumnIndex result is lowered by one before it is used as the cell column. For example,
             ' a result of 3 reads column 2.
             RaiseEvent ValueChanged(ScrollPanel.GetCellText(MouseRow, Painter.LocalText.FindColumnIndex(_category, _subcategory) - 1))
         End If

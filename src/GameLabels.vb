@@ -910,7 +910,8 @@ Public Class GameLabels
     End Enum
 
     ''' <summary>
-    ''' ItemCategory runs from RawMaterial 1 to Ornament 4, and 0 gets "".
+    ''' ItemCategory runs from RawMaterial 1 to Ornament 4, and 0 gets "". 生産施設 (5, with no label)
+    ''' is the kind that BountyBoard's CountProductionFacilities counts; its number is not settled.
     ''' </summary>
     Public Enum ItemCategory
         RawMaterial = 1

@@ -131,7 +131,7 @@ Public Class HarborPanel
                     Painter.WorldState.ResolveOffer(num - mDeliveries)
                     zr = "依頼を請けました"
                 End If
-                ' Only a non-empty message from ChangePort is shown, after which the backdrop and
+                ' Only a non-empty message from CompleteRequest is shown, after which the backdrop and
                 ' panels are redrawn to reflect the change.
                 If zr <> "" Then
                     PromptYesNo(zr, False)

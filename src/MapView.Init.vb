@@ -139,14 +139,20 @@ Partial Public Class MapView
 
     ''' <summary>
     ''' Leaves the port screen for a voyage, a turn result or a story scene: hover, the action icons
-    ''' and the info card stop until the next Redraw. With Session("autosave") on, the game is also
-    ''' saved, in turn, into the slots "0", "00" and "000" that the load list offers.
+    ''' and the info card stop until the next Redraw.
     ''' </summary>
     Private Sub SuspendPortScreen()
         bDragDropPhase = False
         bSelectedShip = 0
         Me.mA港画面_霧解除()
         Me.cbDragSourceHidden.Visible = False
+    End Sub
+
+    ''' <summary>
+    ''' With Session("autosave") on, saves the game as each turn begins, in turn into the slots "0",
+    ''' "00" and "000" that the load list offers.
+    ''' </summary>
+    Private Sub AutoSave()
         If Painter.Session("autosave") = CStr(True) Then
             Dim bSLOT As Integer = CInt(Val(Painter.Session("autosaveswitch"))) Mod 3
             Me.fSaveLoad.Open(New String("0"c, bSLOT + 1))

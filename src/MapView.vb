@@ -210,7 +210,7 @@ Partial Public Class MapView
                 ' Mouse wheel input goes to the disposal panel until Redraw clears this flag.
                 bKILLQUEST = True
             Case GameLabels.ActionKind.Purchase
-                ' A Value5 of zero means the tile holds no facility, so Buy acts on the bare tile.
+                ' A Value5 of zero means the tile holds no facility, so Purchase acts on the bare tile.
                 ' Otherwise the facility type decides which screen opens.
                 If cPORT.Value5 = 0 Then
                     Dim io As Integer
@@ -265,7 +265,7 @@ Partial Public Class MapView
                     End If
                 End If
             Case GameLabels.ActionKind.Sell
-                ' Selling a bare tile pays the same amount GetTilePrice gives for buying it, for
+                ' Selling a bare tile pays the same amount CalculateValue gives for buying it, for
                 ' this island and terrain.
                 If cPORT.Value5 = 0 Then
                     Dim s As Integer
@@ -316,7 +316,7 @@ Partial Public Class MapView
                 Else
                     iP = True
                 End If
-            ' Locked actions only show the trial-edition notice.
+            ' Locked (Lottery) actions only show the trial-edition notice.
             Case GameLabels.ActionKind.Lottery
                 ShowConfirm("体験版では実行できません", False)
                 iP = True
@@ -978,6 +978,7 @@ Partial Public Class MapView
 
     Private Sub fResult_Dismissed() Handles fResult.Dismissed
         SuspendPortScreen()
+        AutoSave()
         Me.Redraw(False)
     End Sub
 

@@ -194,7 +194,7 @@ Public Class MarketForm
     ''' <summary>
     ''' Loads every filled slot and charges the total in one call after the loop. For example, 3
     ''' units at 120J plus 2 at 50J costs 460J. The command is only enabled when this total does
-    ''' not exceed Funds.
+    ''' not exceed Gold.
     ''' </summary>
     Private Sub ExecuteBuy()
         Dim Money As Integer = 0
@@ -219,7 +219,7 @@ Public Class MarketForm
 
     ''' <summary>
     ''' Redraws the total-price panel and enables the command only when something is reserved
-    ''' and the total fits within Funds.
+    ''' and the total fits within Gold.
     ''' </summary>
     Private Sub CurrentDispBuy(ByRef gr As Graphics)
         Dim Money As Integer = 0
@@ -299,7 +299,7 @@ Public Class MarketForm
                     WeightSum = WeightSum + pers.Wisdom * .SellCount
                     Money = Money + .SellPrice * .SellCount
 
-                    ' Sold cargo is unloaded before any money is added. RecordSale fills
+                    ' Sold cargo is unloaded before any money is added. ApplyRankRewards fills
                     ' PersonListSelect with level gains and PersonListCantSell with entries
                     ' for the report.
                     Painter.FleetState.ReleaseCrewCount(.ShipId, .SlotNo, .SellCount)
@@ -310,7 +310,7 @@ Public Class MarketForm
         Next
 
         Settle = New Collection
-        ' The bonus is tried only while SaleBonusUsed is clear, the ailment is absent, and the
+        ' The bonus is tried only while IsActive is clear, the ailment is absent, and the
         ' seeded roll from 1 to 100 is 15 or less.
         If Not Painter.WorldState.IsActive AndAlso Not Painter.Finance.HasStatusEffect(1, GameLabels.StatusAilment.Bleeding) AndAlso CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal()) <= 15 Then
             ' For example, a 1000J sale becomes 1200J. CInt rounds half to even, so 1003J
@@ -334,7 +334,7 @@ Public Class MarketForm
                     txt = ""
                     Select Case kind
                         Case GameLabels.TagKind.ActionPower
-                            ' Levels are read after RecordSale, so the text shows the level
+                            ' Levels are read after ApplyRankRewards, so the text shows the level
                             ' reached. 名声 is shown as a plain value and every other kind with
                             ' "Lv".
                             txt = Painter.Labels.TagKindLabel(kind) & "が" & CType(Painter.CompanyState.GetCapacity(kind), String) & "になった(+" & CType(.SecondTotal, String) & ")"
@@ -358,7 +358,7 @@ Public Class MarketForm
         Painter.FleetState.BuildFleetTable()
 
         Honin = New Collection
-        ' The right-hand column of the popup comes from the entries RecordSale could not
+        ' The right-hand column of the popup comes from the entries ApplyRankRewards could not
         ' apply.
         Painter.WorldState.AddUnlockMessages(PersonListCantSell, Honin)
 

@@ -1656,7 +1656,7 @@ Module Painter
                                 Case DrawMode.Skill
                                     Dim showIcon As Boolean = True
                                     If .Level = activeId Then
-                                        ' Shield keeps frame 0 for the acting unit, and its
+                                        ' BearTrap keeps frame 0 for the acting unit, and its
                                         ' skill icon appears only on step 0. From step 1 on,
                                         ' only the effect overlay below is shown.
                                         If trap = GameLabels.TrapKind.BearTrap Then
@@ -1668,7 +1668,7 @@ Module Painter
                                         If showIcon = True Then
                                             Dim iconIndex As Integer = CInt(trap)
                                             g.DrawImage(ImageStore.GetBitmap("sw" & iconIndex.ToString("00")), px + 50, py + 100, New Rectangle(0, 0, 50, 50), GraphicsUnit.Pixel)
-                                            ' Split shows frame 4 shifted 50 pixels left on step
+                                            ' TripStone shows frame 4 shifted 50 pixels left on step
                                             ' 0. On later steps it shows frame 0 and resets
                                             ' stepIndex to 0 for the rest of this call, which
                                             ' also keeps the effect pass below from running.
@@ -1767,7 +1767,7 @@ Module Painter
                                     TryGetShipPosition(stats.Health, member.MaxLevel, offset, ex, ey)
                                     Dim trapCode As Integer = Integer.Parse(trap).ToString("00")
                                     ' Effect sheets are keyed te plus the two-digit trap kind.
-                                    ' Meteor adds _ and the zero-based step to pick a separate
+                                    ' BigLandmine adds _ and the zero-based step to pick a separate
                                     ' image per step.
                                     Dim effectKey As String = "te" & Integer.Parse(trap).ToString("00")
                                     Dim srcX As Integer = 0
@@ -1779,7 +1779,7 @@ Module Painter
                                             w = 800
                                             h = 630
                                             effectKey &= ("_" & (stepIndex - 1))
-                                            ' Meteor is 800 wide and is centred on the 150-pixel
+                                            ' BigLandmine is 800 wide and is centred on the 150-pixel
                                             ' unit by moving (800 - 150) \ 2 = 325 left. It is
                                             ' pinned to the top of the screen.
                                             ex -= ((w - 150) \ 2)
@@ -1789,7 +1789,7 @@ Module Painter
                                             w = 300
                                             h = 200
                                             ex += ((150 - w) \ 2)
-                                            ' Blast starts at the top and comes down in fifths
+                                            ' BigRockfall starts at the top and comes down in fifths
                                             ' of the unit's y. For ey 400, step 1 is 0, step 3
                                             ' is 160 and step 6 reaches 400.
                                             ey = (ey + 0) \ 5 * (stepIndex - 1)

@@ -4,7 +4,7 @@ Partial Public Class CaptainCabinFirst
     Private _counters As ExtendedCounters
 
     ''' <summary>
-    ''' _portCode must be set before FindPort uses it. The counters must be loaded before
+    ''' _portCode must be set before GetSlotKey uses it. The counters must be loaded before
     ''' RefreshCabin.
     ''' </summary>
     Public Sub ChangeCabin(ByVal ID As Integer)

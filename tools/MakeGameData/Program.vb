@@ -28,7 +28,7 @@ Module Program
         End If
 
         ' キーはソースの LoadGameData("...") の文字列をそのまま使う
-        Dim m As Match = Regex.Match(File.ReadAllText(mainFormPath, Encoding.UTF8), "IslandCatalog\.(?:LoadGameData|Open)\(""([^""]*)""\)")
+        Dim m As Match = Regex.Match(File.ReadAllText(mainFormPath, Encoding.UTF8), "IslandCatalog\.LoadGameData\(""([^""]*)""\)")
         If Not m.Success Then
             Console.Error.WriteLine(mainFormPath & ": no IslandCatalog.LoadGameData(""..."") call found")
             Return 1
