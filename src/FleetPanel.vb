@@ -313,6 +313,44 @@ Partial Public Class FleetPanel
         Me.BT_Button(1).Enabled = Bool
     End Sub
 
+    ' 参加人数(1～5人)、必要行動力、合計能力、必要金額を表示し、足りなければ実行できなくする
+    Protected Sub DrawCrewInfo(ByVal portCode As Integer, ByVal abilityLabel As String)
+        Dim NS As Integer = CountSelected()
+        Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
+        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, portCode, NS, _projectKind)
+        Dim Enable As Boolean = True
+        Dim sX As Integer = 20
+        Dim sY As Integer = 205
+        Dim SrcPos As New Rectangle(sX, sY, 200, 200)
+        Dim Labels As New Collection
+        Dim sP As GraphicsHelpers.TextLine
+
+        sP = New GraphicsHelpers.TextLine("参加人数 value人", NS, sX, sY, SrcPos.Width, 20)
+        If NS < 1 OrElse NS > 5 Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine("必要行動力　value", CP, sX, sY + 20, SrcPos.Width, 20)
+        If CP > Painter.CompanyState.Energy Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine(abilityLabel & "　value", TotalSelectedValue(), sX, sY + 40, SrcPos.Width, 20)
+        Labels.Add(sP)
+
+        sP = New GraphicsHelpers.TextLine("必要金額　valueJ", FCP, sX, sY + 60, SrcPos.Width, 20)
+        If FCP > Painter.CompanyState.Gold Then
+            sP.ValueColorHex = "ff0000"
+            Enable = False
+        End If
+        Labels.Add(sP)
+
+        DrawInfoPanel(Enable, SrcPos, Labels)
+    End Sub
     Protected Sub DrawInfoPanel(ByVal Enabled As Boolean, ByVal R As Rectangle, ByVal F As Collection)
 
         ' The source rectangle equals the destination, so the same area of the background

@@ -21,41 +21,7 @@ Partial Public Class CaptainCabinFirst
     ''' 参加人数(1～5人)、必要行動力、合計能力、必要金額を表示し、足りなければ実行できなくする。
     ''' </summary>
     Private Sub RefreshCabin()
-        Dim NS As Integer = CountSelected()
-        Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
-        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, GameLabels.ProjectKind.Negotiate)
-        Dim Enable As Boolean = True
-        Dim sX As Integer = 20
-        Dim sY As Integer = 205
-        Dim SrcPos As New Rectangle(sX, sY, 200, 200)
-        Dim Labels As New Collection
-        Dim sP As GraphicsHelpers.TextLine
-
-        sP = New GraphicsHelpers.TextLine("参加人数 value人", NS, sX, sY, SrcPos.Width, 20)
-        If NS < 1 OrElse NS > 5 Then
-            sP.ValueColorHex = "ff0000"
-            Enable = False
-        End If
-        Labels.Add(sP)
-
-        sP = New GraphicsHelpers.TextLine("必要行動力　value", CP, sX, sY + 20, SrcPos.Width, 20)
-        If CP > Painter.CompanyState.Energy Then
-            sP.ValueColorHex = "ff0000"
-            Enable = False
-        End If
-        Labels.Add(sP)
-
-        sP = New GraphicsHelpers.TextLine("合計交渉能力　value", TotalSelectedValue(), sX, sY + 40, SrcPos.Width, 20)
-        Labels.Add(sP)
-
-        sP = New GraphicsHelpers.TextLine("必要金額　valueJ", FCP, sX, sY + 60, SrcPos.Width, 20)
-        If FCP > Painter.CompanyState.Gold Then
-            sP.ValueColorHex = "ff0000"
-            Enable = False
-        End If
-        Labels.Add(sP)
-
-        DrawInfoPanel(Enable, SrcPos, Labels)
+        DrawCrewInfo(_portCode, "合計交渉能力")
     End Sub
     ''' <summary>
     ''' Sends the selected crew on a trade run. Days and money are charged first, then the result is
@@ -150,41 +116,7 @@ Partial Public Class CaptainCabinSecond
     ''' 参加人数(1～5人)、必要行動力、合計能力、必要金額を表示し、足りなければ実行できなくする。
     ''' </summary>
     Private Sub RefreshCabin()
-        Dim NS As Integer = CountSelected()
-        Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
-        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, GameLabels.ProjectKind.Manage)
-        Dim Enable As Boolean = True
-        Dim sX As Integer = 20
-        Dim sY As Integer = 205
-        Dim SrcPos As New Rectangle(sX, sY, 200, 200)
-        Dim Labels As New Collection
-        Dim sP As GraphicsHelpers.TextLine
-
-        sP = New GraphicsHelpers.TextLine("参加人数 value人", NS, sX, sY, SrcPos.Width, 20)
-        If NS < 1 OrElse NS > 5 Then
-            sP.ValueColorHex = "ff0000"
-            Enable = False
-        End If
-        Labels.Add(sP)
-
-        sP = New GraphicsHelpers.TextLine("必要行動力　value", CP, sX, sY + 20, SrcPos.Width, 20)
-        If CP > Painter.CompanyState.Energy Then
-            sP.ValueColorHex = "ff0000"
-            Enable = False
-        End If
-        Labels.Add(sP)
-
-        sP = New GraphicsHelpers.TextLine("合計経営能力　value", TotalSelectedValue(), sX, sY + 40, SrcPos.Width, 20)
-        Labels.Add(sP)
-
-        sP = New GraphicsHelpers.TextLine("必要金額　valueJ", FCP, sX, sY + 60, SrcPos.Width, 20)
-        If FCP > Painter.CompanyState.Gold Then
-            sP.ValueColorHex = "ff0000"
-            Enable = False
-        End If
-        Labels.Add(sP)
-
-        DrawInfoPanel(Enable, SrcPos, Labels)
+        DrawCrewInfo(_portCode, "合計経営能力")
     End Sub
     ''' <summary>
     ''' Survey run. It follows the trade flow but has no building bonus.
