@@ -1,6 +1,6 @@
 Imports Game
 
-' FleetManager: ships, their cargo rooms, repair and speed.
+' FleetManager: ships, repair and speed.
 Public Class FleetTests
     <Fact>
     Public Sub TheFleetSailsAtTheSpeedOfItsSlowestShip()
@@ -29,23 +29,5 @@ Public Class FleetTests
         Assert.Equal(1500, fleet.ToCapacityUnits(hull - ship.Score))
         fleet.ResetVesselCargo(ship.HitPoints)
         Assert.Equal(hull, fleet.GetVesselByOrder(1).Score)
-    End Sub
-
-    <Fact>
-    Public Sub LoadedGoodsFillACargoRoomUntilTheyAreUnloaded()
-        TestGame.NewGame()
-        Dim fleet As FleetManager = Painter.FleetState
-        Dim empty As Collection = fleet.BuildRecruitmentOffers(430)
-        Assert.True(empty.Count > 0)
-        Dim slot As CrewSlot = CType(empty(1), CrewSlot)
-        Assert.True(slot.Capacity > 0)
-
-        fleet.AssignCrew(slot.ShipId, slot.SlotNo, 1, 4, 13, 0)
-        Assert.Equal(empty.Count - 1, fleet.BuildRecruitmentOffers(430).Count)
-        Assert.Equal(4, fleet.SumCrewAssigned(1))
-
-        fleet.ReleaseCrewCount(slot.ShipId, slot.SlotNo, 4)
-        Assert.Equal(0, fleet.SumCrewAssigned(1))
-        Assert.Equal(empty.Count, fleet.BuildRecruitmentOffers(430).Count)
     End Sub
 End Class

@@ -3,41 +3,6 @@ Imports Game
 
 ' The player's jobs at the port, each driven through the screen that MapView opens for it.
 Public Class JobTests
-    Private Shared Function Display() As PictureBox
-        Painter.MainForm = New Form
-        Dim box As New PictureBox With {.Size = New Size(1120, 630), .Image = CommonUtils.CreateBitmap(1120, 630)}
-        Painter.MainForm.Controls.Add(box)
-        Return box
-    End Function
-
-    Private Shared Function Mouse(x As Integer, y As Integer, Optional button As MouseButtons = MouseButtons.Left) As MouseEventArgs
-        Return New MouseEventArgs(button, 1, x, y, 0)
-    End Function
-
-    ' The 「実行する」 button of a ChoiceOverlay screen, clicked.
-    Private Shared Sub Confirm(screen As ChoiceOverlay)
-        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim buttons() As HoverLabel = CType(GetType(ChoiceOverlay).GetField("menuButtons", flags).GetValue(screen), HoverLabel())
-        GetType(ChoiceOverlay).GetMethod("MenuButton_MouseClick", flags).Invoke(screen, {buttons(1), Mouse(0, 0)})
-    End Sub
-
-    ' Answers a list prompt (PopupDialog.ShowListPicker) from a timer: the list's first row clicked,
-    ' then OK, as the player would.
-    Private Shared Function PickFirstRow(screen As Object, declaring As Type) As System.Windows.Forms.Timer
-        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   Dim dialog As Object = declaring.GetField("_cMSG", flags).GetValue(screen)
-                                   If dialog Is Nothing Then Return
-                                   Dim list As GraphicalGrid = CType(TestGame.Field(dialog, "_cList"), GraphicalGrid)
-                                   TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
-                                   TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
-                                   TestGame.Invoke(dialog, "lblOK_Click", dialog, EventArgs.Empty)
-                               End Sub
-        timer.Start()
-        Return timer
-    End Function
-
     ' Buying goods at the market: a shop cell dragged onto a cargo slot, then the command.
     <Fact>
     Public Sub GoodsDraggedOntoACargoSlotAreBoughtAndLoaded()

@@ -1,15 +1,12 @@
 Imports System.Windows.Forms
 Imports Game
 
-' MapView: the port, its tiles and their action icons, as MainForm builds it.
+' MapView: the port, its tiles, their action icons and the ship cards, as MainForm builds it.
 Public Class MapViewTests
     <Fact>
     Public Sub AnEmptyPlotIsBoughtThroughItsTileIcon()
         TestGame.NewGame()
-        Dim form As New MainForm
-        Painter.MainForm = form
-        Dim map As New MapView(form)
-        map.Redraw(False)
+        Dim map As MapView = TestGame.Map
         Dim squares() As Point = CType(TestGame.Field(map, "cpFleet"), Point())
         TestGame.Invoke(map, "mA港画面_区画マウスオーバー", map, New MouseEventArgs(MouseButtons.None, 0, squares(7).X + 60, squares(7).Y + 60, 0))
         Assert.Equal(CInt(GameLabels.ActionKind.Purchase), CType(TestGame.Field(map, "bHavItem"), Integer())(0))

@@ -4,13 +4,6 @@ Imports Game
 ' The story player, the tavern and the government office, on the port's display as MapView
 ' creates them.
 Public Class ScreenTests
-    Private Shared Function Display() As PictureBox
-        Painter.MainForm = New Form
-        Dim box As New PictureBox With {.Size = New Size(1120, 630), .Image = CommonUtils.CreateBitmap(1120, 630)}
-        Painter.MainForm.Controls.Add(box)
-        Return box
-    End Function
-
     <Fact>
     Public Sub TheOpeningSceneAdvancesLineByLineToItsEnd()
         TestGame.NewGame()

@@ -1,9 +1,10 @@
 Imports System.Reflection
 Imports System.Text.RegularExpressions
+Imports System.Windows.Forms
 Imports Game
 
-' The game's own start, without the windows: the shipped data file loaded once, and a new game
-' made as MainForm_Load and MapView.ResetGame make it.
+' The game's own start: the shipped data file loaded once, and a new game started through the
+' program's own reset, with the helpers that drive its screens.
 Public Module TestGame
     Private loaded As Boolean = False
 
@@ -28,6 +29,12 @@ Public Module TestGame
         End If
     End Sub
 
+    ' The port screen of the game that NewGame started, built on a MainForm as MainForm_Load builds it.
+    Public Map As MapView
+
+    ' The state objects as MainForm_Load makes them, then the game's own new-game reset
+    ' (MapView.ResetGame, which MainForm runs when the title's start is clicked). ResetGame ends by playing the
+    ' opening scene; Escape asks to skip it and 「はい」 ends it, as a player skips it.
     Public Sub NewGame()
         LoadData()
         Painter.Labels = New GameLabels
@@ -36,18 +43,56 @@ Public Module TestGame
         Painter.Finance = New GameWorld
         Painter.FleetState = New FleetManager
         Painter.Expedition = New GameSave
-        Painter.CompanyState.StartNewGame()
-        Painter.WorldState.LoadWorldState()
-        Painter.Expedition.InitializeSave()
-        Painter.FleetState.InitializeFleets()
-        Painter.Finance.InitializeWorld()
+        Dim form As New MainForm
+        Painter.MainForm = form
+        Map = New MapView(form)
+        Map.ResetGame()
+        Using AnswerYes(Field(Map, "_fScene"), GetType(StoryPlayer))
+            Map.HandleKeyDown(New KeyEventArgs(Keys.Escape))
+        End Using
     End Sub
+
+    ' A display for a screen, on a form of its own, as MapView hands its display to each screen.
+    Public Function Display() As PictureBox
+        Painter.MainForm = New Form
+        Dim box As New PictureBox With {.Size = New Size(1120, 630), .Image = CommonUtils.CreateBitmap(1120, 630)}
+        Painter.MainForm.Controls.Add(box)
+        Return box
+    End Function
+
+    Public Function Mouse(x As Integer, y As Integer, Optional button As MouseButtons = MouseButtons.Left) As MouseEventArgs
+        Return New MouseEventArgs(button, 1, x, y, 0)
+    End Function
+
+    ' The 「実行する」 button of a ChoiceOverlay screen, clicked.
+    Public Sub Confirm(screen As ChoiceOverlay)
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim buttons() As HoverLabel = CType(GetType(ChoiceOverlay).GetField("menuButtons", flags).GetValue(screen), HoverLabel())
+        GetType(ChoiceOverlay).GetMethod("MenuButton_MouseClick", flags).Invoke(screen, {buttons(1), Mouse(0, 0)})
+    End Sub
+
+    ' Answers a list prompt (PopupDialog.ShowListPicker) from a timer: the list's first row clicked,
+    ' then OK, as the player would.
+    Public Function PickFirstRow(screen As Object, declaring As Type) As Timer
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog As Object = declaring.GetField("_cMSG", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(screen)
+                                   If dialog Is Nothing Then Return
+                                   Dim list As GraphicalGrid = CType(Field(dialog, "_cList"), GraphicalGrid)
+                                   Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
+                                   Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+                                   Invoke(dialog, "lblOK_Click", dialog, EventArgs.Empty)
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
     ' Answers the yes/no prompts that a screen shows through its PopupDialog (the WithEvents
     ' field cMSG of the declaring class) with 「はい」, as a click on the dialog's OK label would:
     ' from a timer, while the screen waits for the answer.
-    Public Function AnswerYes(screen As Object, declaring As Type) As System.Windows.Forms.Timer
+    Public Function AnswerYes(screen As Object, declaring As Type) As Timer
         Dim field As FieldInfo = declaring.GetField("_cMSG", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
+        Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim dialog As Object = field.GetValue(screen)
                                    If dialog IsNot Nothing Then

@@ -6,10 +6,7 @@ Public Class TurnResultTests
     <Fact>
     Public Sub StayingInPortEndsTheTurnAndGoesBackToTheMap()
         TestGame.NewGame()
-        Painter.MainForm = New Form
-        Dim box As New PictureBox With {.Size = New Size(1120, 630), .Image = CommonUtils.CreateBitmap(1120, 630)}
-        Painter.MainForm.Controls.Add(box)
-        Dim result As New MouseClickPanel(box)
+        Dim result As New MouseClickPanel(Display())
         Dim dismissed As Integer = 0
         Dim over As Integer = 0
         AddHandler result.Dismissed, Sub() dismissed += 1
@@ -32,10 +29,7 @@ Public Class TurnResultTests
     <Fact>
     Public Sub EightTurnsBringTheSeasonsBillAndAnUnpaidBillEndsTheGame()
         TestGame.NewGame()
-        Painter.MainForm = New Form
-        Dim box As New PictureBox With {.Size = New Size(1120, 630), .Image = CommonUtils.CreateBitmap(1120, 630)}
-        Painter.MainForm.Controls.Add(box)
-        Dim result As New MouseClickPanel(box)
+        Dim result As New MouseClickPanel(Display())
         Dim over As Integer = 0
         AddHandler result.Pressed, Sub() over += 1
         Dim company As EconomyState = Painter.CompanyState

@@ -1,25 +1,7 @@
 Imports Game
 
-' The turn's end: the season's bill and the ending's condition.
+' The ending's condition.
 Public Class TurnTests
-    <Fact>
-    Public Sub TheSeasonsBillFallsDueOnItsEighthTurn()
-        TestGame.NewGame()
-        Dim company As EconomyState = Painter.CompanyState
-        company.Energy = 0
-        company.Turns = 6
-        Dim early As SextetStats = company.BuildReport()
-        Assert.Equal(0, early.Second + early.Third + early.Fourth + early.Fifth + early.Sixth)
-
-        company.Turns = 7
-        Dim bill As SextetStats = company.BuildReport()
-        Assert.Equal(100, bill.Second)
-        Assert.Equal(company.CalculateScore(), bill.Second + bill.Third + bill.Fourth + bill.Fifth + bill.Sixth)
-
-        company.HasPaidOffDebt = True
-        Assert.Equal(0, company.BuildReport().Second)
-    End Sub
-
     <Fact>
     Public Sub TheEndingNeedsTheDebtPaidABestSeasonOfSalesAndATopTournament()
         TestGame.NewGame()

@@ -11,18 +11,6 @@ Public Class WorldTests
     End Function
 
     <Fact>
-    Public Sub AnEmptyPlotOffersPurchaseAndAnOwnedOneSellOrBuild()
-        TestGame.NewGame()
-        Dim world As BountyBoard = Painter.WorldState
-        Dim key As Integer = world.GetSlotKey(13, 8)
-        Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Purchase}, Actions(13, 8))
-        world.Activate(key)
-        Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Sell, GameLabels.ActionKind.Build}, Actions(13, 8))
-        world.Deactivate(key)
-        Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Purchase}, Actions(13, 8))
-    End Sub
-
-    <Fact>
     Public Sub SellingLowersTheMarketsWeightCap()
         TestGame.NewGame()
         Dim world As BountyBoard = Painter.WorldState
@@ -56,7 +44,7 @@ Public Class WorldTests
     End Sub
 
     <Fact>
-    Public Sub ABuiltFarmIsRunAndDemolishedBackToOwnedLand()
+    Public Sub ABuiltFarmIsDemolishedBackToOwnedLandAndTheLandSoldBackToAPlot()
         TestGame.NewGame()
         Dim world As BountyBoard = Painter.WorldState
         Dim key As Integer = world.GetSlotKey(13, 8)
@@ -66,5 +54,8 @@ Public Class WorldTests
         Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Manage, GameLabels.ActionKind.Change, GameLabels.ActionKind.Demolish}, Actions(13, 8))
         world.ResetSlot(key)
         Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Sell, GameLabels.ActionKind.Build}, Actions(13, 8))
+        ' Land sold (MapView's 売却) is a plot for sale again.
+        world.Deactivate(key)
+        Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Purchase}, Actions(13, 8))
     End Sub
 End Class
