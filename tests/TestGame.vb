@@ -71,21 +71,30 @@ Public Module TestGame
         GetType(ChoiceOverlay).GetMethod("MenuButton_MouseClick", flags).Invoke(screen, {buttons(1), Mouse(0, 0)})
     End Sub
 
-    ' Answers a list prompt (PopupDialog.ShowListPicker) from a timer: the list's first row clicked,
-    ' then OK, as the player would.
-    Public Function PickFirstRow(screen As Object, declaring As Type) As Timer
+    ' Answers a list prompt (PopupDialog.ShowListPicker) from a timer: the list's first row (or the
+    ' row given) clicked, then OK, as the player would.
+    Public Function PickFirstRow(screen As Object, declaring As Type, Optional row As Integer = 0) As Timer
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim dialog As Object = declaring.GetField("_cMSG", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(screen)
                                    If dialog Is Nothing Then Return
                                    Dim list As GraphicalGrid = CType(Field(dialog, "_cList"), GraphicalGrid)
-                                   Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
+                                   Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight * (row + 1) + 5, MouseButtons.None))
                                    Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
                                    Invoke(dialog, "lblOK_Click", dialog, EventArgs.Empty)
                                End Sub
         timer.Start()
         Return timer
     End Function
+
+    ' A tile of the port pointed at, and the icon of one of its actions clicked.
+    Public Sub ClickTileAction(tile As Integer, action As GameLabels.ActionKind)
+        Dim squares() As Point = CType(Field(Map, "cpFleet"), Point())
+        Invoke(Map, "mA港画面_区画マウスオーバー", Map, Mouse(squares(tile - 1).X + 60, squares(tile - 1).Y + 60, MouseButtons.None))
+        Dim icon As Integer = Array.IndexOf(CType(Field(Map, "bHavItem"), Integer()), CInt(action))
+        Assert.True(icon >= 0)
+        Invoke(Map, "mA港画面_アイテムクリック", CType(Field(Map, "cbDragSource"), PictureBox())(icon), Mouse(0, 0))
+    End Sub
 
     ' Answers the yes/no prompts that a screen shows through its PopupDialog (the WithEvents
     ' field cMSG of the declaring class) with 「はい」, as a click on the dialog's OK label would:
