@@ -1,8 +1,9 @@
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports Game
 
-' The story player, the tavern and the government office, on the port's display as MapView
-' creates them.
+' The story player, the tavern, the government office and the in-game settings, the maze and the
+' arena, on the port's display as MapView creates them.
 Public Class ScreenTests
     <Fact>
     Public Sub TheOpeningSceneAdvancesLineByLineToItsEnd()
@@ -76,5 +77,97 @@ Public Class ScreenTests
             TestGame.Invoke(office, "MenuItem_MouseClick", items(14), New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))
             Assert.Equal(level + 1, company.Level)
         End Using
+    End Sub
+
+    ' The in-game settings (設定 on the port's menu): the investment slider raised two steps with
+    ' the wheel; the government office then invests that many levels at once.
+    <Fact>
+    Public Sub TheInvestmentStepSetInTheSettingsIsWhatTheOfficeInvests()
+        TestGame.NewGame()
+        TestGame.Invoke(Map, "mA港画面_メニュークリック", CType(TestGame.Field(Map, "pHexes"), OverlayPictureBox())(2), Mouse(0, 0))
+        Dim settings As CaptainRoom2 = CType(TestGame.Field(Map, "_fSetting"), CaptainRoom2)
+        Dim slider As GraphicalSlider = CType(TestGame.Field(settings, "_cInvestment"), GraphicalSlider)
+        TestGame.Invoke(slider, "Disp_MouseMove", slider, Mouse(125, 10, MouseButtons.None))
+        For i As Integer = 1 To 2
+            TestGame.Invoke(slider, "Disp_MouseWheel", slider, New MouseEventArgs(MouseButtons.None, 0, 125, 10, 120))
+        Next
+        Assert.Equal("3", CStr(Painter.Session("investment")))
+        Confirm(settings, 0)   ' 港に戻る
+
+        Painter.CompanyState.Gold = 100000
+        Dim level As Integer = Painter.WorldState.GetCounters(13).Value3
+        TestGame.ClickTileAction(12, GameLabels.ActionKind.Invest)
+        Dim office As Object = TestGame.Field(Map, "_fGovernment")
+        Using TestGame.AnswerYes(office, GetType(ChoiceOverlay))
+            TestGame.Invoke(office, "MenuItem_MouseClick", CType(TestGame.Field(office, "menuItems"), HoverPictureBox())(0), Mouse(0, 0))
+        End Using
+        Assert.Equal(level + 3, Painter.WorldState.GetCounters(13).Value3)
+    End Sub
+
+    ' The formation screen that the port opened for the maze or the arena: a formation picked from
+    ' the list, its positions filled with the first members, then 実行する. The results that the
+    ' screen shows are dismissed with its menu button.
+    Private Shared Sub SendFormation(screen As Object)
+        Dim panel As FormationPanel = CType(TestGame.Field(Map, "_fPreparationLine"), FormationPanel)
+        TestGame.Invoke(panel, "lblSelectLine_Click", panel, Mouse(0, 0))
+        Dim lines As Object = TestGame.Field(panel, "_fSelectLine")
+        Dim list As GraphicalGrid = CType(TestGame.Field(lines, "_List"), GraphicalGrid)
+        TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
+        TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+        TestGame.Invoke(lines, "Controls_Click", CType(TestGame.Field(lines, "Controls"), Label())(1), Mouse(0, 0))
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim tiles() As PictureBox = CType(GetType(FleetPanel).GetField("SlotPictures", flags).GetValue(panel), PictureBox())
+        For i As Integer = 0 To Painter.Expedition.GetLocationTier(CInt(TestGame.Field(panel, "iExpeditionID"))) - 1
+            GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(panel, {tiles(i), Mouse(0, 0)})
+        Next
+        Dim dismiss As New Timer With {.Interval = 100}
+        AddHandler dismiss.Tick, Sub() TestGame.Invoke(screen, "cmdMenu_Click", screen, EventArgs.Empty)
+        dismiss.Start()
+        Dim command As Label = CType(GetType(FleetPanel).GetField("BT_Button", flags).GetValue(panel), Label())(1)
+        Assert.True(command.Enabled)
+        GetType(FleetPanel).GetMethod("CommandLabel_MouseClick", flags).Invoke(panel, {command, Mouse(0, 0)})
+        dismiss.Dispose()
+    End Sub
+
+    ' A maze floor explored through DungeonScreen: the maze tile's 探索 icon, the formation sent,
+    ' the floor walked to the run's end and its results dismissed.
+    <Fact>
+    Public Sub AFormationSentIntoTheMazeExploresAFloorAndReturns()
+        TestGame.NewGame()
+        Painter.CompanyState.Gold = 100000
+        Dim maze As DungeonScreen = CType(TestGame.Field(Map, "_fMaze"), DungeonScreen)
+        Dim done As Integer = 0
+        AddHandler maze.ExploreDone, Sub() done += 1
+        Dim mazeId As Integer = Painter.Expedition.FindEquipmentId(Painter.WorldState.GetSlotKey(13, 6))
+        Dim visits As Integer = Painter.Expedition.GetExplorer(mazeId).Cooldown
+        TestGame.ClickTileAction(6, GameLabels.ActionKind.Explore)
+        SendFormation(maze)
+        Assert.Equal(1, done)
+        Assert.Equal(100000 - Painter.Expedition.CalcUpgradeCost(mazeId), Painter.CompanyState.Gold)
+        Assert.Equal(visits + 1, Painter.Expedition.GetExplorer(mazeId).Cooldown)
+    End Sub
+
+    ' An arena fight through ArenaPanel: the arena's 登録 icon while a tournament is open, the
+    ' formation sent, its bouts fought and the results dismissed.
+    <Fact>
+    Public Sub AFormationEnteredInTheArenaFightsItsTournament()
+        TestGame.NewGame()
+        Painter.CompanyState.Gold = 100000
+        ' The turn whose tournament is for the class of a formation that a new game has
+        Dim size As Integer = 1
+        Do While Painter.Expedition.BuildCharacterRows(size, 0, True).Count = 0
+            size += 1
+        Loop
+        Painter.CompanyState.Turns = 8 - size
+        Assert.Equal(size, Painter.Expedition.MirrorRow(Painter.CompanyState.GetTurnOfYear()))
+        Dim arena As ArenaPanel = CType(TestGame.Field(Map, "_fArena"), ArenaPanel)
+        Dim finished As Integer = 0
+        AddHandler arena.Finished, Sub() finished += 1
+        Dim rank As Integer = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(13, 5)).Value7
+        TestGame.ClickTileAction(5, GameLabels.ActionKind.Register)
+        SendFormation(arena)
+        Assert.Equal(1, finished)
+        Assert.Equal(100000 - Painter.Expedition.GetPriceTier(rank), Painter.CompanyState.Gold)
+        Assert.Empty(Painter.WorldState.BuildAvailableActions(13, 5))   ' one entry a tournament
     End Sub
 End Class

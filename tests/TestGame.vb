@@ -21,7 +21,11 @@ Public Module TestGame
     Public Sub LoadData()
         If Not loaded Then
             Assert.True(Painter.IslandCatalog.LoadGameData(GameDataKey()))
+            ' The settings that MainForm_Load writes when there is no setting.xml
             Painter.Session = New XmlSettingsStore
+            Painter.Session("bgm") = 50
+            Painter.Session("se") = 50
+            Painter.Session("investment") = 1
             Assert.True(New MarkdownDocument().DirectGraphInstall())
             BaseViews.LayoutInit()
             DataSeeder.SeedGameData()
@@ -64,11 +68,11 @@ Public Module TestGame
         Return New MouseEventArgs(button, 1, x, y, 0)
     End Function
 
-    ' The 「実行する」 button of a ChoiceOverlay screen, clicked.
-    Public Sub Confirm(screen As ChoiceOverlay)
+    ' The 「実行する」 button (or 0, 「港に戻る」) of a ChoiceOverlay screen, clicked.
+    Public Sub Confirm(screen As ChoiceOverlay, Optional button As Integer = 1)
         Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
         Dim buttons() As HoverLabel = CType(GetType(ChoiceOverlay).GetField("menuButtons", flags).GetValue(screen), HoverLabel())
-        GetType(ChoiceOverlay).GetMethod("MenuButton_MouseClick", flags).Invoke(screen, {buttons(1), Mouse(0, 0)})
+        GetType(ChoiceOverlay).GetMethod("MenuButton_MouseClick", flags).Invoke(screen, {buttons(button), Mouse(0, 0)})
     End Sub
 
     ' Answers a list prompt (PopupDialog.ShowListPicker) from a timer: the list's first row (or the
