@@ -120,13 +120,13 @@ Public Class ScreenTests
         For i As Integer = 0 To Painter.Expedition.GetLocationTier(CInt(TestGame.Field(panel, "iExpeditionID"))) - 1
             GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(panel, {tiles(i), Mouse(0, 0)})
         Next
-        Dim dismiss As New Timer With {.Interval = 100}
-        AddHandler dismiss.Tick, Sub() TestGame.Invoke(screen, "cmdMenu_Click", screen, EventArgs.Empty)
-        dismiss.Start()
         Dim command As Label = CType(GetType(FleetPanel).GetField("BT_Button", flags).GetValue(panel), Label())(1)
         Assert.True(command.Enabled)
-        GetType(FleetPanel).GetMethod("CommandLabel_MouseClick", flags).Invoke(panel, {command, Mouse(0, 0)})
-        dismiss.Dispose()
+        Using dismiss As New Timer With {.Interval = 100}
+            AddHandler dismiss.Tick, Sub() TestGame.Invoke(screen, "cmdMenu_Click", screen, EventArgs.Empty)
+            dismiss.Start()
+            GetType(FleetPanel).GetMethod("CommandLabel_MouseClick", flags).Invoke(panel, {command, Mouse(0, 0)})
+        End Using
     End Sub
 
     ' A maze floor explored through DungeonScreen: the maze tile's 探索 icon, the formation sent,

@@ -37,8 +37,8 @@ Public Module TestGame
     Public Map As MapView
 
     ' The state objects as MainForm_Load makes them, then the game's own new-game reset
-    ' (MapView.ResetGame, which MainForm runs when the title's start is clicked). ResetGame ends by playing the
-    ' opening scene; Escape asks to skip it and 「はい」 ends it, as a player skips it.
+    ' (MapView.ResetGame, which MainForm runs when the title's 始めから is clicked). ResetGame ends
+    ' by playing the opening scene; Escape asks to skip it and 「はい」 ends it, as a player skips it.
     Public Sub NewGame()
         LoadData()
         Painter.Labels = New GameLabels
