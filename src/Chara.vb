@@ -237,7 +237,7 @@ End Class
 Partial Public Class ProfileRecord
     ''' <summary>
     ''' A read-only record whose values come only from LoadFromCsv. The parameterless constructor
-    ''' assigns nothing, so read properties only after a load.
+    ''' sets every number to 0, as GameDataStore returns it for an id that is not found.
     ''' </summary>
     Private _recordId As ProtectedLong
     Private _label As String
@@ -257,6 +257,7 @@ Partial Public Class ProfileRecord
     Private _resistance As ProtectedLong
     Private _morale As ProtectedLong
     Public Sub New()
+        InitializeFields(Painter.GameTitle)
     End Sub
     Public ReadOnly Property RecordId() As Integer
         Get
