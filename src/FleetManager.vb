@@ -411,7 +411,7 @@ Partial Public Class FleetManager
         Dim ch_work_lv As Integer
         vessel = GetVessel(panel_no)
         record = Painter.IslandCatalog.FindMap(vessel.Attack)
-        result = record.HitPoints \ 2
+        result = record.MagicPoints \ 2
         For Each crewItem As Crew In crewList
             With crewItem
                 If .VesselId = panel_no Then
