@@ -126,6 +126,8 @@ Public Class HarborPanel
                 Dim zr As String = ""
                 If num < mDeliveries Then
                     zr = Painter.WorldState.CompleteRequest(hz.Attribute01)
+                ElseIf hz.Attribute11 > Painter.CompanyState.Gold Then
+                    zr = "お金が足りません"
                 ElseIf PromptYesNo(Painter.WorldState.DescribeOffer(hz) & vbCrLf & "この依頼を請けますか？", True) Then
                     ' ResolveOffer takes the offer's zero-based place in GetOffers and charges its fee.
                     Painter.WorldState.ResolveOffer(num - mDeliveries)
