@@ -40,10 +40,10 @@ Partial Public Class ProxyGatherPanel
         AddHandler cList.RowSelected, AddressOf OnRowSelected
     End Sub
     ''' <summary>
-    ''' 行のチェックに合わせて「依頼する」を押せるようにする
+    ''' チェックした行の代金(チケット1枚)を持っているときだけ「依頼する」を押せるようにする
     ''' </summary>
     Private Sub OnRowSelected(ByVal SelectRow As Integer, ByVal DataCols As Integer)
-        SetConfirmEnabled(cList.IsRowChecked(SelectRow))
+        SetConfirmEnabled(cList.IsRowChecked(SelectRow) AndAlso Painter.CompanyState(Painter.IslandCatalog.FindBoss(cList.GetCellTextByHeader(SelectRow, "ID")).Duration) > 0)
     End Sub
     Private Sub RequestSelected() Handles MyBase.ChoiceSelected
         ' The ID column of the checked row names the item to gather.
