@@ -1126,10 +1126,8 @@ Module Painter
             ' for the fatigue entry. k = 1 lands in column 1, row 0, and k = 3 wraps to column
             ' 0, row 1.
             For k = 1 To 11
-                ' The highlight is matched against the array index k, not against kinds(k).
-                ' The focus cell lights up only when CInt(focusStat) equals that unit's
-                ' position in kinds.
-                If k = CInt(focusStat) Then
+                ' The focus cell is the one whose kind is focusStat.
+                If kinds(k) = focusStat Then
                     cellColor = Color.Aqua
                 Else
                     cellColor = Color.White
