@@ -52,6 +52,7 @@ Partial Public Class ArenaPanel
         End With
     End Sub
 
+    ' user32 の mouse_event の代わり: 合成クリックの「放す」でカーソル下のコントロールのマウスキャプチャを解く
     Private Shared Sub mouse_event(dwFlags As Integer, dx As Integer, dy As Integer, cButtons As Integer, dwExtraInfo As Integer)
         GraphicsHelpers.ReleaseMouseAtCursor(dwFlags)
     End Sub

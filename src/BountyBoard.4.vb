@@ -96,8 +96,8 @@ Partial Public Class BountyBoard
                     End If
                 Case GameLabels.FacilityType.Harbor
                     AppendEntry(戻り値, GameLabels.ActionKind.Depart)
-                    ' Exit For keeps the explore action to a single entry, however many
-                    ' decorations match igu.
+                    ' Exit For keeps the request action to a single entry, however many
+                    ' decorations match CompanyState.Rank.
                     For Each e As AttributeStats In _decorations
                         With e
                             If .Attribute05 = Painter.CompanyState.Rank Then

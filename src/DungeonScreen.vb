@@ -1,6 +1,7 @@
 Partial Public Class DungeonScreen
 
     Private WithEvents Disp As PictureBox
+    ' user32 の mouse_event の代わり: 合成クリックの「放す」でカーソル下のコントロールのマウスキャプチャを解く
     Private Shared Sub mouse_event(ByVal dwFlags As Integer, ByVal dx As Integer, ByVal dy As Integer, ByVal cButtons As Integer, ByVal dwExtraInfo As Integer)
         GraphicsHelpers.ReleaseMouseAtCursor(dwFlags)
     End Sub

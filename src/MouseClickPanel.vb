@@ -12,6 +12,7 @@ Public Class MouseClickPanel
     Private Const MOUSEEVENTF_RIGHTUP As Integer = 16
     Private Const MOUSEEVENTF_RIGHTDOWN As Integer = 8
 
+    ' user32 の mouse_event の代わり: 合成クリックの「放す」でカーソル下のコントロールのマウスキャプチャを解く
     Private Shared Sub mouse_event(dwFlags As Integer, dx As Integer, dy As Integer, cButtons As Integer, dwExtraInfo As Integer)
         GraphicsHelpers.ReleaseMouseAtCursor(dwFlags)
     End Sub

@@ -43,7 +43,7 @@ Partial Public Class CaptainCabinFirst
             If _slotSelected(i) Then
                 member = Painter.IslandCatalog.FindDialog(_slotIds(i))
                 perk = CType(member.Stat19, GameLabels.Perk)
-                ' Only the first selected Merchant in slot order is checked. Both outcomes leave
+                ' Only the first selected Debater in slot order is checked. Both outcomes leave
                 ' the loop.
                 If perk = GameLabels.Perk.Debater Then
                     ' A roll above 15 on 1-100 means the perk does not fire.
@@ -137,7 +137,7 @@ Partial Public Class CaptainCabinSecond
             If _slotSelected(i) Then
                 member = Painter.IslandCatalog.FindDialog(_slotIds(i))
                 perk = CType(member.Stat19, GameLabels.Perk)
-                ' Only the first selected Explorer is rolled for. A roll of 15 or less raises the
+                ' Only the first selected CostCutter is rolled for. A roll of 15 or less raises the
                 ' total by a fifth.
                 If perk = GameLabels.Perk.CostCutter Then
                     If CommonUtils.NextSeededRandom(1, 100, Painter.CompanyState.GetSeedTotal() + Painter.CompanyState.Energy) > 15 Then
