@@ -1,0 +1,135 @@
+Imports System.Windows.Forms
+Imports Game
+
+' Port screens driven through their own handlers: remote production, the ship sale, the harbor's
+' offer fee and the agency's ticket.
+Public Class PortDefectTests
+    Private Shared Function Display() As PictureBox
+        Painter.MainForm = New Form
+        Dim box As New PictureBox With {.Size = New Size(1120, 630), .Image = CommonUtils.CreateBitmap(1120, 630)}
+        Painter.MainForm.Controls.Add(box)
+        Return box
+    End Function
+
+    Private Shared Function Mouse(x As Integer, y As Integer, Optional button As MouseButtons = MouseButtons.Left) As MouseEventArgs
+        Return New MouseEventArgs(button, 1, x, y, 0)
+    End Function
+
+    ' The first row of a grid under the pointer, then clicked.
+    Private Shared Sub CheckFirstRow(list As GraphicalGrid)
+        TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
+        TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+    End Sub
+
+    ' Answers a ChoiceOverlay's prompts from a timer: a list prompt with its first row and OK, any
+    ' other prompt with OK.
+    Private Shared Function AnswerPrompts(screen As ChoiceOverlay) As System.Windows.Forms.Timer
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog As Object = GetType(ChoiceOverlay).GetField("_cMSG", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(screen)
+                                   If dialog Is Nothing Then Return
+                                   Dim list As GraphicalGrid = CType(TestGame.Field(dialog, "_cList"), GraphicalGrid)
+                                   If list IsNot Nothing Then CheckFirstRow(list)
+                                   TestGame.Invoke(dialog, "lblOK_Click", dialog, EventArgs.Empty)
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
+    ' Remote production: a farm built on island 13 with no product yet, seen from island 14. The
+    ' pointer on its row shows it, and a product is then ordered for it.
+    <Fact>
+    Public Sub AFarmWithNoProductShowsInRemoteProductionAndTakesAnOrder()
+        TestGame.NewGame()
+        Dim world As BountyBoard = Painter.WorldState
+        Dim key As Integer = world.GetSlotKey(13, 8)
+        world.Activate(key)
+        world.SetSlotBuilding(key, 2, 1)
+        Assert.True(world.TryCompleteLevelUp(key, 10))
+        world.CollectUnlockedItems(New Collection)   ' the goods known, as a sale's rank reward finds them
+        Painter.CompanyState.Rank = 14
+        Dim port As New PortProduction(Display())
+        port.ReloadPort()
+        Dim list As GraphicalGrid = CType(TestGame.Field(port, "_cList"), GraphicalGrid)
+        Assert.Equal(0, list.MaxRowIndex)
+        TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
+        Dim trade As HoverPictureBox = CType(TestGame.Field(port, "_lbTrade"), HoverPictureBox)
+        Assert.Equal("生産交易品　", trade.Text)
+
+        TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+        Dim gold As Integer = Painter.CompanyState.Gold
+        Using AnswerPrompts(port)
+            TestGame.Invoke(port, "SelectTrade", trade, Mouse(0, 0))
+        End Using
+        Assert.True(world.FindSlot(key).Value8 > 0)
+        Assert.Equal(gold - world.GetFeeEstimate(14, 13), Painter.CompanyState.Gold)
+    End Sub
+
+    ' The shipyard's sale: the first ship's card clicked, then 売却する; it pays half its price.
+    <Fact>
+    Public Sub AShipSoldAtTheShipyardPaysHalfItsPrice()
+        TestGame.NewGame()
+        Dim yard As New ShipyardScreen(Display())
+        yard.BeginMode(GameLabels.ActionKind.Sell)
+        Dim ship As CounterBlock = Painter.FleetState.GetVesselByOrder(1)
+        Dim price As Integer = Painter.IslandCatalog.FindMap(ship.Attack).MagicPoints
+        Dim cards() As PictureBox = CType(TestGame.Field(yard, "shipButtons"), PictureBox())
+        TestGame.Invoke(yard, "ShipButton_MouseClick", cards(0), Mouse(0, 0))
+        Dim gold As Integer = Painter.CompanyState.Gold
+        Using AnswerPrompts(yard)
+            TestGame.Invoke(yard, "ExecuteAction")
+        End Using
+        Assert.Equal(0, Painter.FleetState.GetVesselCount())
+        Assert.True(price \ 2 > 0)
+        Assert.Equal(gold + price \ 2, Painter.CompanyState.Gold)
+    End Sub
+
+    ' The harbor: an offer whose fee is more than the money held is refused and costs nothing.
+    <Fact>
+    Public Sub AnOfferWhoseFeeIsNotHeldIsRefused()
+        TestGame.NewGame()
+        Dim harbor As New HarborPanel(Display())
+        harbor.ShowPort(GameLabels.ActionKind.Request, 10)
+        Dim deliveries As Integer = CInt(TestGame.Field(harbor, "mDeliveries"))
+        Dim i As Integer = 1
+        Do Until CType(Painter.WorldState.GetOffers()(i), AttributeStats).Attribute11 > 0
+            i += 1
+        Loop
+        Dim offer As AttributeStats = CType(Painter.WorldState.GetOffers()(i), AttributeStats)
+        Painter.CompanyState.Gold = offer.Attribute11 - 1
+        Dim panels() As PictureBox = CType(TestGame.Field(harbor, "mPanels"), PictureBox())
+        Using AnswerPrompts(harbor)
+            TestGame.Invoke(harbor, "Panel_MouseClick", panels(deliveries + i - 1), Mouse(0, 0))
+        End Using
+        Assert.Equal(offer.Attribute11 - 1, Painter.CompanyState.Gold)
+        Assert.Equal(0, Painter.WorldState.GetRequestCount())
+    End Sub
+
+    ' The agency: 依頼する stays off for a row whose ticket is not held; with the ticket the order
+    ' is placed and the ticket taken.
+    <Fact>
+    Public Sub TheAgencyTakesAnOrderOnlyForATicketHeld()
+        TestGame.NewGame()
+        Painter.Expedition.AddMemberTrait(1, 1)   ' an item found in the first maze
+        Dim agency As New ProxyGatherPanel(Display())
+        agency.BeginProxyRequest(1)
+        Dim list As GraphicalGrid = CType(TestGame.Field(agency, "_cList"), GraphicalGrid)
+        Assert.True(list.MaxRowIndex >= 0)
+        Dim grade As Integer = Painter.IslandCatalog.FindBoss(CInt(list.GetCellTextByHeader(0, "ID"))).Duration
+        Assert.Equal(0, Painter.CompanyState(grade))
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim buttons() As HoverLabel = CType(GetType(ChoiceOverlay).GetField("menuButtons", flags).GetValue(agency), HoverLabel())
+        CheckFirstRow(list)
+        Assert.False(buttons(1).Enabled)
+
+        Painter.CompanyState.AddUpgradeLevel(grade, 1)
+        CheckFirstRow(list)   ' unchecked
+        CheckFirstRow(list)   ' checked again, the ticket held
+        Assert.True(buttons(1).Enabled)
+        Using AnswerPrompts(agency)
+            GetType(ChoiceOverlay).GetMethod("MenuButton_MouseClick", flags).Invoke(agency, {buttons(1), Mouse(0, 0)})
+        End Using
+        Assert.Equal(0, Painter.CompanyState(grade))
+        Assert.False(Painter.Finance.IsProxyFree(1))
+    End Sub
+End Class
