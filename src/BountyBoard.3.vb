@@ -120,7 +120,7 @@ Partial Public Class BountyBoard
 
                     'タイプごとのイニシャライズ
                     Select Case CType(.Attribute03, GameLabels.RewardItem)
-                        Case GameLabels.RewardItem.Letter
+                        Case GameLabels.RewardItem.Ticket
                             '坂・段
                             .Attribute11 = Painter.CompanyState.Level * 500
                             ' (Level - 1) \ 5 is the grade and (Level - 1) Mod 5 + 1 is the step
@@ -200,7 +200,7 @@ Partial Public Class BountyBoard
                                 bl = False
                             End If
 
-                        Case GameLabels.RewardItem.Money
+                        Case GameLabels.RewardItem.Resource
                             Dim llMission As Integer
                             .Attribute11 = Painter.CompanyState.Level * 300
                             .Attribute06 = (Painter.CompanyState.Level - 1) \ 5
@@ -222,13 +222,13 @@ Partial Public Class BountyBoard
                                 .Attribute09 = ((.Attribute06 + 1) ^ 3) * 20
                             End If
 
-                        Case GameLabels.RewardItem.Resource
+                        Case GameLabels.RewardItem.Letter
                             .Attribute11 = 10
                             .Attribute07 = GameLabels.InventoryKind.Money
                             ' Example: lnExisting 1234 gives (2+1)*100 = 300.
                             .Attribute09 = (lnExisting \ 500 + 1) * 100
 
-                        Case GameLabels.RewardItem.Ticket
+                        Case GameLabels.RewardItem.Money
                             '高台・平地
                             Dim lnLabo As Integer = (Painter.CompanyState.Level - 1) \ 5 + 1          '等級
                             Dim lnPer As Integer = CommonUtils.NextRandom(1, (Painter.CompanyState.Level - 1) Mod 5 + 1)            '加算等級

@@ -47,12 +47,34 @@ Public Class WorldTests
         Next
         Assert.True(index >= 0)
 
+        Dim reward As Integer = (world.GetDistance(13, CType(world.GetOffers()(index + 1), AttributeStats).Attribute05) \ 500 + 1) * 100
         world.ResolveOffer(index)
-        Assert.Equal(500, Painter.CompanyState.Gold)
+        Assert.Equal(990, Painter.CompanyState.Gold)
         Assert.Equal(1, world.GetRequestCount())
-        Assert.Equal("手紙を渡しました" & vbNewLine & "報酬としてＤ資源25個を貰いました", world.CompleteRequest(1))
-        Assert.Equal(25, Painter.CompanyState.GetWorkshopLevel(0))
+        Assert.Equal("手紙を渡しました" & vbNewLine & "報酬として" & reward & "J貰いました", world.CompleteRequest(1))
+        Assert.Equal(990 + reward, Painter.CompanyState.Gold)
         Assert.Equal(0, world.GetRequestCount())
+    End Sub
+
+    <Fact>
+    Public Sub EachOfferAsksForTheThingItsTypeNames()
+        TestGame.NewGame()
+        Dim world As BountyBoard = Painter.WorldState
+        For seed As Integer = 1 To 30
+            Painter.CompanyState.Seed = seed
+            world.RegenerateOffers()
+            For Each offer As AttributeStats In world.GetOffers()
+                If offer.Attribute02 > 0 Then Continue For
+                Select Case CType(offer.Attribute03, GameLabels.RewardItem)
+                    Case GameLabels.RewardItem.Resource
+                        Assert.InRange(offer.Attribute10, 20, 100)
+                    Case GameLabels.RewardItem.Ticket
+                        Assert.InRange(offer.Attribute10, 1, 5)
+                    Case GameLabels.RewardItem.Money
+                        Assert.True(offer.Attribute10 >= 1000)
+                End Select
+            Next
+        Next
     End Sub
 
     <Fact>
