@@ -27,6 +27,8 @@ Public Class TurnResultTests
         ' The energy left at the turn's end is paid out, 50J a point, and then refilled.
         Assert.True(company.Gold >= gold + energy * 50 - 1000)
         Assert.Equal(company.GetCapacity(15), company.Energy)
+        ' The two rival fleets of the data earned points in the turn's end; no sales yet puts the company third.
+        Assert.Equal(3, Painter.FleetState.BuildFleetTable())
     End Sub
 
     <Fact>
