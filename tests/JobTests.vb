@@ -22,7 +22,7 @@ Public Class JobTests
     End Sub
 
     ' Answers a list prompt (PopupDialog.ShowListPicker) from a timer: the list's first row clicked,
-    ' then OK, as the player would.
+    ' then OK, as the player would; a message shown after it gets OK.
     Private Shared Function PickFirstRow(screen As Object, declaring As Type) As System.Windows.Forms.Timer
         Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
@@ -30,8 +30,10 @@ Public Class JobTests
                                    Dim dialog As Object = declaring.GetField("_cMSG", flags).GetValue(screen)
                                    If dialog Is Nothing Then Return
                                    Dim list As GraphicalGrid = CType(TestGame.Field(dialog, "_cList"), GraphicalGrid)
-                                   TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
-                                   TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+                                   If list IsNot Nothing Then
+                                       TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
+                                       TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+                                   End If
                                    TestGame.Invoke(dialog, "lblOK_Click", dialog, EventArgs.Empty)
                                End Sub
         timer.Start()
@@ -172,7 +174,7 @@ Public Class JobTests
         Assert.Equal(gold - 2 * Painter.IslandCatalog.FindEnemy(1).Wisdom * 10, Painter.CompanyState.Gold)
     End Sub
 
-    ' The harbor: an offer's panel clicked and the request accepted.
+    ' The harbor: the last offer's panel (an ordinary offer; accepting a request row's offer drops all of them) clicked and the request accepted.
     <Fact>
     Public Sub AnOfferClickedAtTheHarborIsAccepted()
         TestGame.NewGame()
@@ -184,7 +186,7 @@ Public Class JobTests
         Assert.True(offers > 0)
         Dim panels() As PictureBox = CType(TestGame.Field(harbor, "mPanels"), PictureBox())
         Using TestGame.AnswerYes(harbor, GetType(ChoiceOverlay))
-            TestGame.Invoke(harbor, "Panel_MouseClick", panels(deliveries), Mouse(0, 0))
+            TestGame.Invoke(harbor, "Panel_MouseClick", panels(deliveries + offers - 1), Mouse(0, 0))
         End Using
         Assert.Equal(1, Painter.WorldState.GetRequestCount())
         Assert.Equal(offers - 1, Painter.WorldState.GetOffers().Count)
@@ -244,5 +246,43 @@ Public Class JobTests
             GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(panel, {tiles(i), Mouse(0, 0)})
         Next
         Assert.True(command.Enabled)
+    End Sub
+
+    ' The smithy: a researched sword checked in the forge list (the island's weapon group), then 作成する.
+    <Fact>
+    Public Sub AResearchedSwordCheckedAtTheSmithyIsForged()
+        TestGame.NewGame()
+        Painter.Finance.UnlockFacility(2)
+        Painter.CompanyState.Gold = 100000
+        Painter.CompanyState.AddWorkshopLevel(0, 40)
+        Dim smithy As New SmithyScreen(Display())
+        smithy.Open(GameLabels.ActionKind.Create, Painter.WorldState.GetSlotKey(13, 13))
+        Dim list As GraphicalGrid = CType(TestGame.Field(smithy, "_cList"), GraphicalGrid)
+        Assert.Equal(0, list.MaxRowIndex)
+        TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
+        TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+        Dim cost As Integer = Painter.Finance.GetCost(GameLabels.ActionKind.Renovate, 2)
+        Using TestGame.AnswerYes(smithy, GetType(ChoiceOverlay))
+            Confirm(smithy)
+        End Using
+        Assert.Equal(1, Painter.Finance.GetStock(2))
+        Assert.Equal(0, Painter.CompanyState.GetWorkshopLevel(0))
+        Assert.Equal(100000 - cost, Painter.CompanyState.Gold)
+    End Sub
+
+    ' The formation screen's 行動力回復: a dish picked from the list gives back action points.
+    <Fact>
+    Public Sub ADishPickedForActionPointsRestoresThem()
+        TestGame.NewGame()
+        Painter.Finance.AddCraftedStock(2, 1)
+        Dim full As Integer = Painter.CompanyState.Energy
+        Painter.CompanyState.SpendEnergy(7)
+        Dim formation As New FormationScreen(Display())
+        formation.ClearSelection()
+        Using PickFirstRow(formation, GetType(FleetPanel))
+            TestGame.Invoke(formation, "lbAPrecover_MouseClick", formation, Mouse(0, 0))
+        End Using
+        Assert.Equal(full, Painter.CompanyState.Energy)
+        Assert.Equal(0, Painter.Finance.GetCraftStock(2))
     End Sub
 End Class
