@@ -137,7 +137,7 @@ Public Class JobTests
         Assert.Equal(gold - 2 * Painter.IslandCatalog.FindEnemy(1).Wisdom * 10, Painter.CompanyState.Gold)
     End Sub
 
-    ' The harbor: an offer's panel clicked and the request accepted.
+    ' The harbor: the last offer's panel (an ordinary offer; accepting a request row's offer drops all of them) clicked and the request accepted.
     <Fact>
     Public Sub AnOfferClickedAtTheHarborIsAccepted()
         TestGame.NewGame()
@@ -149,7 +149,7 @@ Public Class JobTests
         Assert.True(offers > 0)
         Dim panels() As PictureBox = CType(TestGame.Field(harbor, "mPanels"), PictureBox())
         Using TestGame.AnswerYes(harbor, GetType(ChoiceOverlay))
-            TestGame.Invoke(harbor, "Panel_MouseClick", panels(deliveries), Mouse(0, 0))
+            TestGame.Invoke(harbor, "Panel_MouseClick", panels(deliveries + offers - 1), Mouse(0, 0))
         End Using
         Assert.Equal(1, Painter.WorldState.GetRequestCount())
         Assert.Equal(offers - 1, Painter.WorldState.GetOffers().Count)
@@ -209,5 +209,43 @@ Public Class JobTests
             GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(panel, {tiles(i), Mouse(0, 0)})
         Next
         Assert.True(command.Enabled)
+    End Sub
+
+    ' The smithy: a researched sword checked in the forge list (the island's weapon group), then 作成する.
+    <Fact>
+    Public Sub AResearchedSwordCheckedAtTheSmithyIsForged()
+        TestGame.NewGame()
+        Painter.Finance.UnlockFacility(2)
+        Painter.CompanyState.Gold = 100000
+        Painter.CompanyState.AddWorkshopLevel(0, 40)
+        Dim smithy As New SmithyScreen(Display())
+        smithy.Open(GameLabels.ActionKind.Create, Painter.WorldState.GetSlotKey(13, 13))
+        Dim list As GraphicalGrid = CType(TestGame.Field(smithy, "_cList"), GraphicalGrid)
+        Assert.Equal(0, list.MaxRowIndex)
+        TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
+        TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+        Dim cost As Integer = Painter.Finance.GetCost(GameLabels.ActionKind.Renovate, 2)
+        Using TestGame.AnswerYes(smithy, GetType(ChoiceOverlay))
+            Confirm(smithy)
+        End Using
+        Assert.Equal(1, Painter.Finance.GetStock(2))
+        Assert.Equal(0, Painter.CompanyState.GetWorkshopLevel(0))
+        Assert.Equal(100000 - cost, Painter.CompanyState.Gold)
+    End Sub
+
+    ' The formation screen's 行動力回復: a dish picked from the list gives back action points.
+    <Fact>
+    Public Sub ADishPickedForActionPointsRestoresThem()
+        TestGame.NewGame()
+        Painter.Finance.AddCraftedStock(2, 1)
+        Dim full As Integer = Painter.CompanyState.Energy
+        Painter.CompanyState.SpendEnergy(7)
+        Dim formation As New FormationScreen(Display())
+        formation.ClearSelection()
+        Using PickFirstRow(formation, GetType(FleetPanel))
+            TestGame.Invoke(formation, "lbAPrecover_MouseClick", formation, Mouse(0, 0))
+        End Using
+        Assert.Equal(full, Painter.CompanyState.Energy)
+        Assert.Equal(0, Painter.Finance.GetCraftStock(2))
     End Sub
 End Class

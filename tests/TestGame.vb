@@ -76,15 +76,17 @@ Public Module TestGame
     End Sub
 
     ' Answers a list prompt (PopupDialog.ShowListPicker) from a timer: the list's first row (or the
-    ' row given) clicked, then OK, as the player would.
+    ' row given) clicked, then OK, as the player would; a message shown after it gets OK.
     Public Function PickFirstRow(screen As Object, declaring As Type, Optional row As Integer = 0) As Timer
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim dialog As Object = declaring.GetField("_cMSG", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(screen)
                                    If dialog Is Nothing Then Return
                                    Dim list As GraphicalGrid = CType(Field(dialog, "_cList"), GraphicalGrid)
-                                   Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight * (row + 1) + 5, MouseButtons.None))
-                                   Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+                                   If list IsNot Nothing Then
+                                       Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight * (row + 1) + 5, MouseButtons.None))
+                                       Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
+                                   End If
                                    Invoke(dialog, "lblOK_Click", dialog, EventArgs.Empty)
                                End Sub
         timer.Start()
