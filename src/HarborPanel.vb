@@ -94,6 +94,9 @@ Public Class HarborPanel
         Next
     End Sub
     Private Sub Panel_MouseEnter(sender As Object, e As EventArgs)
+        ' Mono delivers the enter and leave of a panel that RefreshPanels has already hidden, whose
+        ' entry may be gone from mEntries: a hidden panel is passed over.
+        If Not CType(sender, PictureBox).Visible Then Exit Sub
         Dim num As Integer = CType(sender, PictureBox).Tag
         Dim hz As AttributeStats = mEntries(num + 1)
 
@@ -106,6 +109,7 @@ Public Class HarborPanel
         End Select
     End Sub
     Private Sub Panel_MouseLeave(sender As Object, e As EventArgs)
+        If Not CType(sender, PictureBox).Visible Then Exit Sub
         Dim num As Integer = CType(sender, PictureBox).Tag
         Dim hz As AttributeStats = mEntries(num + 1)
 
