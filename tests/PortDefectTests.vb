@@ -4,37 +4,11 @@ Imports Game
 ' Port screens driven through their own handlers: remote production, the ship sale, the harbor's
 ' offer fee and the agency's ticket.
 Public Class PortDefectTests
-    Private Shared Function Display() As PictureBox
-        Painter.MainForm = New Form
-        Dim box As New PictureBox With {.Size = New Size(1120, 630), .Image = CommonUtils.CreateBitmap(1120, 630)}
-        Painter.MainForm.Controls.Add(box)
-        Return box
-    End Function
-
-    Private Shared Function Mouse(x As Integer, y As Integer, Optional button As MouseButtons = MouseButtons.Left) As MouseEventArgs
-        Return New MouseEventArgs(button, 1, x, y, 0)
-    End Function
-
     ' The first row of a grid under the pointer, then clicked.
     Private Shared Sub CheckFirstRow(list As GraphicalGrid)
         TestGame.Invoke(list, "CustomGrid_MouseMove", list, Mouse(10, list.RowHeight + 5, MouseButtons.None))
         TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
     End Sub
-
-    ' Answers a ChoiceOverlay's prompts from a timer: a list prompt with its first row and OK, any
-    ' other prompt with OK.
-    Private Shared Function AnswerPrompts(screen As ChoiceOverlay) As System.Windows.Forms.Timer
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   Dim dialog As Object = GetType(ChoiceOverlay).GetField("_cMSG", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(screen)
-                                   If dialog Is Nothing Then Return
-                                   Dim list As GraphicalGrid = CType(TestGame.Field(dialog, "_cList"), GraphicalGrid)
-                                   If list IsNot Nothing Then CheckFirstRow(list)
-                                   TestGame.Invoke(dialog, "lblOK_Click", dialog, EventArgs.Empty)
-                               End Sub
-        timer.Start()
-        Return timer
-    End Function
 
     ' Remote production: a farm built on island 13 with no product yet, seen from island 14. The
     ' pointer on its row shows it, and a product is then ordered for it.
@@ -58,7 +32,7 @@ Public Class PortDefectTests
 
         TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
         Dim gold As Integer = Painter.CompanyState.Gold
-        Using AnswerPrompts(port)
+        Using PickFirstRow(port, GetType(ChoiceOverlay))
             TestGame.Invoke(port, "SelectTrade", trade, Mouse(0, 0))
         End Using
         Assert.True(world.FindSlot(key).Value8 > 0)
@@ -76,7 +50,7 @@ Public Class PortDefectTests
         Dim cards() As PictureBox = CType(TestGame.Field(yard, "shipButtons"), PictureBox())
         TestGame.Invoke(yard, "ShipButton_MouseClick", cards(0), Mouse(0, 0))
         Dim gold As Integer = Painter.CompanyState.Gold
-        Using AnswerPrompts(yard)
+        Using PickFirstRow(yard, GetType(ChoiceOverlay))
             TestGame.Invoke(yard, "ExecuteAction")
         End Using
         Assert.Equal(0, Painter.FleetState.GetVesselCount())
@@ -98,7 +72,7 @@ Public Class PortDefectTests
         Dim offer As AttributeStats = CType(Painter.WorldState.GetOffers()(i), AttributeStats)
         Painter.CompanyState.Gold = offer.Attribute11 - 1
         Dim panels() As PictureBox = CType(TestGame.Field(harbor, "mPanels"), PictureBox())
-        Using AnswerPrompts(harbor)
+        Using PickFirstRow(harbor, GetType(ChoiceOverlay))
             TestGame.Invoke(harbor, "Panel_MouseClick", panels(deliveries + i - 1), Mouse(0, 0))
         End Using
         Assert.Equal(offer.Attribute11 - 1, Painter.CompanyState.Gold)
@@ -126,7 +100,7 @@ Public Class PortDefectTests
         CheckFirstRow(list)   ' unchecked
         CheckFirstRow(list)   ' checked again, the ticket held
         Assert.True(buttons(1).Enabled)
-        Using AnswerPrompts(agency)
+        Using PickFirstRow(agency, GetType(ChoiceOverlay))
             GetType(ChoiceOverlay).GetMethod("MenuButton_MouseClick", flags).Invoke(agency, {buttons(1), Mouse(0, 0)})
         End Using
         Assert.Equal(0, Painter.CompanyState(grade))
