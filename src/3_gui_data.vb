@@ -483,6 +483,8 @@ Partial Public Class AttributeStats
         contentType02 = New ProtectedLong(name, 0, "")
         contentType03 = New ProtectedLong(name, 0, "")
         contentType04 = New ProtectedLong(name, 0, "")
+        ' 依頼の残りターンは -1 まで下がる(AdvanceTurn が 0 未満で破棄を判定する)
+        contentType04.Minimum = -1
         contentType05 = New ProtectedLong(name, 0, "")
         contentType06 = New ProtectedLong(name, 0, "")
         contentType07 = New ProtectedLong(name, 0, "")

@@ -808,9 +808,9 @@ Public Class GraphicalGrid
 
                             'テキスト描画
                             lGraphRectF = lgRect
-                            ' An alt text of "0" means the default cell colour. Anything else is
-                            ' read as a hex colour behind "#", for example "FF0000" for red.
-                            If rowData.GetAltText(icol) = "0" Then
+                            ' An alt text of "0" or "" means the default cell colour. Anything else
+                            ' is read as a hex colour behind "#", for example "FF0000" for red.
+                            If rowData.GetAltText(icol) = "0" OrElse rowData.GetAltText(icol) = "" Then
                                 pColor = dGrid.CellColor
                             Else
                                 If bLogging Then
@@ -842,7 +842,7 @@ Public Class GraphicalGrid
                                     lGraphRectF.Size = New Size(lgRect.Width - lGraphRect.Width, lgRect.Height)
                                 End If
 
-                                If rowData.GetAltText(icol) = "0" Then
+                                If rowData.GetAltText(icol) = "0" OrElse rowData.GetAltText(icol) = "" Then
                                     pColor = dGrid.CellColor
                                 Else
                                     pColor = ColorTranslator.FromHtml("#" & rowData.GetAltText(icol))

@@ -2,7 +2,8 @@ Imports System.Windows.Forms
 Imports Game
 
 ' Port screens driven through their own handlers: remote production, the ship sale, the harbor's
-' offer fee and the agency's ticket.
+' offer fee, the agency's ticket and the antique shop's buy-back list; and an accepted request's
+' last turn.
 Public Class PortDefectTests
     ' The first row of a grid under the pointer, then clicked.
     Private Shared Sub CheckFirstRow(list As GraphicalGrid)
@@ -105,5 +106,33 @@ Public Class PortDefectTests
         End Using
         Assert.Equal(0, Painter.CompanyState(grade))
         Assert.False(Painter.Finance.IsProxyFree(1))
+    End Sub
+
+    ' An accepted request at its last turn (0 left) is dropped at the turn's end, and counted.
+    <Fact>
+    Public Sub ARequestAtItsLastTurnIsDroppedAndCountedAtTheTurnsEnd()
+        TestGame.NewGame()
+        Dim world As BountyBoard = Painter.WorldState
+        Painter.CompanyState.Gold = 100000
+        Dim i As Integer = 1
+        Do Until CType(world.GetOffers()(i), AttributeStats).Attribute02 = 0
+            i += 1
+        Loop
+        Dim destination As Integer = CType(world.GetOffers()(i), AttributeStats).Attribute05
+        world.ResolveOffer(i - 1)
+        CType(world.GetRequestsByRegion(destination)(1), AttributeStats).Attribute04 = 0
+        Assert.Equal(1, world.ProcessTurn().Kills)
+        Assert.Equal(0, world.GetRequestCount())
+    End Sub
+
+    ' The antique shop's 買取 list drawn with a crafted item held, whose row has an empty colour.
+    <Fact>
+    Public Sub TheBuyBackListShowsACraftedItemHeld()
+        TestGame.NewGame()
+        Painter.Finance.AddCraftedStock(2, 1)
+        Dim shop As New AntiqueShopPanel(Display())
+        shop.EnterMode(GameLabels.ActionKind.BuyBack, 14)
+        Dim list As GraphicalGrid = CType(TestGame.Field(shop, "_cList"), GraphicalGrid)
+        Assert.Equal(0, list.MaxRowIndex)
     End Sub
 End Class
