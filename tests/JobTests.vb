@@ -248,4 +248,65 @@ Public Class JobTests
         Assert.Equal(full, Painter.CompanyState.Energy)
         Assert.Equal(0, Painter.Finance.GetCraftStock(2))
     End Sub
+
+    ' The lab as MapView opens it for 研究 (True) or 薬作成 (False): the first row of its list
+    ' picked, the first members' tiles checked, then 実行する and its results dismissed.
+    Private Shared Sub RunLab(lab As ResearchPanel, research As Boolean, members As Integer)
+        lab.SetMode(research)
+        Using PickFirstRow(lab, GetType(FleetPanel))
+            TestGame.Invoke(lab, "selectItem", lab, Mouse(0, 0))
+        End Using
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim tiles() As PictureBox = CType(GetType(FleetPanel).GetField("SlotPictures", flags).GetValue(lab), PictureBox())
+        For i As Integer = 0 To members - 1
+            GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(lab, {tiles(i), Mouse(0, 0)})
+        Next
+        Dim command As Label = CType(GetType(FleetPanel).GetField("BT_Button", flags).GetValue(lab), Label())(1)
+        Assert.True(command.Enabled)
+        Using TestGame.AnswerYes(lab, GetType(FleetPanel))
+            GetType(FleetPanel).GetMethod("CommandLabel_MouseClick", flags).Invoke(lab, {command, Mouse(0, 0)})
+        End Using
+    End Sub
+
+    ' 薬作成: the two starting members research the herbs of a 修復 request's reward, one run a
+    ' turn, to a hundred in four turns; 傷薬 is then made of three herbs.
+    <Fact>
+    Public Sub HerbsResearchedByTheStartingPairAreMadeIntoASalve()
+        TestGame.NewGame()
+        Painter.CompanyState.Gold = 100000
+        Painter.Finance.AddFacility(1, 10)
+        Dim lab As New ResearchPanel(Display())
+        Dim turnEnd As New MouseClickPanel(Display())
+        For run As Integer = 1 To 4
+            RunLab(lab, True, 2)
+            Using TestGame.AnswerYes(turnEnd, GetType(ChoiceOverlay))
+                turnEnd.ShowResult(Nothing)
+            End Using
+        Next
+        Assert.Equal(100, Painter.Finance.GetResearchProgress(1))
+        Assert.Equal(6, Painter.Finance.GetStock(1))
+        RunLab(lab, False, 1)
+        Assert.True(Painter.Finance.GetCraftStock(1) > 0)
+        Assert.Equal(3, Painter.Finance.GetStock(1))
+    End Sub
+
+    ' 薬を使う on the formation screen: a member hurt (as a maze fight leaves one) checked, then 傷薬
+    ' picked from the list; it gives back 20 HP.
+    <Fact>
+    Public Sub ASalvePickedForAHurtMemberHealsThem()
+        TestGame.NewGame()
+        Painter.Finance.AddCraftedStock(1, 1)
+        Dim formation As New FormationScreen(Display())
+        formation.ClearSelection()
+        Dim member As PlayerSave = Painter.Finance.FindCharacter(CType(TestGame.Field(formation, "_slotIds"), Integer())(0))
+        member.Turns = 5
+        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim tiles() As PictureBox = CType(GetType(FleetPanel).GetField("SlotPictures", flags).GetValue(formation), PictureBox())
+        GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(formation, {tiles(0), Mouse(0, 0)})
+        Using PickFirstRow(formation, GetType(FleetPanel))
+            TestGame.Invoke(formation, "lbMedicine_MouseClick", formation, Mouse(0, 0))
+        End Using
+        Assert.Equal(25, member.Turns)
+        Assert.Equal(0, Painter.Finance.GetCraftStock(1))
+    End Sub
 End Class
