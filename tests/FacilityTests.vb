@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports Game
 
@@ -14,18 +13,6 @@ Public Class FacilityTests
         Return key
     End Function
 
-    ' The cabin's first member tile clicked, then 実行する, and the report answered.
-    Private Shared Sub RunCabin(cabin As FleetPanel)
-        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-        Dim tiles() As PictureBox = CType(GetType(FleetPanel).GetField("SlotPictures", flags).GetValue(cabin), PictureBox())
-        GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(cabin, {tiles(0), Mouse(0, 0)})
-        Dim command As Label = CType(GetType(FleetPanel).GetField("BT_Button", flags).GetValue(cabin), Label())(1)
-        Assert.True(command.Enabled)
-        Using AnswerYes(cabin, GetType(FleetPanel))
-            GetType(FleetPanel).GetMethod("CommandLabel_MouseClick", flags).Invoke(cabin, {command, Mouse(0, 0)})
-        End Using
-    End Sub
-
     <Fact>
     Public Sub ManagingAFacilityGivesItExperienceForEnergyAndGold()
         TestGame.NewGame()
@@ -35,7 +22,7 @@ Public Class FacilityTests
         Dim energy As Integer = Painter.CompanyState.Energy
         Dim cost As Integer = Painter.Finance.CalcTradeValue(13, 8, 1, GameLabels.ProjectKind.Manage)
         ClickTileAction(8, GameLabels.ActionKind.Manage)
-        RunCabin(CType(Field(Map, "_fManagement"), FleetPanel))
+        RunWithMembers(CType(Field(Map, "_fManagement"), FleetPanel), 1)
         Assert.Equal(energy - Painter.Finance.GetSlotBonus(1), Painter.CompanyState.Energy)
         Assert.Equal(100000 - cost, Painter.CompanyState.Gold)
         Assert.True(Painter.WorldState.FindSlot(key).Value10 > experience)
@@ -52,7 +39,7 @@ Public Class FacilityTests
         Dim energy As Integer = Painter.CompanyState.Energy
         Dim cost As Integer = Painter.Finance.CalcTradeValue(13, 8, 1, GameLabels.ProjectKind.Negotiate)
         ClickTileAction(8, GameLabels.ActionKind.Negotiate)
-        RunCabin(CType(Field(Map, "_fNegotiate"), FleetPanel))
+        RunWithMembers(CType(Field(Map, "_fNegotiate"), FleetPanel), 1)
         Assert.Equal(energy - Painter.Finance.GetSlotBonus(1), Painter.CompanyState.Energy)
         Assert.Equal(100000 - cost, Painter.CompanyState.Gold)
         Assert.True(Painter.WorldState.FindSlot(key).Value9 < unrest)

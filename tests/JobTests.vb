@@ -250,22 +250,13 @@ Public Class JobTests
     End Sub
 
     ' The lab as MapView opens it for 研究 (True) or 薬作成 (False): the first row of its list
-    ' picked, the first members' tiles checked, then 実行する and its results dismissed.
+    ' picked, then the first members checked and 実行する.
     Private Shared Sub RunLab(lab As ResearchPanel, research As Boolean, members As Integer)
         lab.SetMode(research)
         Using PickFirstRow(lab, GetType(FleetPanel))
             TestGame.Invoke(lab, "selectItem", lab, Mouse(0, 0))
         End Using
-        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim tiles() As PictureBox = CType(GetType(FleetPanel).GetField("SlotPictures", flags).GetValue(lab), PictureBox())
-        For i As Integer = 0 To members - 1
-            GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(lab, {tiles(i), Mouse(0, 0)})
-        Next
-        Dim command As Label = CType(GetType(FleetPanel).GetField("BT_Button", flags).GetValue(lab), Label())(1)
-        Assert.True(command.Enabled)
-        Using TestGame.AnswerYes(lab, GetType(FleetPanel))
-            GetType(FleetPanel).GetMethod("CommandLabel_MouseClick", flags).Invoke(lab, {command, Mouse(0, 0)})
-        End Using
+        RunWithMembers(lab, members)
     End Sub
 
     ' 薬作成: the two starting members research the herbs of a 修復 request's reward, one run a
@@ -300,9 +291,7 @@ Public Class JobTests
         formation.ClearSelection()
         Dim member As PlayerSave = Painter.Finance.FindCharacter(CType(TestGame.Field(formation, "_slotIds"), Integer())(0))
         member.Turns = 5
-        Dim flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-        Dim tiles() As PictureBox = CType(GetType(FleetPanel).GetField("SlotPictures", flags).GetValue(formation), PictureBox())
-        GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(formation, {tiles(0), Mouse(0, 0)})
+        ClickMember(formation, 0)
         Using PickFirstRow(formation, GetType(FleetPanel))
             TestGame.Invoke(formation, "lbMedicine_MouseClick", formation, Mouse(0, 0))
         End Using

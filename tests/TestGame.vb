@@ -93,6 +93,26 @@ Public Module TestGame
         Return timer
     End Function
 
+    ' A member tile of a FleetPanel screen clicked: checked, or unchecked if it was.
+    Public Sub ClickMember(panel As FleetPanel, index As Integer)
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim tiles() As PictureBox = CType(GetType(FleetPanel).GetField("SlotPictures", flags).GetValue(panel), PictureBox())
+        GetType(FleetPanel).GetMethod("SlotPicture_MouseClick", flags).Invoke(panel, {tiles(index), Mouse(0, 0)})
+    End Sub
+
+    ' The first member tiles of a FleetPanel screen checked, then 実行する, and its report answered.
+    Public Sub RunWithMembers(panel As FleetPanel, members As Integer)
+        For i As Integer = 0 To members - 1
+            ClickMember(panel, i)
+        Next
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim command As Label = CType(GetType(FleetPanel).GetField("BT_Button", flags).GetValue(panel), Label())(1)
+        Assert.True(command.Enabled)
+        Using AnswerYes(panel, GetType(FleetPanel))
+            GetType(FleetPanel).GetMethod("CommandLabel_MouseClick", flags).Invoke(panel, {command, Mouse(0, 0)})
+        End Using
+    End Sub
+
     ' A tile of the port pointed at, and the icon of one of its actions clicked.
     Public Sub ClickTileAction(tile As Integer, action As GameLabels.ActionKind)
         Dim squares() As Point = CType(Field(Map, "cpFleet"), Point())
