@@ -721,7 +721,7 @@ Partial Public Class BountyBoard
                 Dim 関連LV種 As GameLabels.FacilityAction = 手紙関連者.TriggerX
                 Dim 推定必要度 As Integer = 関連対象.Value7
                 If 関連LV種 = GameLabels.FacilityAction.Renovation Then 推定必要度 += 1
-                Dim 報酬額 As Integer = Painter.WorldState.GetImprovementEffect(関連対象.Value5, 推定必要度, .Attribute03)
+                Dim 報酬額 As Integer = Painter.WorldState.GetImprovementEffect(関連対象.Value5, 推定必要度, 関連LV種)
                 報酬額 = CType(Fix((報酬額 / 100) * .Attribute10), Integer)
                 Select Case 手紙種類
                     Case GameLabels.FacilityAction.ComplaintResolution
