@@ -174,7 +174,7 @@ Partial Public Class BountyBoard
                                             .Attribute06 = lcData2.GetText(0)
                                             Exit For
                                         End If
-                                        liCountPoint += 1
+                                        If CInt(lcData2.GetText(0)) > 0 Then liCountPoint += 1
                                     Next
                                     ' The offer is kept only when a positive kind was stored in
                                     ' Attribute06.
