@@ -597,6 +597,7 @@ Module CommonUtils
         sourceCopy = New Bitmap(source)
         targetGraphics.DrawImage(sourceCopy, 0, 0, sourceRect, GraphicsUnit.Pixel)
         targetGraphics.DrawImage(overlay, overlayRect, 0, 0, extent.Width, extent.Height, GraphicsUnit.Pixel, attributes)
+        attributes.Dispose()
         targetGraphics.Dispose()
         overlay.Dispose()
         sourceCopy.Dispose()
@@ -626,6 +627,7 @@ Module CommonUtils
         brush.Dispose()
         targetGraphics = Graphics.FromImage(target)
         targetGraphics.DrawImage(overlay, New Rectangle(0, 0, overlay.Width, overlay.Height), 0, 0, overlay.Width, overlay.Height, GraphicsUnit.Pixel, attributes)
+        attributes.Dispose()
         targetGraphics.Dispose()
         overlay.Dispose()
     End Sub
@@ -779,7 +781,11 @@ Module CommonUtils
         Dim captureGraphics As Graphics
         Dim capture As Bitmap
         Dim screenRect As Rectangle
-        screenRect = control.RectangleToScreen(control.Bounds)
+        If control.Parent IsNot Nothing Then
+            screenRect = control.Parent.RectangleToScreen(control.Bounds)
+        Else
+            screenRect = control.Bounds
+        End If
         capture = New Bitmap(screenRect.Width, screenRect.Height)
         captureGraphics = Graphics.FromImage(capture)
         captureGraphics.CopyFromScreen(screenRect.X, screenRect.Y, 0, 0, screenRect.Size, CopyPixelOperation.SourceCopy)
@@ -858,7 +864,7 @@ Module CommonUtils
                 tagEnd = text.IndexOf(">", tagStart)
                 If tagEnd >= 0 Then
                     tagText = text.Substring(tagStart + 1, tagEnd - tagStart - 1)
-                    If tagText.Substring(tagText.Count - 1, 1) = "/" Then
+                    If tagText.EndsWith("/") Then
                         'タグの名前と属性を抽出
                         attributes = ""
                         If tagText.IndexOf(" ", 0) >= 0 Then
@@ -915,7 +921,7 @@ Module CommonUtils
                         leadingPart.Label = leading
                         parts.Add(leadingPart)
                     End If
-                    If .Label <> "" Then
+                    If text.Chars(text.IndexOf(">", text.IndexOf("<" + .Kind, position)) - 1) <> "/"c Then
                         position = text.IndexOf("</" + .Kind, position) + .Kind.Count + 3
                     Else
                         position = text.IndexOf("/>", position) + 2
@@ -1010,12 +1016,16 @@ Module CommonUtils
                 DrawText(canvas, plainLine, font, area, textColor, , , False)
             End If
         Next
+        measureFormat.Dispose()
     End Sub
 
     Public Function BitmapFromBytes(ByRef data As Byte()) As Bitmap
         Dim bmp As Bitmap
         Dim stream As New IO.MemoryStream(data)
-        bmp = New Bitmap(stream)
+        Using loaded As New Bitmap(stream)
+            bmp = New Bitmap(loaded)
+            bmp.SetResolution(loaded.HorizontalResolution, loaded.VerticalResolution)
+        End Using
         stream.Close()
         stream.Dispose()
         Return bmp
@@ -1035,6 +1045,10 @@ Module CommonUtils
         regions = canvas.MeasureCharacterRanges(text, font, layout, measureFormat)
         bounds = regions(0).GetBounds(canvas)
         width = bounds.Width
+        For Each textRegion As Region In regions
+            textRegion.Dispose()
+        Next
+        measureFormat.Dispose()
         Return width
     End Function
 
@@ -1063,8 +1077,12 @@ Module CommonUtils
         stream = New FileStream(path, FileMode.Open, FileAccess.Read)
         Dim hasher As SHA256CryptoServiceProvider, result() As Byte
         hasher = New SHA256CryptoServiceProvider
-        hash = hasher.ComputeHash(stream)
-        stream.Close()
+        Try
+            hash = hasher.ComputeHash(stream)
+        Finally
+            stream.Close()
+            hasher.Dispose()
+        End Try
         result = hash
         Return result
     End Function
