@@ -115,8 +115,8 @@ Public Class CreditsMovieControl
             Else
                 visibleHeight = Size.Height
                 destY = 0
-                ' For example, with row 200 and a height of 160, copying starts at text row 41.
-                srcY = row - visibleHeight + 1
+                ' For example, with row 200 and a height of 160, copying starts at text row 40.
+                srcY = row - visibleHeight
             End If
             canvas.DrawImage(textImage, 0, destY, New Rectangle(0, srcY, textImage.Width, visibleHeight), GraphicsUnit.Pixel)
             ' The border is drawn last so the text never covers it.
