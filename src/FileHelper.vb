@@ -117,7 +117,10 @@ Public Class FileHelper
         Dim data As Byte() = ReadAllBytes(path)
         Dim bmp As Bitmap
         Dim ms As New MemoryStream(data)
-        bmp = New Bitmap(ms)
+        Dim src As New Bitmap(ms)
+        bmp = New Bitmap(src)
+        bmp.SetResolution(src.HorizontalResolution, src.VerticalResolution)
+        src.Dispose()
         ms.Close()
         ms.Dispose()
         Return bmp
@@ -127,8 +130,8 @@ Public Class FileHelper
     Public Function ReadAllText(ByVal path As String) As String
 
         Dim result As String = ""
-        ' Reads with the system default code page, while the writers use Shift_JIS.
-        Using sr As New StreamReader(path, Encoding.Default)
+        ' Reads with Shift_JIS, the same encoding the writers use.
+        Using sr As New StreamReader(path, Encoding.GetEncoding("shift_jis"))
             Do While Not sr.EndOfStream
                 Dim line As String = sr.ReadLine()
                 ' A blank line is dropped while nothing has been collected yet, so leading blank
