@@ -11,9 +11,8 @@ Public Class GameDataStore
     ''' </summary>
     Private itemCollection As New Collection
     ''' <summary>
-    ''' Collections are created once with the instance and never cleared. Calling LoadGameData a
-    ''' second time on the same instance re-adds every row, and the first keyed table then
-    ''' throws on a duplicate key.
+    ''' Collections are created once with the instance. LoadGameData empties them all before
+    ''' it refills them from a file that splits into 40 tables.
     ''' </summary>
     Private skillCollection As New Collection
     Private questCollection As New Collection
@@ -90,6 +89,16 @@ Public Class GameDataStore
 
 
                 'データオブジェクトの格納
+                For Each 格納領域 As Collection In {itemCollection, skillCollection, questCollection, monsterCollection,
+                        weaponCollection, armorCollection, mapCollection, shopCollection, eventCollection, textCollection,
+                        characterCollection, partyCollection, spellCollection, stageCollection, dialogCollection,
+                        enemyCollection, treasureCollection, towerCollection, battleCollection, abilityCollection,
+                        rankCollection, recipeCollection, guildCollection, bossCollection, weatherCollection,
+                        hintCollection, cutsceneCollection, bonusCollection, shrineCollection, petCollection,
+                        vehicleCollection, keyCollection, tavernCollection, mountCollection, gateCollection,
+                        rewardCollection, puzzleCollection, codeCollection, zoneCollection, bestiaryCollection}
+                    格納領域.Clear()
+                Next
 
                 LoadItems(区切ったデータ(0))
                 ' Piece N of the split always feeds the Nth loader. The order here must match
