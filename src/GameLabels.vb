@@ -471,7 +471,7 @@ Public Class GameLabels
             Case StatusAilment.Fainted
                 result = "気絶した"
             Case StatusAilment.Frozen
-                result = "氷"
+                result = "氷になった"
         End Select
         Return result
     End Function
