@@ -99,7 +99,7 @@ Public Class GraphicalButton
         End Get
         Set(value As Integer)
             _state._style._fontSize = value
-            If _state._currentImage Is Nothing = False Then UpdateButton(False)
+            If _state._currentImage Is Nothing = False AndAlso _state._mode = ButtonMode.Toggle Then UpdateButton(False)
         End Set
     End Property
 
@@ -143,7 +143,7 @@ Public Class GraphicalButton
                     wk_grp.Dispose()
                     wk_font.Dispose()
                 End If
-                UpdateButton(False)
+                If _state._mode = ButtonMode.Toggle Then UpdateButton(False)
             End If
         End Set
     End Property
@@ -154,7 +154,7 @@ Public Class GraphicalButton
         End Get
         Set(value As Boolean)
             _state._style._toggled = value
-            If _state._currentImage Is Nothing = False Then UpdateButton(False)
+            If _state._currentImage Is Nothing = False AndAlso _state._mode = ButtonMode.Toggle Then UpdateButton(False)
         End Set
     End Property
 
@@ -164,7 +164,7 @@ Public Class GraphicalButton
         End Get
         Set(value As Boolean)
             _state._style._bold = value
-            If _state._currentImage Is Nothing = False Then UpdateButton(False)
+            If _state._currentImage Is Nothing = False AndAlso _state._mode = ButtonMode.Toggle Then UpdateButton(False)
         End Set
     End Property
 
@@ -202,7 +202,7 @@ Public Class GraphicalButton
         End Get
         Set(value As Color)
             _state._style._textColor = value
-            If _state._currentImage Is Nothing = False Then UpdateButton(False)
+            If _state._currentImage Is Nothing = False AndAlso _state._mode = ButtonMode.Toggle Then UpdateButton(False)
         End Set
     End Property
 
@@ -323,6 +323,7 @@ Public Class GraphicalButton
         drwk1.DrawImage(tmp1, 0, 0, New Rectangle(cx * frameWidth, cy * frameHeight, frameWidth, frameHeight), GraphicsUnit.Pixel)
         drwk1.Dispose()
         tmp1.Dispose()
+        wk1.Dispose()
 
         _state._overlay._overlayOff = New Bitmap(frameWidth, frameHeight)
         Dim drwk2 As Graphics
@@ -502,7 +503,9 @@ Public Class GraphicalButton
 
 
         strtbrush.Dispose()
+        wk_strtfont.Dispose()
         wk_grp.Dispose()
+        before_image.Dispose()
     End Sub
 
     Private Sub Change_SwitchButton()
