@@ -213,7 +213,13 @@ Public Class GraphicalGrid
             Using g = Graphics.FromImage(bmp)
                 g.DrawImage(DisplayBox.Image, 0, 0, New Rectangle(0, 0, bmp.Width, bmp.Height), GraphicsUnit.Pixel)
                 If Me.ScrollBarBox.Visible = True Then
-                    g.DrawImage(Me.ScrollBarBox.Image, Me.ScrollBarBox.Location.X, Me.ScrollBarBox.Location.Y, New Rectangle(0, 0, Me.ScrollBarBox.ClientSize.Width, Me.ScrollBarBox.ClientSize.Height), GraphicsUnit.Pixel)
+                    If Me.ScrollBarBox.Image Is Nothing Then
+                        Using b As New SolidBrush(Me.ScrollBarBox.BackColor)
+                            g.FillRectangle(b, New Rectangle(Me.ScrollBarBox.Location, Me.ScrollBarBox.ClientSize))
+                        End Using
+                    Else
+                        g.DrawImage(Me.ScrollBarBox.Image, Me.ScrollBarBox.Location.X, Me.ScrollBarBox.Location.Y, New Rectangle(0, 0, Me.ScrollBarBox.ClientSize.Width, Me.ScrollBarBox.ClientSize.Height), GraphicsUnit.Pixel)
+                    End If
                 End If
             End Using
             Return bmp
@@ -541,6 +547,7 @@ Public Class GraphicalGrid
             Painter.Items.AppendText(LogPath, "SizeInit")
         End If
 
+        If DisplayBox.Image IsNot Nothing Then DisplayBox.Image.Dispose()
         DisplayBox.Image = New Bitmap(Me.Size.Width, Me.Size.Height)
 
         If (dGrid.BackdropStyle.BackdropImage IsNot Nothing) Then dGrid.BackdropStyle.BackdropImage.Dispose()
@@ -568,7 +575,7 @@ Public Class GraphicalGrid
         If dGrid.IsLockedState = False AndAlso dGrid.HasCheckColumn = True Then     'チェック保持FLGがFalseでチェック列がある時
             Dim num As Integer = 0
             For Each rowData As Row In pDataSet
-                If rowData.GetText(0) = "1" Then    'チェック行を取得
+                If rowData.GetText(dGrid.CheckColumn) = "1" Then    'チェック行を取得
                     dGrid.CheckedRow = num        'チェック行を格納
                     Exit For
                 End If
@@ -642,6 +649,7 @@ Public Class GraphicalGrid
         '解放
         brush.Dispose()
         'ブラシの解放
+        sf.Dispose()
 
     End Sub
 
@@ -701,13 +709,13 @@ Public Class GraphicalGrid
 
         Dim lBarRect As Rectangle, lGraphRect As Rectangle, lGraphRectF As RectangleF
 
-        Dim pGraphics As Graphics = Graphics.FromImage(DisplayBox.Image)
-
         If lStRow < 0 Then
             Exit Sub
         ElseIf lTargetRows > dGrid.LastVisibleRow Then
             Exit Sub
         End If
+
+        Dim pGraphics As Graphics = Graphics.FromImage(DisplayBox.Image)
 
         ' Clears the target band by copying the matching strip of BackdropImage. Example:
         ' RowPixelHeight 20, rows 1 to 20 gives y 20 and height 400.
@@ -893,7 +901,7 @@ Public Class GraphicalGrid
         '要素数が多いときバーの高さは10固定
         If sbar.Height * vartitlemag < 10 Then
             ScrollBarBox.Size = New Size(dGrid.ScrollBarStyle.Width - dGrid.ScrollBarStyle.BorderWidth * 2, 10)
-            dGrid.ScrollRatio = (sbar.Height - ScrollBarBox.Height) / (dGrid.MaxRow - 2)
+            dGrid.ScrollRatio = (sbar.Height - ScrollBarBox.Height) / (dGrid.MaxRow + 1 - (dGrid.LastVisibleRow - dGrid.HeaderRows) + 1)
 
         Else
             ScrollBarBox.Size = New Size(dGrid.ScrollBarStyle.Width - dGrid.ScrollBarStyle.BorderWidth * 2, CInt(sbar.Height * vartitlemag))
@@ -908,6 +916,7 @@ Public Class GraphicalGrid
         Else
             Dim pbMap As New Bitmap(ScrollBarBox.Width, ScrollBarBox.Height)
 
+            If ScrollBarBox.Image IsNot Nothing Then ScrollBarBox.Image.Dispose()
             ScrollBarBox.Image = pbMap
 
             Dim gBar As Graphics = Graphics.FromImage(ScrollBarBox.Image)
@@ -1065,7 +1074,7 @@ Public Class GraphicalGrid
 
                 ' The repaint above overwrote the highlight frame, so it is drawn again except in
                 ' LiveUpdate mode.
-                If dGrid.LiveUpdate = False Then Call DoSelectRow(iRow - dGrid.FirstVisibleRow + dGrid.HeaderRows)
+                If dGrid.LiveUpdate = False AndAlso iRow = dGrid.HighlightedRow Then Call DoSelectRow(iRow - dGrid.FirstVisibleRow + dGrid.HeaderRows)
 
             Catch ex As Exception
             End Try
@@ -1081,7 +1090,7 @@ Public Class GraphicalGrid
             If lRow < dGrid.FirstVisibleRow OrElse lRow > dGrid.FirstVisibleRow + _
                 (dGrid.LastVisibleRow - dGrid.HeaderRows) Then Exit Sub
             Call DrawGrid(lRow - dGrid.FirstVisibleRow + dGrid.HeaderRows, lRow - dGrid.FirstVisibleRow + dGrid.HeaderRows, lRow)
-            If dGrid.LiveUpdate = False Then Call DoSelectRow(lRow - dGrid.FirstVisibleRow + dGrid.HeaderRows)
+            If dGrid.LiveUpdate = False AndAlso lRow = dGrid.HighlightedRow Then Call DoSelectRow(lRow - dGrid.FirstVisibleRow + dGrid.HeaderRows)
 
         Catch ex As Exception
         End Try
@@ -1148,7 +1157,7 @@ Public Class GraphicalGrid
 
         If dGrid.IsLockedState = False Then         'チェック保持FLGがFalseの時（初期値）
             If dGrid.CheckedRow <> -1 Then
-                uData.SetText(dGrid.CheckColumn, "0")
+                SetCheckValue(dGrid.CheckedRow, False)
             End If
 
             If dGrid.CheckedRow >= dGrid.FirstVisibleRow AndAlso dGrid.CheckedRow <= dGrid.FirstVisibleRow + _
@@ -1161,6 +1170,7 @@ Public Class GraphicalGrid
                 dGrid.CheckedRow = -1     'チェック無し
             Else
                 uData.SetText(dGrid.CheckColumn, "1")
+                dGrid.CheckedRow = lRow
             End If
 
         ElseIf Value Then
@@ -1482,6 +1492,7 @@ Public Class GraphicalGrid
             End If
 
             DrawGrid(dGrid.HeaderRows, dGrid.LastVisibleRow - dGrid.HeaderRows, dGrid.FirstVisibleRow)
+            dGrid.PrevFirstRow = dGrid.FirstVisibleRow
             '選択枠描画
             dGrid.HighlightedRow = dGrid.MouseRow + dGrid.FirstVisibleRow - dGrid.HeaderRows
             DoSelectRow(dGrid.MouseRow)
@@ -1527,7 +1538,8 @@ Public Class GraphicalGrid
             dGrid.FirstVisibleRow = CInt(Fix((ScrollBarBox.Top - dGrid.ScrollBarStyle.Top) / dGrid.ScrollRatio))
 
             '最終行を超える場合は最終ページの先頭行に合わせる
-            If dGrid.MaxRow + 1 < dGrid.FirstVisibleRow + (dGrid.LastVisibleRow - dGrid.HeaderRows) Then
+            ' The thumb at the bottom of the track is the last page, which truncation can miss.
+            If dGrid.MaxRow + 1 < dGrid.FirstVisibleRow + (dGrid.LastVisibleRow - dGrid.HeaderRows) OrElse ScrollBarBox.Top >= Me.Height - ScrollBarBox.Height - dGrid.ScrollBarStyle.BorderWidth Then
                 dGrid.FirstVisibleRow = dGrid.MaxRow + 1 - (dGrid.LastVisibleRow - dGrid.HeaderRows)
             End If
 
