@@ -68,12 +68,16 @@ Public Class GraphicalLabel
 
         'この呼び出しは、Windows フォーム デザイナで必要です。
         InitializeComponent()
+
+        State.Caption.TextFormat = New StringFormat
+        State.Caption.TextFormat.LineAlignment = StringAlignment.Center
+        State.Caption.TextFormat.Alignment = StringAlignment.Center
     End Sub
 
     ''' <summary>
     ''' Only this constructor allocates the display and layer bitmaps at the given size and runs
     ''' Init, and SetImage and Redraw draw onto those bitmaps. The parameterless constructor leaves
-    ''' State at its zero values.
+    ''' State at its zero values apart from the text format.
     ''' </summary>
     Public Sub New(ByVal Location As Point, ByVal Size As Size)
         MyBase.New()
