@@ -228,6 +228,7 @@ Partial Public Class GraphicalReport
 
         cfont.Dispose()
         br.Dispose()
+        sf.Dispose()
     End Sub
 
     'イメージに文字列を表示する（行ベース）
@@ -389,6 +390,9 @@ Partial Public Class GraphicalReport
             End If
         Next
 
+        CurFont.Dispose()
+        sf.Dispose()
+
         'Z-ORDER
         DisplayBox.Refresh()
     End Sub
@@ -414,11 +418,11 @@ Partial Public Class GraphicalReport
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 
         ' Text of at most VisibleLines \ 2 lines skips the roll. It is drawn once, starting
-        ' VisibleLines - (Lines.Length - 1) rows down.
+        ' VisibleLines - Lines.Length rows down.
         If Info.VisibleLines \ 2 > (Lines.Length - 1) Then
 
             'すべての文字を表示できるなら
-            ShowTextForImage(g, 0, Info.VisibleLines - (Lines.Length - 1))
+            ShowTextForImage(g, 0, Info.VisibleLines - Lines.Length)
 
         Else
 
@@ -483,6 +487,8 @@ Partial Public Class GraphicalReport
 
         ReDim TextLines(Lines.Length - 1)
         Info.LineCount = Lines.Length
+        Info.Scroll.Position = 0
+        Info.Scroll.LastPosition = 0
 
         g = Graphics.FromImage(DisplayBox.Image)
         g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
