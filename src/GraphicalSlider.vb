@@ -434,6 +434,7 @@ Public Class GraphicalSlider
             g3.FillRectangle(p, rect2)
             g3.FillPolygon(Brushes.White, pts2, Drawing2D.FillMode.Winding)
             g3.Dispose()
+            p.Dispose()
             f.MakeTransparent(Color.Black)
 
             g.DrawImage(f, Me.Size.Width - Gr.EndCaps.Width, 0, rect2, GraphicsUnit.Pixel)
@@ -448,10 +449,10 @@ Public Class GraphicalSlider
             ' The halves are centred when they fit and drawn unscaled at the edges otherwise.
             If Gr.EndCaps.Image.Width \ 2 <= Gr.EndCaps.Width AndAlso Gr.EndCaps.Image.Height <= Me.Size.Height Then
                 g.DrawImage(Gr.EndCaps.Image, (Gr.EndCaps.Width - Gr.EndCaps.Image.Width \ 2) \ 2, (Me.Size.Height - Gr.EndCaps.Image.Height) \ 2, rect, GraphicsUnit.Pixel)
-                g.DrawImage(Gr.EndCaps.Image, Gr.Thumb.RightBound + (Gr.EndCaps.Width - Gr.EndCaps.Width \ 2) \ 2, (Me.Size.Height - Gr.EndCaps.Image.Height) \ 2, rect2, GraphicsUnit.Pixel)
+                g.DrawImage(Gr.EndCaps.Image, Me.Size.Width - Gr.EndCaps.Width + (Gr.EndCaps.Width - Gr.EndCaps.Image.Width \ 2) \ 2, (Me.Size.Height - Gr.EndCaps.Image.Height) \ 2, rect2, GraphicsUnit.Pixel)
             Else
                 g.DrawImage(Gr.EndCaps.Image, 0, 0, rect, GraphicsUnit.Pixel)
-                g.DrawImage(Gr.EndCaps.Image, Gr.Thumb.RightBound, 0, rect2, GraphicsUnit.Pixel)
+                g.DrawImage(Gr.EndCaps.Image, Me.Size.Width - Gr.EndCaps.Image.Width \ 2, 0, rect2, GraphicsUnit.Pixel)
             End If
         End If
     End Sub
