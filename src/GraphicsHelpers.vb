@@ -189,7 +189,7 @@ Partial Public Module GraphicsHelpers
                                 bmp_clip.MakeTransparent(Color.Black)
                                 Using g_clip As Graphics = Graphics.FromImage(bmp_clip)
                                     g_clip.Clip = pic.Region
-                                    g_clip.DrawImage(pic.Image, New RectangleF(0, 0, pic.Width, pic.Height), g_clip.ClipBounds(), GraphicsUnit.Pixel)
+                                    g_clip.DrawImage(pic.Image, New RectangleF(0, 0, pic.Width, pic.Height), New RectangleF(0, 0, pic.Width, pic.Height), GraphicsUnit.Pixel)
                                 End Using
                                 g.DrawImage(bmp_clip, pic.Left, pic.Top, New Rectangle(0, 0, pic.Width, pic.Height), GraphicsUnit.Pixel)
                                 bmp_clip.Dispose()
@@ -604,9 +604,8 @@ Partial Public Module GraphicsHelpers
             '説明文の表示
             Dim fo As New Font("MS UI Gothic", 14)
             Dim g As Graphics = Graphics.FromImage(Me.Disp.Image)
-            ' This is drawn at (20,20) in image coordinates, not offset by the area position as in
-            ' the other Show methods.
-            CommonUtils.DrawColoredText(g, mes_strItemName, fo, Color.White, 20, 20)
+            ' This is drawn at (20,20) from the area position, as in the other Show methods.
+            CommonUtils.DrawColoredText(g, mes_strItemName, fo, Color.White, 20 + Me.num_DisplayAreaPositionX, 20 + Me.num_DisplayAreaPositionY)
 
             'スライダーの生成
             Me.cSlider = New GraphicalSlider(New Point(50 + Me.num_DisplayAreaPositionX, Me.num_DisplayAreaPositionY + Me.sz_DisplayAreaSize.Height - 100), New Size(Me.sz_DisplayAreaSize.Width - 100, 20))
