@@ -1008,6 +1008,7 @@ Public Class MarketForm
                         ' selectBox.
                         If SelectWindowNo < 100 Then
                             '通常
+                            If Me.selectBox >= 0 AndAlso Me.selectBox < 100 Then Call CallDispBuyShop(gr, Me.selectBox, False)
                             Call CallDispBuyShop(gr, SelectWindowNo, True)
                         End If
                     End Using
@@ -1093,6 +1094,7 @@ Public Class MarketForm
                 Next
                 If SelectWindowNo >= 0 AndAlso Me.selectBox <> SelectWindowNo Then
                     Using gr As Graphics = Graphics.FromImage(Me.Display.Image)
+                        If Me.selectBox >= 0 Then CallDispSHIPSTOCK(gr, Me.selectBox, False)
                         CallDispSHIPSTOCK(gr, SelectWindowNo, True)
                         CallDispALLSell(gr)
                         DispShipCard(gr, SelectWindowNo)
@@ -1176,11 +1178,13 @@ Public Class MarketForm
                             StockNum = fg2.Value4 - fg2.Value6
                         End If
 
-                        .ItemCode = fg2.Value3
-                        .GoodsId = fg2.Value2
-                        .Quantity = StockNum
-                        fg2.Value6 += StockNum
-                        .ShopIndex = fg2.Value1
+                        If StockNum > 0 Then
+                            .ItemCode = fg2.Value3
+                            .GoodsId = fg2.Value2
+                            .Quantity = StockNum
+                            fg2.Value6 += StockNum
+                            .ShopIndex = fg2.Value1
+                        End If
                     End With
 
                     Using gr As Graphics = Graphics.FromImage(Me.Display.Image)
