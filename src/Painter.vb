@@ -1790,7 +1790,7 @@ Module Painter
                                             ' BigRockfall starts at the top and comes down in fifths
                                             ' of the unit's y. For ey 400, step 1 is 0, step 3
                                             ' is 160 and step 6 reaches 400.
-                                            ey = (ey + 0) \ 5 * (stepIndex - 1)
+                                            ey = ((ey + 0) \ 5) * (stepIndex - 1)
 
                                         Case GameLabels.TrapKind.WoodenArrow, GameLabels.TrapKind.IronArrow, GameLabels.TrapKind.PoisonArrow
                                             ey += 70
@@ -1805,7 +1805,7 @@ Module Painter
                                                 ex *= stepIndex
                                             ElseIf stepIndex < 10 Then
                                                 w = 50
-                                                ex += (ex \ 5 * (stepIndex - 5))
+                                                ex += ((ex \ 5) * (stepIndex - 5))
                                             ElseIf stepIndex = 10 Then
                                                 ' Step 10 draws a narrower 25-pixel piece 55 pixels
                                                 ' into the slot. Steps above 10 keep width 0 and
@@ -1856,7 +1856,7 @@ Module Painter
                                             ex += ((150 - w) \ 2)
                                             ' Spark falls like Blast, but its path ends 100
                                             ' below the slot top: (ey + 100) \ 5 per step.
-                                            ey = (ey + 100) \ 5 * (stepIndex - 1)
+                                            ey = ((ey + 100) \ 5) * (stepIndex - 1)
 
                                         Case GameLabels.TrapKind.Summon
                                             effectKey = ""
