@@ -315,6 +315,10 @@ Partial Public Class ProgressGraph
         InitializeComponent()
 
         ' 初期化処理は、InitializeComponent() 呼び出しの後で追加します。
+        Display.Image = New Bitmap(Me.Size.Width, Me.Size.Height)
+        state.Background.Bitmap = New Bitmap(Me.Size.Width, Me.Size.Height)
+        state.Foreground.Bitmap = New Bitmap(Me.Size.Width, Me.Size.Height)
+        Call Me.InitValue()
 
         AddHandler Display.Click, AddressOf Display_Click
     End Sub
@@ -331,8 +335,8 @@ Partial Public Class ProgressGraph
         ' 初期化処理は、InitializeComponent() 呼び出しの後で追加します。
         Me.Location = location
         Me.Size = size
-        ' Only this constructor creates the display and layer bitmaps and applies the InitValue
-        ' defaults. The parameterless one leaves them Nothing and the settings at zero.
+        ' Like the parameterless constructor, this creates the display and layer bitmaps and
+        ' applies the InitValue defaults.
         Display.Image = New Bitmap(Me.Size.Width, Me.Size.Height)
         state.Background.Bitmap = New Bitmap(Me.Size.Width, Me.Size.Height)
         state.Foreground.Bitmap = New Bitmap(Me.Size.Width, Me.Size.Height)
@@ -440,13 +444,13 @@ Partial Public Class ProgressGraph
         Dim fullRect As Rectangle
 
         ' Fill percentage, truncated toward zero: Value 37 with Minimum 0 and Maximum 100 gives
-        ' 37. Value is not offset by Minimum. Maximum must differ from Minimum, or the zero
+        ' 37. Value is offset by Minimum. Maximum must differ from Minimum, or the zero
         ' divisor yields a non-finite double that cannot become an Integer.
-        full = Fix((CDbl(state.Progress.Value) / CDbl(state.Progress.Maximum - state.Progress.Minimum)) * 100)
+        full = Fix((CDbl(state.Progress.Value - state.Progress.Minimum) / CDbl(state.Progress.Maximum - state.Progress.Minimum)) * 100)
 
         If full > 0 Then
-            ' The percentage is used directly as the pixel width of the filled strip.
-            fullRect = New Rectangle(0, 0, full, Me.Size.Height)
+            ' The percentage is scaled to the control width for the filled strip.
+            fullRect = New Rectangle(0, 0, full * Me.Size.Width \ 100, Me.Size.Height)
             ' Copies only the left part of the full layer over the empty layer, so the filled part
             ' sits at the left.
             gr.DrawImage(state.Foreground.Bitmap, 0, 0, fullRect, GraphicsUnit.Pixel)
@@ -476,15 +480,15 @@ Partial Public Class ProgressGraph
         'テキスト（Str)を指定された位置（X,Y)にフォント及び文字色を指定して描画する。現在値の取得-----------
         Dim dspStr As String
         Dim full As Integer
-        full = Fix((CDbl(state.Progress.Value) / CDbl(state.Progress.Maximum - state.Progress.Minimum)) * 100)
+        full = Fix((CDbl(state.Progress.Value - state.Progress.Minimum) / CDbl(state.Progress.Maximum - state.Progress.Minimum)) * 100)
 
-        ' ShowLabel with ShowValue gives "Text 37％". ShowLabel alone gives an empty caption.
+        ' ShowLabel with ShowValue gives "Text 37％". ShowLabel alone gives Text only.
         ' ShowValue alone gives "Text 37" with the raw Value. Neither gives Text only.
         If state.Progress.ShowLabel Then
             If state.Progress.ShowValue Then
                 dspStr = state.Progress.Text + " " + full.ToString + "％"
             Else
-                dspStr = ""
+                dspStr = state.Progress.Text
             End If
         Else
             If state.Progress.ShowValue Then
