@@ -22,9 +22,9 @@ Public Class RowComparer
         If iSortCol >= 0 Then
             If IsNumeric(rowA.GetText(iSortCol)) = True Then
                 If IsNumeric(rowB.GetText(iSortCol)) = True Then
-                    ' A numeric comparison is used only when both cells are numeric. Integer.Parse
-                    ' needs the text to fit an Integer.
-                    result = Integer.Parse(rowA.GetText(iSortCol)) - Integer.Parse(rowB.GetText(iSortCol))
+                    ' A numeric comparison is used only when both cells are numeric. CDbl
+                    ' reads the same forms that IsNumeric accepts.
+                    result = CDbl(rowA.GetText(iSortCol)).CompareTo(CDbl(rowB.GetText(iSortCol)))
                 Else
                     result = String.Compare(rowA.GetText(iSortCol), rowB.GetText(iSortCol))
                 End If
