@@ -230,7 +230,7 @@ Public Class SaveLoadMenu
 
         cBaseGraphic.Enabled = False
 
-        If mySAVEDS = "save" Then
+        If mySAVEDS <> "load" AndAlso mySAVEDS <> "title" Then
 
             If 確認メニュー(myctrl & "番にデータを記録します") = True Then
                 Call データ書き込み(myctrl)
