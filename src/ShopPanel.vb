@@ -289,6 +289,7 @@ Partial Public Class ShopPanel
                 ' cell.
                 If Me.hoverIndex <> col Then
                     Using g = Graphics.FromImage(Me.DisplayBox.Image)
+                        If Me.hoverIndex >= 0 Then Me.DrawEntry(g, Me.hoverIndex, False)
                         Me.DrawEntry(g, col, True)
                         Me.DrawWeightSummary(g)
                         Me.DrawDetail(g, col)
