@@ -277,6 +277,10 @@ Public Class VoyageMapView
         Dim bsh As System.Drawing.Color
         ' mapi is the hidden hit-test chart. It must stay the same 500x300 size as pbMap, or
         ' GetPixel throws for points outside it.
+        If e.X < 0 OrElse e.Y < 0 OrElse e.X >= mapi.Width OrElse e.Y >= mapi.Height Then
+            slctedi = 0
+            Exit Sub
+        End If
         bsh = mapi.GetPixel(e.X, e.Y)
 
         Dim COLL As Collection = Painter.IslandCatalog.WeaponList()
@@ -300,6 +304,8 @@ Public Class VoyageMapView
                 If slctedi <> adon.UnitId AndAlso adon.UnitId <> Painter.CompanyState.Rank Then
                     slctedi = adon.UnitId
                     GetSea = True
+                ElseIf adon.UnitId = Painter.CompanyState.Rank Then
+                    slctedi = 0 '選択解除
                 End If
                 Exit For
             End If
