@@ -20,6 +20,7 @@ Public Class XmlSettingsStore
             ' to.
             xmlDoc.XmlResolver = Nothing
             xmlDoc.Load(path)
+            items.Clear()
 
             Dim root As XmlElement = xmlDoc.DocumentElement
             Dim itemXml As XmlNodeList = xmlDoc.SelectNodes("Setting/List")
