@@ -68,6 +68,34 @@ Public Class JobTests
         Assert.Equal(14, Painter.CompanyState.Rank)
     End Sub
 
+    ' The departure chart: the mouse pressed on island 14, dragged off the chart and released there.
+    <Fact>
+    Public Sub ADragOffTheDepartureChartSailsNowhere()
+        TestGame.NewGame()
+        Dim chart As New VoyageMapView(Display())
+        Dim chosen As Integer = 0
+        AddHandler chart.IslandSelected, Sub(island) chosen = island
+        chart.Redraw()
+        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(80, 50, MouseButtons.None))
+        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(-5, 600, MouseButtons.Left))
+        TestGame.Invoke(chart, "pbMap_Click", chart, Mouse(-5, 600))
+        Assert.Equal(0, chosen)
+    End Sub
+
+    ' The departure chart: island 14 pointed at, then the fleet's own island 13 clicked.
+    <Fact>
+    Public Sub AClickOnTheCurrentIslandAfterPointingAtAnotherSailsNowhere()
+        TestGame.NewGame()
+        Dim chart As New VoyageMapView(Display())
+        Dim chosen As Integer = 0
+        AddHandler chart.IslandSelected, Sub(island) chosen = island
+        chart.Redraw()
+        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(80, 50, MouseButtons.None))
+        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(10, 10, MouseButtons.None))
+        TestGame.Invoke(chart, "pbMap_Click", chart, Mouse(10, 10))
+        Assert.Equal(0, chosen)
+    End Sub
+
     ' The shipyard: a ship's row checked in the purchase list, then 購入する.
     <Fact>
     Public Sub AShipCheckedInTheShipyardListIsBought()

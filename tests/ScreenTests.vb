@@ -170,4 +170,38 @@ Public Class ScreenTests
         Assert.Equal(100000 - Painter.Expedition.GetPriceTier(rank), Painter.CompanyState.Gold)
         Assert.Empty(Painter.WorldState.BuildAvailableActions(13, 5))   ' one entry a tournament
     End Sub
+
+    ' A list of 100 rows, 20 shown: its thumb dragged down, the wheel turned a step over the list,
+    ' then the thumb dragged back to where it was shows the same rows again.
+    <Fact>
+    Public Sub AListDraggedBackAfterTheWheelShowsTheRowsItShowedThere()
+        TestGame.LoadData()
+        Using form As New Form
+            Dim list As New GraphicalGrid(Point.Empty, Painter.ImageStore.GetBitmap("海"), False)
+            form.Controls.Add(list)
+            form.Show()
+            Dim headers As New Collection
+            headers.Add(New ColumnDefinition With {.Kind = ColumnDefinition.ColumnKind.Header, .Width = 100}, "header1")
+            Dim rows As New ArrayList
+            For i As Integer = 0 To 99
+                rows.Add(New Row(0) With {.NextText = i})
+            Next
+            list.LoadGrid(headers, rows)
+            Dim y As Integer = list.ScrollBarBox.Top + 20
+            Dim dragThumb As Action = Sub()
+                                          TestGame.Invoke(list, "Pic_MouseDown", list.ScrollBarBox, Mouse(0, 0))
+                                          Cursor.Position = list.DisplayBox.PointToScreen(New Point(list.ScrollBarBox.Left, y))
+                                          TestGame.Invoke(list, "Pic_MouseMove", list.ScrollBarBox, Mouse(0, 0))
+                                          TestGame.Invoke(list, "Pic_MouseUp", list.ScrollBarBox, Mouse(0, 0))
+                                      End Sub
+            Dim shown As Func(Of Byte()) = Function() CType(New ImageConverter().ConvertTo(list.DisplayBox.Image, GetType(Byte())), Byte())
+            dragThumb()
+            Dim firstRows As Byte() = shown()
+            TestGame.Invoke(list, "CustomGrid_MouseMove", list.DisplayBox, Mouse(10, 30, MouseButtons.None))
+            TestGame.Invoke(list, "CustomGrid_MouseWheel", list.DisplayBox, New MouseEventArgs(MouseButtons.None, 0, 10, 30, -120))
+            TestGame.Invoke(list, "CustomGrid_MouseLeave", list.DisplayBox, EventArgs.Empty)
+            dragThumb()
+            Assert.Equal(firstRows, shown())
+        End Using
+    End Sub
 End Class

@@ -80,4 +80,25 @@ Public Class WorldTests
         world.Deactivate(key)
         Assert.Equal(New List(Of GameLabels.ActionKind) From {GameLabels.ActionKind.Purchase}, Actions(13, 8))
     End Sub
+
+    ' Island 14's farm switched to wheat, which island 13's farm makes; a second farm on island 13
+    ' makes fish. A goods offer for island 14 asks for the fish.
+    <Fact>
+    Public Sub AGoodsOfferAsksForAKindThatItsIslandLacks()
+        TestGame.NewGame()
+        Dim world As BountyBoard = Painter.WorldState
+        Dim farm As Integer = world.GetSlotKey(13, 8)
+        world.Activate(farm)
+        world.SetSlotBuilding(farm, 2, 1)
+        Assert.True(world.TryCompleteLevelUp(farm, 10))
+        world.ReassignShipment(farm, 3, {0, 0, 0}, 0)
+        world.ReassignShipment(world.GetSlotKey(14, 2), 1, {0, 0, 0}, 0)
+        Painter.CompanyState.Seed = 5   ' its offers include one goods offer, for island 14
+        world.RegenerateOffers()
+        Dim asked As New List(Of Integer)
+        For Each offer As AttributeStats In world.GetOffers()
+            If offer.Attribute02 = 0 AndAlso offer.Attribute03 = GameLabels.RewardItem.TradeGoods Then asked.Add(offer.Attribute06)
+        Next
+        Assert.Equal(New List(Of Integer) From {3}, asked)
+    End Sub
 End Class
