@@ -3,14 +3,14 @@ Option Explicit On
 
 
 Imports Game
-Namespace Global.Hosting
+Namespace My
     
     <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "10.0.0.0"),  _
      Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
-    Partial Friend NotInheritable Class AppSettings
+    Partial Friend NotInheritable Class MySettings
         Inherits Global.System.Configuration.ApplicationSettingsBase
         
-        Private Shared defaultInstance As AppSettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New AppSettings()),AppSettings)
+        Private Shared defaultInstance As MySettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New MySettings()),MySettings)
         
 #Region "My.Settings 自動保存機能"
     Private Shared addedHandler As Boolean
@@ -20,12 +20,12 @@ Namespace Global.Hosting
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
     Private Shared Sub AutoSaveSettings(ByVal sender As Global.System.Object, ByVal e As Global.System.EventArgs)
         If My.Application.SaveMySettingsOnExit Then
-            SettingsHolder.Settings.Save()
+            My.Settings.Save()
         End If
     End Sub
 #End Region
         
-        Public Shared ReadOnly Property [Default]() As AppSettings
+        Public Shared ReadOnly Property [Default]() As MySettings
             Get
                 
                If Not addedHandler Then
