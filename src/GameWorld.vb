@@ -736,17 +736,17 @@ Public Class GameWorld
 
         If lv > 0 Then
             Dim er As VisitorQuota = Painter.IslandCatalog.FindTavern(lv)
-            Dim com As Boolean = MeetsRequirement(er.isp, er.isq)
-            Dim t As GameLabels.AchievementStat = er.isp
+            Dim com As Boolean = MeetsRequirement(er.ConditionKind, er.ConditionTarget)
+            Dim t As GameLabels.AchievementStat = er.ConditionKind
             If com = True Then
                 Select Case t
                     Case GameLabels.AchievementStat.Dish
-                        Painter.FleetState.UnassignCrew(er.isq, 1)
+                        Painter.FleetState.UnassignCrew(er.ConditionTarget, 1)
 
                         ret = "美味い"
 
                     Case GameLabels.AchievementStat.Money
-                        Painter.CompanyState.RemoveGold(er.isq, True)
+                        Painter.CompanyState.RemoveGold(er.ConditionTarget, True)
                         ret = "ありがとう"
 
                     Case GameLabels.AchievementStat.Treasure, GameLabels.AchievementStat.Weapon
@@ -778,12 +778,12 @@ Public Class GameWorld
 
         If lv > 0 Then
             Dim er As VisitorQuota = Painter.IslandCatalog.FindTavern(lv)
-            Dim com As Boolean = MeetsRequirement(er.isp, er.isq)
-            Dim t As GameLabels.AchievementStat = er.isp
+            Dim com As Boolean = MeetsRequirement(er.ConditionKind, er.ConditionTarget)
+            Dim t As GameLabels.AchievementStat = er.ConditionKind
 
             Select Case t
                 Case GameLabels.AchievementStat.Dish
-                    Dim it As ProfileRecord = Painter.IslandCatalog.FindEnemy(er.isq)
+                    Dim it As ProfileRecord = Painter.IslandCatalog.FindEnemy(er.ConditionTarget)
 
                     ret = it.Label & "が食べたい"
                     If com = True Then
@@ -792,7 +792,7 @@ Public Class GameWorld
                     End If
 
                 Case GameLabels.AchievementStat.Treasure
-                    Dim rec As IntStringIntSetRecord = Painter.IslandCatalog.FindWeather(er.isq)
+                    Dim rec As IntStringIntSetRecord = Painter.IslandCatalog.FindWeather(er.ConditionTarget)
 
                     ret = rec.Label & "が見てみたい"
                     If com = True Then
@@ -801,7 +801,7 @@ Public Class GameWorld
                     End If
 
                 Case GameLabels.AchievementStat.Money
-                    ret = er.isq & "J欲しい"
+                    ret = er.ConditionTarget & "J欲しい"
                     If com = True Then
                         ret &= vbCrLf & pro.Label & "にあげますか?"
                         res = True
@@ -809,9 +809,9 @@ Public Class GameWorld
 
                 Case GameLabels.AchievementStat.Profit
                     If pro.Stat2 = 0 Then
-                        ret = "商人なら" & er.isq & "Jくらいの売り上げはあるよな"
+                        ret = "商人なら" & er.ConditionTarget & "Jくらいの売り上げはあるよな"
                     Else
-                        ret = "商人なら" & er.isq & "Jくらいの売り上げはあるよね"
+                        ret = "商人なら" & er.ConditionTarget & "Jくらいの売り上げはあるよね"
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
@@ -829,9 +829,9 @@ Public Class GameWorld
 
                 Case GameLabels.AchievementStat.TotalSoldCount
                     If pro.Stat2 = 0 Then
-                        ret = "商人なら" & er.isq & "くらいの売却数はあるよな"
+                        ret = "商人なら" & er.ConditionTarget & "くらいの売却数はあるよな"
                     Else
-                        ret = "商人なら" & er.isq & "くらいの売却数はあるよね"
+                        ret = "商人なら" & er.ConditionTarget & "くらいの売却数はあるよね"
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
@@ -848,7 +848,7 @@ Public Class GameWorld
                     End If
 
                 Case GameLabels.AchievementStat.Weapon
-                    Dim ddt As QuestRecord = Painter.IslandCatalog.FindBoss(er.isq)
+                    Dim ddt As QuestRecord = Painter.IslandCatalog.FindBoss(er.ConditionTarget)
 
                     ret = ddt.QuestTitle & "が見てみたい"
                     If com = True Then
@@ -858,9 +858,9 @@ Public Class GameWorld
 
                 Case GameLabels.AchievementStat.OwnedTileCount
                     If pro.Stat2 = 0 Then
-                        ret = "商人なら所有タイル" & er.isq & "はあるよな"
+                        ret = "商人なら所有タイル" & er.ConditionTarget & "はあるよな"
                     Else
-                        ret = "商人なら所有タイル" & er.isq & "はあるよね"
+                        ret = "商人なら所有タイル" & er.ConditionTarget & "はあるよね"
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
@@ -878,9 +878,9 @@ Public Class GameWorld
 
                 Case GameLabels.AchievementStat.TotalOwnedPropertyLevel
                     If pro.Stat2 = 0 Then
-                        ret = "商人なら建物の合計Lv" & er.isq & "はあるよな"
+                        ret = "商人なら建物の合計Lv" & er.ConditionTarget & "はあるよな"
                     Else
-                        ret = "商人なら建物の合計Lv" & er.isq & "はあるよね"
+                        ret = "商人なら建物の合計Lv" & er.ConditionTarget & "はあるよね"
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
@@ -897,16 +897,16 @@ Public Class GameWorld
                     End If
 
                 Case GameLabels.AchievementStat.LabyrinthClearCount
-                    ret = er.isq & "つ以上、迷宮を探索完了できるくらい強い人物と旅をしたいものだ"
+                    ret = er.ConditionTarget & "つ以上、迷宮を探索完了できるくらい強い人物と旅をしたいものだ"
 
                 Case GameLabels.AchievementStat.Laboratory
                     ret = "研究室がある船に乗りたいものだ"
 
                 Case GameLabels.AchievementStat.VisitedIslandCount
                     If pro.Stat2 = 0 Then
-                        ret = "商人なら" & er.isq & "島以上は訪れたよな"
+                        ret = "商人なら" & er.ConditionTarget & "島以上は訪れたよな"
                     Else
-                        ret = "商人なら" & er.isq & "島以上は訪れたよね"
+                        ret = "商人なら" & er.ConditionTarget & "島以上は訪れたよね"
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
@@ -924,9 +924,9 @@ Public Class GameWorld
 
                 Case GameLabels.AchievementStat.TotalPassengerCount
                     If pro.Stat2 = 0 Then
-                        ret = "商人なら" & er.isq & "人くらいの乗客は乗せたよな"
+                        ret = "商人なら" & er.ConditionTarget & "人くらいの乗客は乗せたよな"
                     Else
-                        ret = "商人なら" & er.isq & "人くらいの乗客は乗せたよね"
+                        ret = "商人なら" & er.ConditionTarget & "人くらいの乗客は乗せたよね"
                     End If
                     If com = True Then
                         If pro.Stat2 = 0 Then
@@ -954,7 +954,7 @@ Public Class GameWorld
         Dim ret As Integer = 0
         For Each lta As VisitorQuota In Painter.IslandCatalog.TavernList
             With lta
-                If .iso = id AndAlso .isr = qc Then
+                If .CharaId = id AndAlso .StageNo = qc Then
                     ret = .Id
                     Exit For
                 End If
@@ -2632,21 +2632,21 @@ Public Class GameWorld
 
         For Each lta As RecipeDiscovery In list
             With lta
-                If IsBuilt(.iss) = False Then
-                    If .ist = id OrElse .isu = id OrElse .isv = id Then
+                If IsBuilt(.FacilityId) = False Then
+                    If .FirstResearchId = id OrElse .SecondResearchId = id OrElse .ThirdResearchId = id Then
                         Dim check As Boolean = True
-                        If .ist > 0 AndAlso GetResearchProgress(.ist) < 40 Then
+                        If .FirstResearchId > 0 AndAlso GetResearchProgress(.FirstResearchId) < 40 Then
                             check = False
                         End If
-                        If check = True AndAlso .isu > 0 AndAlso GetResearchProgress(.isu) < 30 Then
+                        If check = True AndAlso .SecondResearchId > 0 AndAlso GetResearchProgress(.SecondResearchId) < 30 Then
                             check = False
                         End If
-                        If check = True AndAlso .isv > 0 AndAlso GetResearchProgress(.isv) < 20 Then
+                        If check = True AndAlso .ThirdResearchId > 0 AndAlso GetResearchProgress(.ThirdResearchId) < 20 Then
                             check = False
                         End If
                         If check = True Then
-                            UnlockFacility(.iss)
-                            Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.iss)
+                            UnlockFacility(.FacilityId)
+                            Dim pro As QuestRecord = Painter.IslandCatalog.FindBoss(.FacilityId)
                             Dim add As New GraphicsHelpers.TextLine(pro.QuestTitle & "のレシピを発見しました", 0, 0, 300, 20)
                             c.Add(add)
                         End If

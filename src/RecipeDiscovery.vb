@@ -4,10 +4,10 @@
 ''' </summary>
 Public Class RecipeDiscovery
     Private _id As ProtectedLong
-    Private _iss As ProtectedLong
-    Private _ist As ProtectedLong
-    Private _isu As ProtectedLong
-    Private _isv As ProtectedLong
+    Private _facilityId As ProtectedLong
+    Private _firstResearchId As ProtectedLong
+    Private _secondResearchId As ProtectedLong
+    Private _thirdResearchId As ProtectedLong
     ''' <summary>
     ''' 該当IDが無いときFind側が返す空のレコードも、全項目0として読めるようにする
     ''' </summary>
@@ -22,41 +22,41 @@ Public Class RecipeDiscovery
         Initialize(Painter.GameTitle)
         parts = line.Split(","c)
         _id.SetValue(CInt(parts(0)))
-        _iss.SetValue(CInt(parts(1)))
-        _ist.SetValue(CInt(parts(2)))
-        _isu.SetValue(CInt(parts(3)))
-        _isv.SetValue(CInt(parts(4)))
+        _facilityId.SetValue(CInt(parts(1)))
+        _firstResearchId.SetValue(CInt(parts(2)))
+        _secondResearchId.SetValue(CInt(parts(3)))
+        _thirdResearchId.SetValue(CInt(parts(4)))
     End Sub
     Public ReadOnly Property Id As Integer
         Get
             Return CInt(_id.GetValue())
         End Get
     End Property
-    Public ReadOnly Property iss As Integer
+    Public ReadOnly Property FacilityId As Integer
         Get
-            Return CInt(_iss.GetValue())
+            Return CInt(_facilityId.GetValue())
         End Get
     End Property
-    Public ReadOnly Property ist As Integer
+    Public ReadOnly Property FirstResearchId As Integer
         Get
-            Return CInt(_ist.GetValue())
+            Return CInt(_firstResearchId.GetValue())
         End Get
     End Property
-    Public ReadOnly Property isu As Integer
+    Public ReadOnly Property SecondResearchId As Integer
         Get
-            Return CInt(_isu.GetValue())
+            Return CInt(_secondResearchId.GetValue())
         End Get
     End Property
-    Public ReadOnly Property isv As Integer
+    Public ReadOnly Property ThirdResearchId As Integer
         Get
-            Return CInt(_isv.GetValue())
+            Return CInt(_thirdResearchId.GetValue())
         End Get
     End Property
     Private Sub Initialize(ByRef name As String)
         _id = New ProtectedLong(name, 0, "")
-        _iss = New ProtectedLong(name, 0, "")
-        _ist = New ProtectedLong(name, 0, "")
-        _isu = New ProtectedLong(name, 0, "")
-        _isv = New ProtectedLong(name, 0, "")
+        _facilityId = New ProtectedLong(name, 0, "")
+        _firstResearchId = New ProtectedLong(name, 0, "")
+        _secondResearchId = New ProtectedLong(name, 0, "")
+        _thirdResearchId = New ProtectedLong(name, 0, "")
     End Sub
 End Class

@@ -4,10 +4,10 @@
 ''' </summary>
 Public Class VisitorQuota
     Private _id As ProtectedLong
-    Private _iso As ProtectedLong
-    Private _isp As ProtectedLong
-    Private _isq As ProtectedLong
-    Private _isr As ProtectedLong
+    Private _charaId As ProtectedLong
+    Private _conditionKind As ProtectedLong
+    Private _conditionTarget As ProtectedLong
+    Private _stageNo As ProtectedLong
     ''' <summary>
     ''' 該当IDが無いときFind側が返す空のレコードも、全項目0として読めるようにする
     ''' </summary>
@@ -22,41 +22,41 @@ Public Class VisitorQuota
         Initialize(Painter.GameTitle)
         parts = line.Split(","c)
         _id.SetValue(CInt(parts(0)))
-        _iso.SetValue(CInt(parts(1)))
-        _isp.SetValue(CInt(parts(2)))
-        _isq.SetValue(CInt(parts(3)))
-        _isr.SetValue(CInt(parts(4)))
+        _charaId.SetValue(CInt(parts(1)))
+        _conditionKind.SetValue(CInt(parts(2)))
+        _conditionTarget.SetValue(CInt(parts(3)))
+        _stageNo.SetValue(CInt(parts(4)))
     End Sub
     Public ReadOnly Property Id As Integer
         Get
             Return CInt(_id.GetValue())
         End Get
     End Property
-    Public ReadOnly Property iso As Integer
+    Public ReadOnly Property CharaId As Integer
         Get
-            Return CInt(_iso.GetValue())
+            Return CInt(_charaId.GetValue())
         End Get
     End Property
-    Public ReadOnly Property isp As Integer
+    Public ReadOnly Property ConditionKind As Integer
         Get
-            Return CInt(_isp.GetValue())
+            Return CInt(_conditionKind.GetValue())
         End Get
     End Property
-    Public ReadOnly Property isq As Integer
+    Public ReadOnly Property ConditionTarget As Integer
         Get
-            Return CInt(_isq.GetValue())
+            Return CInt(_conditionTarget.GetValue())
         End Get
     End Property
-    Public ReadOnly Property isr As Integer
+    Public ReadOnly Property StageNo As Integer
         Get
-            Return CInt(_isr.GetValue())
+            Return CInt(_stageNo.GetValue())
         End Get
     End Property
     Private Sub Initialize(ByRef name As String)
         _id = New ProtectedLong(name, 0, "")
-        _iso = New ProtectedLong(name, 0, "")
-        _isp = New ProtectedLong(name, 0, "")
-        _isq = New ProtectedLong(name, 0, "")
-        _isr = New ProtectedLong(name, 0, "")
+        _charaId = New ProtectedLong(name, 0, "")
+        _conditionKind = New ProtectedLong(name, 0, "")
+        _conditionTarget = New ProtectedLong(name, 0, "")
+        _stageNo = New ProtectedLong(name, 0, "")
     End Sub
 End Class
