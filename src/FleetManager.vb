@@ -1366,7 +1366,7 @@ Partial Public Class FleetManager
             With stock
                 If .First = perk_no Then
                     If .Second >= get_n Then
-                        .AddToSecond(get_n)
+                        .DecreaseSecond(get_n)
 
                         Dim part As LabeledSixRecord
                         part = Painter.IslandCatalog.FindParty(.First)
@@ -1413,7 +1413,7 @@ Partial Public Class FleetManager
         For Each stock In stockList
             With stock
                 If .First = perk_no Then
-                    .AddToSecond(1)
+                    .DecreaseSecond(1)
                     Exit Sub
                 End If
             End With

@@ -104,7 +104,7 @@ Public Class PairStats2
             secondValue.SetValue(value)
         End Set
     End Property
-    Public Sub AddToSecond(ByVal amount As Integer)
+    Public Sub DecreaseSecond(ByVal amount As Integer)
         secondValue.Decrease(amount)
     End Sub
     Public Sub IncreaseSecond(ByVal amount As Integer)
@@ -319,7 +319,7 @@ Public Class MixedStats
             extraValue.SetValue(value)
         End Set
     End Property
-    Public Sub AddToExtra(ByVal amount As Integer)
+    Public Sub DecreaseExtra(ByVal amount As Integer)
         extraValue.Decrease(amount)
     End Sub
     ''' <summary>
