@@ -194,7 +194,7 @@ Public Class AntiqueShopPanel
         Me.ShowBackdrop(True)
         Me.currentMode = mode
 
-        Me.shopId = Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, shopIndex)
+        Me.shopId = Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, shopIndex)
         Me.RefreshList()
         Me.ShowSummary()
     End Sub

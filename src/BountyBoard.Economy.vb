@@ -533,8 +533,8 @@ morou:
         Dim ps As ProfileCounters = Me.GetCounters(syid)
         Dim elk As UnitRecord2 = Painter.IslandCatalog.FindWeapon(syid)
 
-        ' The amount passed to RemoveGold is computed for CompanyState.Rank, not for syid.
-        Painter.CompanyState.RemoveGold(Painter.WorldState.GetMonthlyInvestment(Painter.CompanyState.Rank), True)
+        ' The amount passed to RemoveGold is computed for CompanyState.CurrentIsland, not for syid.
+        Painter.CompanyState.RemoveGold(Painter.WorldState.GetMonthlyInvestment(Painter.CompanyState.CurrentIsland), True)
 
         ' The level before AddToValue3 is kept here, and the loop below counts upward from it.
         Dim oildle As Integer = ps.Value3
@@ -802,7 +802,7 @@ morou:
     Public Sub UpdateLevelGaps()
 
 
-        Dim kyoy As ProfileCounters = GetCounters(Painter.CompanyState.Rank)
+        Dim kyoy As ProfileCounters = GetCounters(Painter.CompanyState.CurrentIsland)
         Dim levelus As Integer = kyoy.Value5
 
         Dim shitsu1 As GameLabels.Weather

@@ -97,10 +97,10 @@ Partial Public Class BountyBoard
                 Case GameLabels.FacilityType.Harbor
                     AppendEntry(戻り値, GameLabels.ActionKind.Depart)
                     ' Exit For keeps the request action to a single entry, however many
-                    ' decorations match CompanyState.Rank.
+                    ' decorations match CompanyState.CurrentIsland.
                     For Each e As AttributeStats In _decorations
                         With e
-                            If .Attribute05 = Painter.CompanyState.Rank Then
+                            If .Attribute05 = Painter.CompanyState.CurrentIsland Then
                                 AppendEntry(戻り値, GameLabels.ActionKind.Request)
                                 Exit For
                             End If

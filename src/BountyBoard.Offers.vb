@@ -106,17 +106,17 @@ Partial Public Class BountyBoard
                     ' The site draw is seeded with this slot's pay value, so each slot gets its
                     ' own draw.
                     .Attribute05 = CommonUtils.NextSeededRandom(1, 20, lnPayData(i - 1))
-                    ' The target site must differ from Painter.CompanyState.Rank. A clash moves it
+                    ' The target site must differ from Painter.CompanyState.CurrentIsland. A clash moves it
                     ' up by one, and 20 wraps to 1, so the result stays in 1 to 20 and always
                     ' differs.
-                    If .Attribute05 = Painter.CompanyState.Rank Then
+                    If .Attribute05 = Painter.CompanyState.CurrentIsland Then
                         '同じだった場合一つずらす
                         .Attribute05 += 1
                         If .Attribute05 > 20 Then .Attribute05 = 1
                     End If
 
                     ' lnExisting is read only by the Approval case.
-                    Dim lnExisting As Integer = GetDistance(Painter.CompanyState.Rank, .Attribute05)
+                    Dim lnExisting As Integer = GetDistance(Painter.CompanyState.CurrentIsland, .Attribute05)
 
                     'タイプごとのイニシャライズ
                     Select Case CType(.Attribute03, GameLabels.RewardItem)
@@ -629,7 +629,7 @@ Partial Public Class BountyBoard
         Dim lnCounter As Integer = 0
         For Each lcSample As ExtendedCounters In _plots
             With lcSample
-                If .Value2 = Painter.CompanyState.Rank AndAlso 0 < .Value5 Then
+                If .Value2 = Painter.CompanyState.CurrentIsland AndAlso 0 < .Value5 Then
                     '手付き施設
                     Dim lcV As CharacterRecord2 = Painter.IslandCatalog.FindStage(.Value5)
                     Select Case CType(lcV.Level, GameLabels.FacilityType)

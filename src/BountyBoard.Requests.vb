@@ -231,7 +231,7 @@ Partial Public Class BountyBoard
             Call ResetLoot()
         End If
 
-        If Me.Stamina > 0 AndAlso HasBuildingOfCategory(Painter.CompanyState.Rank, GameLabels.FacilityType.Harbor) = True Then
+        If Me.Stamina > 0 AndAlso HasBuildingOfCategory(Painter.CompanyState.CurrentIsland, GameLabels.FacilityType.Harbor) = True Then
             Call DrainStamina(1)
         End If
 

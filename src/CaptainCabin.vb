@@ -10,7 +10,7 @@ Partial Public Class CaptainCabinFirst
     Public Sub ChangeCabin(ByVal ID As Integer)
         _portCode = ID
         ResetView()
-        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, _portCode))
+        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, _portCode))
         RefreshCabin()
     End Sub
 
@@ -29,7 +29,7 @@ Partial Public Class CaptainCabinFirst
     ''' </summary>
     Private Sub CaptainCabinFirst_Executed() Handles MyBase.Executed
         Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
-        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Negotiate), True)
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.CurrentIsland, _portCode, CountSelected(), GameLabels.ProjectKind.Negotiate), True)
         Dim messages, rewards As Microsoft.VisualBasic.Collection
         Dim bonus, cost As Integer
         Dim total As Integer = TotalSelectedValue()
@@ -105,7 +105,7 @@ Partial Public Class CaptainCabinSecond
     Public Sub SwitchCabin(ByVal ID As Integer)
         _portCode = ID
         ResetView()
-        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, _portCode))
+        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, _portCode))
         RefreshCabin()
     End Sub
 
@@ -123,7 +123,7 @@ Partial Public Class CaptainCabinSecond
     ''' </summary>
     Private Sub CaptainCabinSecond_Executed() Handles MyBase.Executed
         Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
-        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), GameLabels.ProjectKind.Manage), True)
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.CurrentIsland, _portCode, CountSelected(), GameLabels.ProjectKind.Manage), True)
         Dim messages, rewards As Microsoft.VisualBasic.Collection
         Dim cost As Integer
         Dim total As Integer = TotalSelectedValue()

@@ -137,7 +137,7 @@ Partial Public Class CaptainRoomPanel
         ShowBackdrop(True)
         _highlightIndex = intIndex
         DrawHighlightRow()
-        ftSlot = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, _highlightIndex))
+        ftSlot = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, _highlightIndex))
         selectClear()
     End Sub
 
@@ -211,7 +211,7 @@ Partial Public Class CaptainRoomPanel
 
     Private Sub change(ByVal sender As Object, ByVal e As MouseEventArgs) Handles lbTrade.MouseClick
         '生産交易品を取得
-        Dim col As ArrayList = Painter.WorldState.GetCandidateRows(ftSlot.Value1, Painter.CompanyState.Rank)
+        Dim col As ArrayList = Painter.WorldState.GetCandidateRows(ftSlot.Value1, Painter.CompanyState.CurrentIsland)
         If col.Count > 0 Then
             Dim def As Integer = 0
             Dim np As New ProductionContext

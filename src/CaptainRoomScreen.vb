@@ -16,7 +16,7 @@ Public Class CaptainRoomScreen
         Dim lbTextMercenary As GraphicsHelpers.TextLine
         Dim Enable As Boolean = True
         Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
-        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, NS, _projectKind)
+        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.CurrentIsland, _portCode, NS, _projectKind)
         Dim TotalFP As Integer = TotalSelectedValue()
         Dim sX As Integer = 20
         Dim sY As Integer = 205
@@ -133,7 +133,7 @@ Public Class CaptainRoomScreen
         _nameIndex = 0
         _portCode = portCode
         ResetView()
-        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, _portCode))
+        _counters = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, _portCode))
         Me.lbStructure.Visible = False
         lbNameChange.Visible = False
         lbName.Visible = False
@@ -183,7 +183,7 @@ Public Class CaptainRoomScreen
 
     Private Sub OnExecute() Handles MyBase.Executed
         Painter.CompanyState.SpendEnergy(Painter.Finance.GetSlotBonus(CountSelected()))
-        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, _portCode, CountSelected(), _projectKind), True)
+        Painter.CompanyState.RemoveGold(Painter.Finance.CalcTradeValue(Painter.CompanyState.CurrentIsland, _portCode, CountSelected(), _projectKind), True)
         Dim NS As Integer = TotalSelectedValue()
         Dim ML As Integer = Painter.Finance.RollOutput(_projectKind, _counters.Value7, 1)
         Dim TextList As New Collection

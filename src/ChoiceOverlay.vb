@@ -372,7 +372,7 @@ Partial Public Class ChoiceOverlay
         If _highlightIndex >= 0 Then
 
             Using Gra As Graphics = Graphics.FromImage(DisplayBox.Image)
-                Painter.DrawTile(Gra, Painter.CompanyState.Rank, _highlightIndex, New Point(20, 55), _backgroundKey, 0)
+                Painter.DrawTile(Gra, Painter.CompanyState.CurrentIsland, _highlightIndex, New Point(20, 55), _backgroundKey, 0)
             End Using
 
             DisplayBox.Refresh()

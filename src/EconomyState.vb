@@ -11,7 +11,7 @@ Partial Public Class EconomyState
     Private mClimate As ProtectedLong
     Private mGold As ProtectedLong
     Private mPlayTime As New ElapsedTime
-    Dim mRank As ProtectedLong
+    Dim mCurrentIsland As ProtectedLong
 
     Private mUpgradeLevels(4) As ProtectedLong
     Dim mWorkshopLevels(4) As ProtectedLong
@@ -167,12 +167,12 @@ Partial Public Class EconomyState
         mGold.Decrease(value)
     End Sub
 
-    Public Property Rank As Integer
+    Public Property CurrentIsland As Integer
         Get
-            Return mRank.GetValue
+            Return mCurrentIsland.GetValue
         End Get
         Set(value As Integer)
-            mRank.SetValue(value)
+            mCurrentIsland.SetValue(value)
         End Set
     End Property
 
@@ -388,7 +388,7 @@ Partial Public Class EconomyState
         mClimate = New ProtectedLong("王国見聞録Ⅲ", 0, "")
         mGold = New ProtectedLong("王国見聞録Ⅲ", 0, "")
         mGold.Maximum = 9999999999
-        mRank = New ProtectedLong("王国見聞録Ⅲ", 0, "")
+        mCurrentIsland = New ProtectedLong("王国見聞録Ⅲ", 0, "")
 
         mUpgradeLevels(0) = New ProtectedLong("王国見聞録Ⅲ", 0, "")
         mUpgradeLevels(0).Maximum = 100
@@ -488,7 +488,7 @@ Partial Public Class EconomyState
         mClimate.SetValue(3)
         mGold.SetValue(0)
         mPlayTime.Reset()
-        mRank.SetValue(0)
+        mCurrentIsland.SetValue(0)
 
         mUpgradeLevels(0).SetValue(0)
         mUpgradeLevels(1).SetValue(0)
@@ -582,7 +582,7 @@ Partial Public Class EconomyState
         lData(6) = mClimate.GetValue
         lData(7) = mGold.GetValue
         lData(8) = mPlayTime.ToText
-        lData(9) = mRank.GetValue
+        lData(9) = mCurrentIsland.GetValue
 
         lData(10) = mUpgradeLevels(0).GetValue
         lData(11) = mUpgradeLevels(1).GetValue
@@ -702,7 +702,7 @@ Partial Public Class EconomyState
         If UBound(lData) >= 6 Then mClimate.SetValue(CInt(lData(6)))
         If UBound(lData) >= 7 Then mGold.SetValue(CInt(lData(7)))
         If UBound(lData) >= 8 Then mPlayTime.Parse(lData(8))
-        If UBound(lData) >= 9 Then mRank.SetValue(CInt(lData(9)))
+        If UBound(lData) >= 9 Then mCurrentIsland.SetValue(CInt(lData(9)))
 
         If UBound(lData) >= 10 Then mUpgradeLevels(0).SetValue(CInt(lData(10)))
         If UBound(lData) >= 11 Then mUpgradeLevels(1).SetValue(CInt(lData(11)))
@@ -1140,7 +1140,7 @@ Partial Public Class EconomyState
 
     Public Sub StartNewGame()
         ResetAll()
-        Rank = 13
+        CurrentIsland = 13
         mSessionStart = Now
         AddCapacity(15, 10)
         mEnergy.Increase(GetCapacity(15))
@@ -1424,7 +1424,7 @@ Partial Public Class EconomyState
         lData(0) = mTurns.GetValue
         lData(1) = mGold.GetValue
         lData(2) = Energy
-        lData(3) = Rank
+        lData(3) = CurrentIsland
         lData(4) = Painter.Finance.SumLevels
         lData(5) = Level
         lData(6) = Stockpile

@@ -495,7 +495,7 @@ Partial Public Class FleetManager
             If crewItem.VesselId = fun_no AndAlso crewItem.IsUpperRow = buyload_flag AndAlso crewItem.SectionNo = section_no Then
                 With crewItem
                     If .ProjectNo > 0 AndAlso .WorkAmount > 0 _
-                                    AndAlso .SortType <> Painter.CompanyState.Rank Then
+                                    AndAlso .SortType <> Painter.CompanyState.CurrentIsland Then
                         ' 作業中ならば
                         Call AddWorkingCrew(rc, crewItem, fun_no, rc.Count)
                     End If
@@ -636,7 +636,7 @@ Partial Public Class FleetManager
             .SlotNo = crewItem.SlotNo
             .ItemCode = crewItem.ProjectNo
             .HeldCount = crewItem.WorkAmount
-            .SellPrice = Painter.WorldState.CalculateSalePrice(crewItem.ProjectNo, Painter.CompanyState.Rank, crewItem.SortType)
+            .SellPrice = Painter.WorldState.CalculateSalePrice(crewItem.ProjectNo, Painter.CompanyState.CurrentIsland, crewItem.SortType)
             .Life = crewItem.Durability
         End With
         rc.Add(entry, "ID" & idx)

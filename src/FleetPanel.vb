@@ -317,7 +317,7 @@ Partial Public Class FleetPanel
     Protected Sub DrawCrewInfo(ByVal portCode As Integer, ByVal abilityLabel As String)
         Dim NS As Integer = CountSelected()
         Dim CP As Integer = Painter.Finance.GetSlotBonus(NS)
-        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.Rank, portCode, NS, _projectKind)
+        Dim FCP As Integer = Painter.Finance.CalcTradeValue(Painter.CompanyState.CurrentIsland, portCode, NS, _projectKind)
         Dim Enable As Boolean = True
         Dim sX As Integer = 20
         Dim sY As Integer = 205
@@ -425,7 +425,7 @@ Partial Public Class FleetPanel
 
         Using G As Graphics = Drawing.Graphics.FromImage(Me.Display.Image)
 
-            Painter.DrawTile(G, Painter.CompanyState.Rank, Me._portCode, New Point(20, 55), Me._imageKey, ListIndex)
+            Painter.DrawTile(G, Painter.CompanyState.CurrentIsland, Me._portCode, New Point(20, 55), Me._imageKey, ListIndex)
 
         End Using
 

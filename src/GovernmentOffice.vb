@@ -24,7 +24,7 @@ Public Class GovernmentOffice
 
         Select Case Me.currentMode
             Case GameLabels.ActionKind.Invest
-                Dim island As Integer = Painter.CompanyState.Rank
+                Dim island As Integer = Painter.CompanyState.CurrentIsland
                 Dim counters As ProfileCounters = Painter.WorldState.GetCounters(island)
                 Dim cost As Integer = Painter.WorldState.GetMonthlyInvestment(island)
 
@@ -104,7 +104,7 @@ Public Class GovernmentOffice
 
         Select Case Me.currentMode
             Case GameLabels.ActionKind.Invest
-                Dim island As Integer = Painter.CompanyState.Rank
+                Dim island As Integer = Painter.CompanyState.CurrentIsland
                 If Me.PromptYesNo(Painter.WorldState.GetMonthlyInvestment(island) & "Jを投資しますか?", True) = False Then Exit Sub
 
                 Me.PromptYesNo(Painter.WorldState.ApplyInvestment(island), False)

@@ -24,7 +24,7 @@ Public Class HarborPanel
         Select Case mKind
             Case GameLabels.ActionKind.Request
 
-                mEntries = Painter.WorldState.GetRequestsByRegion(Painter.CompanyState.Rank)
+                mEntries = Painter.WorldState.GetRequestsByRegion(Painter.CompanyState.CurrentIsland)
                 mDeliveries = mEntries.Count
                 ' The offers to accept follow the deliveries on the same board.
                 For Each k As AttributeStats In Painter.WorldState.GetOffers()
@@ -59,7 +59,7 @@ Public Class HarborPanel
         ShowBackdrop(True)
         mKind = kind
 
-        mPortIndex = Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, portId)
+        mPortIndex = Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, portId)
 
         ' This runs after ShowBackdrop because the panels copy their background from
         ' DisplayBox.Image.
@@ -103,7 +103,7 @@ Public Class HarborPanel
         Select Case mKind
             Case Is <> GameLabels.ActionKind.Request
                 Using g1 As Graphics = Graphics.FromImage(DisplayBox.Image)
-                    Painter.DrawMiniMap(g1, mPanels(0).Left, 430, Painter.CompanyState.Rank, hz.Attribute05, "埠頭", 0)
+                    Painter.DrawMiniMap(g1, mPanels(0).Left, 430, Painter.CompanyState.CurrentIsland, hz.Attribute05, "埠頭", 0)
                 End Using
                 DisplayBox.Refresh()
         End Select

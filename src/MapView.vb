@@ -173,7 +173,7 @@ Partial Public Class MapView
         cPRO = CType(bHavItem(bNO), GameLabels.ActionKind)
         ' This is the tile under the pointer, taken from bSelectedShip as set by the hover
         ' handler. It is not the ship slot held in cSelectedFacility.
-        cPORT = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, bSelectedShip))
+        cPORT = Painter.WorldState.FindSlot(Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, bSelectedShip))
 
         '後始末
         Dim iP As Boolean = False
@@ -191,10 +191,10 @@ Partial Public Class MapView
                 ' Departing needs no duplicate product on the island and a product set for every
                 ' building. Duplicates block departure outright; unset products only ask for
                 ' confirmation.
-                If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.Rank) = False AndAlso Painter.WorldState.HasNoBlockingShipment(Painter.CompanyState.Rank) = True Then
+                If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.CurrentIsland) = False AndAlso Painter.WorldState.HasNoBlockingShipment(Painter.CompanyState.CurrentIsland) = True Then
                     fStarting.Redraw()
                 Else
-                    If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.Rank) = True Then
+                    If Painter.WorldState.HasDuplicateRoute(Painter.CompanyState.CurrentIsland) = True Then
                         ShowConfirm("島で同じ交易品が生産されています" & ControlChars.CrLf & _
                                             "どちらかを変更してください", False)
                     Else
@@ -214,12 +214,12 @@ Partial Public Class MapView
                 ' Otherwise the facility type decides which screen opens.
                 If cPORT.Value5 = 0 Then
                     Dim io As Integer
-                    io = Painter.WorldState.CalculateValue(Painter.CompanyState.Rank, CType(cPORT.Value4, GameLabels.TerrainType))
+                    io = Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType))
                     ' Buying needs gold at least equal to the price; exactly the price is enough.
                     If io <= Painter.CompanyState.Gold Then
                         If ShowConfirm("このタイルを購入しますか？" & ControlChars.CrLf & _
                                         "購入金額" & io & "J", True) Then
-                            Painter.CompanyState.RemoveGold(Painter.WorldState.CalculateValue(Painter.CompanyState.Rank, CType(cPORT.Value4, GameLabels.TerrainType)), True)
+                            Painter.CompanyState.RemoveGold(Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType)), True)
                             Painter.WorldState.Activate(cPORT.Value1)
                             Me.Redraw(False)
                         Else
@@ -269,10 +269,10 @@ Partial Public Class MapView
                 ' this island and terrain.
                 If cPORT.Value5 = 0 Then
                     Dim s As Integer
-                    s = Painter.WorldState.CalculateValue(Painter.CompanyState.Rank, CType(cPORT.Value4, GameLabels.TerrainType))
+                    s = Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType))
                     If ShowConfirm("このタイルを売却しますか？" & ControlChars.CrLf & _
                                         "売却金額" & s & "J", True) Then
-                        Painter.CompanyState.AddGold(Painter.WorldState.CalculateValue(Painter.CompanyState.Rank, CType(cPORT.Value4, GameLabels.TerrainType)), True)
+                        Painter.CompanyState.AddGold(Painter.WorldState.CalculateValue(Painter.CompanyState.CurrentIsland, CType(cPORT.Value4, GameLabels.TerrainType)), True)
                         Painter.WorldState.Deactivate(cPORT.Value1)
                         Me.Redraw(False)
                     Else
@@ -646,7 +646,7 @@ Partial Public Class MapView
                 .DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(0, 0, Me.Disp.Width, Me.Disp.Height), GraphicsUnit.Pixel)
                 Painter.DrawStatusBar(cGRA, "")
                 Me.mB港画面_描画_区画(cGRA)
-                Painter.DrawIslandPanel(cGRA, Painter.CompanyState.Rank, bZEROPT, bZEROPY, "")
+                Painter.DrawIslandPanel(cGRA, Painter.CompanyState.CurrentIsland, bZEROPT, bZEROPY, "")
             End With
         End Using
 
@@ -673,8 +673,8 @@ Partial Public Class MapView
         Dim bLOOP As Integer
         For bLOOP = 0 To Me.cpFleet.Count - 1
             ' Tile indices are 1-based. Squares with no tile are left showing the background.
-            If Painter.WorldState.HasSlot(Painter.CompanyState.Rank, bLOOP + 1) Then
-                Painter.DrawTile(cg, Painter.CompanyState.Rank, bLOOP + 1, Me.cpFleet(bLOOP), "埠頭", 0)
+            If Painter.WorldState.HasSlot(Painter.CompanyState.CurrentIsland, bLOOP + 1) Then
+                Painter.DrawTile(cg, Painter.CompanyState.CurrentIsland, bLOOP + 1, Me.cpFleet(bLOOP), "埠頭", 0)
             End If
         Next
     End Sub
@@ -712,11 +712,11 @@ Partial Public Class MapView
             ' Redraws only when the pointer moves to a different tile, so moving within one square
             ' does no work.
             If bSelectedShip <> i Then
-                If Painter.WorldState.HasSlot(Painter.CompanyState.Rank, i) = True Then
+                If Painter.WorldState.HasSlot(Painter.CompanyState.CurrentIsland, i) = True Then
                     '//消去して
                     Me.mA港画面_霧解除()
                     '//借りて
-                    cbi = Painter.WorldState.BuildAvailableActions(Painter.CompanyState.Rank, i)
+                    cbi = Painter.WorldState.BuildAvailableActions(Painter.CompanyState.CurrentIsland, i)
                     '//描画
                     If cbi.Count > 0 Then
                         mA港画面_アイテム描画(cbi, i)
@@ -735,7 +735,7 @@ Partial Public Class MapView
                             '//出力元
                             cGRA.DrawImage(cACT, 0, 0, New Rectangle(.Left, .Top, .Width, .Height), GraphicsUnit.Pixel)
                             cACT.Dispose()
-                            Painter.DrawTileInfo(cGRA, Painter.WorldState.GetSlotKey(Painter.CompanyState.Rank, bSelectedShip), 0, 0)
+                            Painter.DrawTileInfo(cGRA, Painter.WorldState.GetSlotKey(Painter.CompanyState.CurrentIsland, bSelectedShip), 0, 0)
                         End Using
                         .Refresh()
                         .Visible = True

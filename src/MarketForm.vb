@@ -207,7 +207,7 @@ Public Class MarketForm
                     fd1 = CType(shopGoods("ID" & CType(.ShopIndex, String)), CounterGroup)
                     Money = Money + .Quantity * fd1.Value5
                     ' The current port is stored with the loaded cargo.
-                    Painter.FleetState.AssignCrew(.ShipId, .SlotNo, .ItemCode, .Quantity, Painter.CompanyState.Rank, 0)
+                    Painter.FleetState.AssignCrew(.ShipId, .SlotNo, .ItemCode, .Quantity, Painter.CompanyState.CurrentIsland, 0)
                     Painter.WorldState.SubtractSlotValue(.GoodsId, .Quantity)
                 End If
             End With
@@ -350,7 +350,7 @@ Public Class MarketForm
         ' The credited amount already includes any bonus, and the lifetime and report totals
         ' use that same amount.
         Painter.CompanyState.AddGold(Money, True)
-        Painter.WorldState.SetFacilityLevel(Painter.CompanyState.Rank, WeightSum)
+        Painter.WorldState.SetFacilityLevel(Painter.CompanyState.CurrentIsland, WeightSum)
         Painter.CompanyState.SetRegionRecordByRegion(GameLabels.LifetimeStat.TotalSales, Money)
         Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.Sales, Money)
         Painter.CompanyState.SetSeasonRecordBySeason(GameLabels.ReportMetric.TradeGoodsSoldWeight, WeightSum)
@@ -383,7 +383,7 @@ Public Class MarketForm
 
         MoneySum = 0
         '今回のアイテム売却重量
-        fg2 = Painter.WorldState.GetCounters(Painter.CompanyState.Rank)
+        fg2 = Painter.WorldState.GetCounters(Painter.CompanyState.CurrentIsland)
 
         Dim pc As StockEntry
         Dim pers As ProfileRecord

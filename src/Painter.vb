@@ -738,7 +738,7 @@ Module Painter
                         ' A supplyRank of 0 falls back to the company's own rank for pricing.
                         Dim rank As Integer = supplyRank
                         If rank = 0 Then
-                            rank = CompanyState.Rank
+                            rank = CompanyState.CurrentIsland
                         End If
 
                         '単価
@@ -772,7 +772,7 @@ Module Painter
                             ' Empty crew rooms show a supply cost only when supplyRank is
                             ' above 0, and a stat value only when marks are given.
                             If supplyRank > 0 Then
-                                CommonUtils.DrawText(g, FleetState.CalculateSupply(supplyRank, CompanyState.Rank, roomKind) & "J", MediumFont, New RectangleF(slotX, slotY, 50, 50), Color.White, StringAlignment.Center, StringAlignment.Near, False)
+                                CommonUtils.DrawText(g, FleetState.CalculateSupply(supplyRank, CompanyState.CurrentIsland, roomKind) & "J", MediumFont, New RectangleF(slotX, slotY, 50, 50), Color.White, StringAlignment.Center, StringAlignment.Near, False)
                             End If
 
                             If Not IsNothing(marks) Then

@@ -67,7 +67,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
         Me.cList.Visible = False
 
         'スクロール処理
-        Dim ar As ArrayList = Painter.WorldState.GetShipmentRows(Painter.CompanyState.Rank, control)
+        Dim ar As ArrayList = Painter.WorldState.GetShipmentRows(Painter.CompanyState.CurrentIsland, control)
         If 0 < ar.Count Then
             Me.cList.LoadGrid(Painter.LocalText.GetGroupHeaders("変更命令"), ar, True)
             Me.cList.Visible = True
@@ -156,7 +156,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
     Private Sub SelectMaterial(sender As Object, e As MouseEventArgs)
         Dim index As Integer = CInt(CType(sender, PictureBox).Tag)
         Dim trade As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
-        Dim ar As ArrayList = Painter.WorldState.GetIngredientSourceRows(trade.Value8, index, trade(index), trade.Value2, Painter.CompanyState.Rank, 0)
+        Dim ar As ArrayList = Painter.WorldState.GetIngredientSourceRows(trade.Value8, index, trade(index), trade.Value2, Painter.CompanyState.CurrentIsland, 0)
         If 0 < ar.Count Then
             Dim selected As Integer = 0
             If PromptSelection("輸送してもらう自社物件を選択してください", ar, "原料輸送", selected, Nothing, "") = True Then
@@ -164,7 +164,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
                 If selected <> "0" Then
                     Dim fa As ExtendedCounters = Painter.WorldState.FindSlot(selected)
                     money = Painter.WorldState.GetTransportCost(trade.Value2, fa.Value2)
-                    If fa.Value2 = Painter.CompanyState.Rank Then money = 0
+                    If fa.Value2 = Painter.CompanyState.CurrentIsland Then money = 0
                 End If
                 If Painter.CompanyState.Gold >= money Then
                     Call Painter.WorldState.AssignSlot(selectedItem, index, selected)
@@ -187,9 +187,9 @@ Public Class PortProduction : Inherits ChoiceOverlay
     ''' </summary>
     Private Sub SelectTrade(ByVal sender As Object, ByVal e As MouseEventArgs) Handles lbTrade.MouseClick
         Dim fa As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
-        Dim money As Integer = Painter.WorldState.GetFeeEstimate(Painter.CompanyState.Rank, fa.Value2)
+        Dim money As Integer = Painter.WorldState.GetFeeEstimate(Painter.CompanyState.CurrentIsland, fa.Value2)
         If Painter.CompanyState.Gold >= money Then
-            Dim ar As ArrayList = Painter.WorldState.GetCandidateRows(selectedItem, Painter.CompanyState.Rank)
+            Dim ar As ArrayList = Painter.WorldState.GetCandidateRows(selectedItem, Painter.CompanyState.CurrentIsland)
             If 0 < ar.Count Then
                 Dim selected As Integer = 0
                 If PromptSelection("生産する交易品を選択してください", ar, "生産交易品", selected, Nothing, "") = True Then
@@ -233,7 +233,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
     ''' </summary>
     Private Sub SendTrade(sender As Object, e As MouseEventArgs) Handles lbSend.MouseClick
         Dim trade As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
-        Dim ar As ArrayList = Painter.WorldState.GetTransportRows(trade.Value8, selectedItem, trade.Value2, Painter.CompanyState.Rank)
+        Dim ar As ArrayList = Painter.WorldState.GetTransportRows(trade.Value8, selectedItem, trade.Value2, Painter.CompanyState.CurrentIsland)
         If 0 < ar.Count Then
             Dim selected As Integer = 0
             If PromptSelection("輸送する建物を選択してください", ar, "輸送交易品", selected, Nothing, "") = True Then
@@ -241,7 +241,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
                 If selected <> "0" Then
                     Dim fa As ExtendedCounters = Painter.WorldState.FindSlot(selected)
                     money = Painter.WorldState.GetTransportCost(trade.Value2, fa.Value2)
-                    If fa.Value2 = Painter.CompanyState.Rank Then money = 0
+                    If fa.Value2 = Painter.CompanyState.CurrentIsland Then money = 0
                 End If
                 If Painter.CompanyState.Gold >= money Then
                     Call Painter.WorldState.SetShipmentTarget(selectedItem, selected)

@@ -39,7 +39,7 @@ Partial Public Class PortRequests : Inherits ChoiceOverlay
     ''' </summary>
     Private Sub OnRowLeave()
         Using g As Graphics = Graphics.FromImage(Me.DisplayBox.Image)
-            Call Painter.DrawMiniMap(g, Painter.LocalText.SumWidth("依頼リスト") + 60, 55, Painter.CompanyState.Rank, 0, "埠頭", 0)
+            Call Painter.DrawMiniMap(g, Painter.LocalText.SumWidth("依頼リスト") + 60, 55, Painter.CompanyState.CurrentIsland, 0, "埠頭", 0)
         End Using
         Call Me.DisplayBox.Refresh()
     End Sub
@@ -60,7 +60,7 @@ Partial Public Class PortRequests : Inherits ChoiceOverlay
             margin = Painter.WorldState.GetOfferCost(id)
         End If
         Using g As Graphics = Graphics.FromImage(Me.DisplayBox.Image)
-            Call Painter.DrawMiniMap(g, Painter.LocalText.SumWidth("依頼リスト") + 60, 55, Painter.CompanyState.Rank, desireMaterial, "埠頭", margin)
+            Call Painter.DrawMiniMap(g, Painter.LocalText.SumWidth("依頼リスト") + 60, 55, Painter.CompanyState.CurrentIsland, desireMaterial, "埠頭", margin)
         End Using
         Call Me.DisplayBox.Refresh()
     End Sub

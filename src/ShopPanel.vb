@@ -108,7 +108,7 @@ Partial Public Class ShopPanel
         End If
         ' 総重量を取得
         Dim sumKg% = 0, sumPrice% = 0
-        Dim counters As ProfileCounters = Painter.WorldState.GetCounters(Painter.CompanyState.Rank)
+        Dim counters As ProfileCounters = Painter.WorldState.GetCounters(Painter.CompanyState.CurrentIsland)
         For Each tem As StockEntry In Me.entries
             With tem
                 ' Only entries with a discard count above zero add weight and price.

@@ -18,7 +18,7 @@ Public Class Tavern
         Next
 
         ' GetAvailableVisitors also marks the visitors as met.
-        mVisitors = Painter.Finance.GetAvailableVisitors(Painter.CompanyState.Rank)
+        mVisitors = Painter.Finance.GetAvailableVisitors(Painter.CompanyState.CurrentIsland)
         If mVisitors.Count > 0 Then
             Dim cnt As Integer = 0
             For Each v As Row In mVisitors
@@ -37,7 +37,7 @@ Public Class Tavern
     Public Sub Show(kind As GameLabels.ActionKind, tileIndex As Integer)
         ShowBackdrop(True)
 
-        If Painter.Finance.GetAvailableVisitors(Painter.CompanyState.Rank).Count = 0 Then
+        If Painter.Finance.GetAvailableVisitors(Painter.CompanyState.CurrentIsland).Count = 0 Then
             PromptYesNo("今は誰もいないようだ", False)
         End If
         ' This runs after ShowBackdrop because the cards copy their background from

@@ -80,7 +80,7 @@ Public Class VoyageMapView
     ''' </summary>
     Private Sub HighlightShipOnMap()
         Dim i As Integer
-        i = Painter.CompanyState.Rank
+        i = Painter.CompanyState.CurrentIsland
         If slctedi > 0 Then
             i = slctedi
         End If
@@ -150,8 +150,8 @@ Public Class VoyageMapView
         Using pg As Graphics = Graphics.FromImage(Disp.Image)
             pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), 0, 0, New Rectangle(0, 0, 1120, 630), GraphicsUnit.Pixel)
             Painter.DrawStatusBar(pg, "")
-            Painter.DrawIslandPanel(pg, Painter.CompanyState.Rank, 20, 55, "")
-            Me.DrawFleetCards(pg, Painter.CompanyState.Rank)
+            Painter.DrawIslandPanel(pg, Painter.CompanyState.CurrentIsland, 20, 55, "")
+            Me.DrawFleetCards(pg, Painter.CompanyState.CurrentIsland)
             Me.DrawEventList(pg)
         End Using
 
@@ -301,10 +301,10 @@ Public Class VoyageMapView
             If adon.ClassName = colo Then '海の色判定
                 ' Only a newly hovered region that is not the current island triggers a redraw.
                 ' Exit For stops at the first colour match even when it is ignored.
-                If slctedi <> adon.UnitId AndAlso adon.UnitId <> Painter.CompanyState.Rank Then
+                If slctedi <> adon.UnitId AndAlso adon.UnitId <> Painter.CompanyState.CurrentIsland Then
                     slctedi = adon.UnitId
                     GetSea = True
-                ElseIf adon.UnitId = Painter.CompanyState.Rank Then
+                ElseIf adon.UnitId = Painter.CompanyState.CurrentIsland Then
                     slctedi = 0 '選択解除
                 End If
                 Exit For
@@ -313,11 +313,11 @@ Public Class VoyageMapView
 
         If GetSea Then
             Dim tempsltedi As Integer = slctedi
-            Dim nowislnd As Integer = Painter.CompanyState.Rank
+            Dim nowislnd As Integer = Painter.CompanyState.CurrentIsland
             ' Route records are matched with the smaller island id first, so one record set serves
             ' both directions and points are always walked in stored order.
             If tempsltedi > nowislnd Then '入れ替え
-                tempsltedi = Painter.CompanyState.Rank
+                tempsltedi = Painter.CompanyState.CurrentIsland
                 nowislnd = slctedi
             End If
 
@@ -498,9 +498,9 @@ Public Class VoyageMapView
             Using pg As Graphics = Graphics.FromImage(Disp.Image)
                 pg.DrawImage(Painter.ImageStore.GetBitmap("埠頭"), rct.Left, rct.Top, rct, GraphicsUnit.Pixel)
 
-                DrawFleetCards(pg, Painter.CompanyState.Rank)
+                DrawFleetCards(pg, Painter.CompanyState.CurrentIsland)
 
-                DrawShip(pg, Painter.CompanyState.Rank)
+                DrawShip(pg, Painter.CompanyState.CurrentIsland)
 
             End Using
 

@@ -214,7 +214,7 @@ Partial Public Class VoyageSimulator
     ''' <remarks></remarks>
     Public Sub Sail(ByVal tgtIsl As Integer)
         RaiseEvent VoyageStarting()
-        Dim fIsl As UnitRecord2 = Painter.IslandCatalog.FindWeapon(Painter.CompanyState.Rank)
+        Dim fIsl As UnitRecord2 = Painter.IslandCatalog.FindWeapon(Painter.CompanyState.CurrentIsland)
         Dim depi As Integer = 0
         Dim sLst As Collection = Painter.IslandCatalog.TextList()
         Dim _rev As Boolean = False
@@ -225,12 +225,12 @@ Partial Public Class VoyageSimulator
         'BGMを切り替え
         Painter.Config.FmodSoundBgmStart("航海")
         '出航地と目的地
-        Dim ipld1 As Integer = Painter.CompanyState.Rank
+        Dim ipld1 As Integer = Painter.CompanyState.CurrentIsland
         Dim ipld2 As Integer = tgtIsl
         ' Ordered with the lower island number first, matching how route records are keyed.
         If ipld1 > ipld2 Then
             _rev = True
-            ipld2 = Painter.CompanyState.Rank
+            ipld2 = Painter.CompanyState.CurrentIsland
             ipld1 = tgtIsl
         End If
         For Each wSea As FiveFieldRecord In sLst
@@ -475,7 +475,7 @@ Partial Public Class VoyageSimulator
         RaiseEvent VoyageEnding()
         ' Also reads CurrentIsland as the departure island, so it must come before the update
         ' below.
-        Dim cFuel As Integer = Painter.WorldState.GetDistance(Painter.CompanyState.Rank, tgtIsl)
+        Dim cFuel As Integer = Painter.WorldState.GetDistance(Painter.CompanyState.CurrentIsland, tgtIsl)
 
         ' Fix applies to the whole product before the 1 is added. Example: reward 12000 and random
         ' factor 40 give 12000 / 400 = 30; Difficulty 1 multiplies by 1, giving 31, while
@@ -506,11 +506,11 @@ Partial Public Class VoyageSimulator
 
         ' Must run before CurrentIsland changes below, because the current island is still passed
         ' here as the departure island.
-        Painter.FleetState.CalculateSupply(tgtIsl, Painter.CompanyState.Rank, ret)
+        Painter.FleetState.CalculateSupply(tgtIsl, Painter.CompanyState.CurrentIsland, ret)
 
         Painter.WorldState.IncrementInvestment(tgtIsl)
         Painter.CompanyState.SetRegionRecordByRegion(GameLabels.LifetimeStat.TotalIslandsVisited, 1)
-        Painter.CompanyState.Rank = tgtIsl
+        Painter.CompanyState.CurrentIsland = tgtIsl
         '---------------------------------------
         Painter.Config.FmodSoundBgmStart("島")
         RaiseEvent VoyageCompleted(ret)

@@ -59,7 +59,7 @@ Public Class FacilityTests
         world.SetSlotBuilding(workshop, 8, 1)
         Assert.True(world.TryCompleteLevelUp(workshop, 100000))
         world.ReassignShipment(workshop, 2, {0, 0, 0}, 0)   ' bread, made from wheat (1)
-        Painter.CompanyState.Rank = 14
+        Painter.CompanyState.CurrentIsland = 14
         ClickTileAction(3, GameLabels.ActionKind.Change)
         Dim panel As CaptainRoomPanel = CType(Field(Map, "_fChangeTradeitem"), CaptainRoomPanel)
         Using PickFirstRow(panel, GetType(ChoiceOverlay))

@@ -65,7 +65,7 @@ Public Class JobTests
         TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(spot.X, spot.Y, MouseButtons.None))
         TestGame.Invoke(chart, "pbMap_Click", chart, Mouse(spot.X, spot.Y))
         Assert.Equal(1, completed)
-        Assert.Equal(14, Painter.CompanyState.Rank)
+        Assert.Equal(14, Painter.CompanyState.CurrentIsland)
     End Sub
 
     ' The departure chart: the mouse pressed on island 14, dragged off the chart and released there.

@@ -22,7 +22,7 @@ Public Class PortDefectTests
         world.SetSlotBuilding(key, 2, 1)
         Assert.True(world.TryCompleteLevelUp(key, 10))
         world.CollectUnlockedItems(New Collection)   ' the goods known, as a sale's rank reward finds them
-        Painter.CompanyState.Rank = 14
+        Painter.CompanyState.CurrentIsland = 14
         Dim port As New PortProduction(Display())
         port.ReloadPort()
         Dim list As GraphicalGrid = CType(TestGame.Field(port, "_cList"), GraphicalGrid)
