@@ -69,7 +69,7 @@ Partial Public Class BountyBoard
                             Case GameLabels.LootKind.BrokenItem
                                 Painter.Finance.AddBrokenItem(.SixthStat, .FifthStat)
                             Case GameLabels.LootKind.Hammer
-                                Painter.CompanyState.AddStockpile(.FifthStat)
+                                Painter.CompanyState.AddHammers(.FifthStat)
                             Case GameLabels.LootKind.Item
                                 Painter.Finance.AddFacility(.SixthStat, .FifthStat)
                             Case GameLabels.LootKind.Resource
@@ -79,7 +79,7 @@ Partial Public Class BountyBoard
                             Case GameLabels.LootKind.Ticket
                                 Painter.CompanyState.AddUpgradeLevel(.SixthStat, .FifthStat)
                             Case GameLabels.LootKind.Lumber
-                                Painter.CompanyState.AddReputation(.FifthStat)
+                                Painter.CompanyState.AddLumber(.FifthStat)
                         End Select
 
                     End If

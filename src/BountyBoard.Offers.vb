@@ -352,7 +352,7 @@ Partial Public Class BountyBoard
             Case GameLabels.FleetStat.FleetCost       '国民数
                 If Painter.CompanyState.Level >= threshold Then ldRet = True
             Case GameLabels.FleetStat.Hammer       '農地数
-                If Painter.CompanyState.Stockpile >= threshold Then ldRet = True
+                If Painter.CompanyState.Hammers >= threshold Then ldRet = True
             Case GameLabels.FleetStat.PassengerCount       '漁港数
                 If Painter.CompanyState.GetRegionRecordByRegion(GameLabels.LifetimeStat.TotalPassengers) >= threshold Then ldRet = True
             Case GameLabels.FleetStat.TotalSoldWeight

@@ -283,8 +283,8 @@ Partial Public Class BountyBoard
                 End With
             Next
 
-            Painter.CompanyState.AddStockpile(出力変数.Wins)
-            Painter.CompanyState.AddReputation(出力変数.Losses)
+            Painter.CompanyState.AddHammers(出力変数.Wins)
+            Painter.CompanyState.AddLumber(出力変数.Losses)
             For 民族 As Integer = 0 To 4
                 Painter.CompanyState.AddUpgradeLevel(民族, 出力変数.GetRankSlot(民族))
                 Painter.CompanyState.AddWorkshopLevel(民族, 出力変数.GetSkillSlot(民族))
@@ -418,16 +418,16 @@ Partial Public Class BountyBoard
                         End If
                     End If
                 Case GameLabels.RewardItem.Lumber
-                    If Painter.CompanyState.Reputation >= .Attribute10 Then
-                        Painter.CompanyState.RemoveReputation(.Attribute10)
+                    If Painter.CompanyState.Lumber >= .Attribute10 Then
+                        Painter.CompanyState.RemoveLumber(.Attribute10)
                         出力文 = "木材" & .Attribute10 & "を渡しました"
                         手紙達成判定 = True
                     Else
                         出力文 = "木材" & .Attribute10 & "がありません"
                     End If
                 Case GameLabels.RewardItem.Hammer
-                    If Painter.CompanyState.Stockpile >= .Attribute10 Then
-                        Painter.CompanyState.RemoveStockpile(.Attribute10)
+                    If Painter.CompanyState.Hammers >= .Attribute10 Then
+                        Painter.CompanyState.RemoveHammers(.Attribute10)
                         出力文 = "ハンマー" & .Attribute10 & "個を渡しました"
                         手紙達成判定 = True
                     Else
@@ -454,7 +454,7 @@ Partial Public Class BountyBoard
         Dim 出力文 As String = ""
         Select Case 報酬種
             Case GameLabels.InventoryKind.Hammer
-                Painter.CompanyState.AddStockpile(数)
+                Painter.CompanyState.AddHammers(数)
                 出力文 = "報酬としてハンマー" & 数 & "個貰いました"
             Case GameLabels.InventoryKind.Item
                 Painter.Finance.AddFacility(報酬対象, 数)
@@ -474,7 +474,7 @@ Partial Public Class BountyBoard
                 Painter.CompanyState.AddUpgradeLevel(報酬対象, 数)
                 出力文 = "報酬として" & Painter.Labels.TicketGradeLabel(報酬対象) & 数 & "枚貰いました"
             Case GameLabels.InventoryKind.Lumber
-                Painter.CompanyState.AddReputation(数)
+                Painter.CompanyState.AddLumber(数)
                 出力文 = "報酬として木材" & 数 & "を貰いました"
 
         End Select

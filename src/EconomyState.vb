@@ -6,8 +6,8 @@ Partial Public Class EconomyState
     Private mEnergy As ProtectedLong
     Private mLevel As ProtectedLong
     Private mFame As ProtectedLong
-    Private mReputation As ProtectedLong
-    Private mStockpile As ProtectedLong
+    Private mLumber As ProtectedLong
+    Private mHammers As ProtectedLong
     Private mClimate As ProtectedLong
     Private mGold As ProtectedLong
     Private mPlayTime As New ElapsedTime
@@ -105,38 +105,38 @@ Partial Public Class EconomyState
         mFame.Decrease(value)
     End Sub
 
-    Public Property Reputation As Integer
+    Public Property Lumber As Integer
         Get
-            Return mReputation.GetValue
+            Return mLumber.GetValue
         End Get
         Set(value As Integer)
-            mReputation.SetValue(value)
+            mLumber.SetValue(value)
         End Set
     End Property
 
-    Public Sub AddReputation(value As Integer)
-        mReputation.Increase(value)
+    Public Sub AddLumber(value As Integer)
+        mLumber.Increase(value)
     End Sub
 
-    Public Sub RemoveReputation(value As Integer)
-        mReputation.Decrease(value)
+    Public Sub RemoveLumber(value As Integer)
+        mLumber.Decrease(value)
     End Sub
 
-    Public Property Stockpile As Integer
+    Public Property Hammers As Integer
         Get
-            Return mStockpile.GetValue
+            Return mHammers.GetValue
         End Get
         Set(value As Integer)
-            mStockpile.SetValue(value)
+            mHammers.SetValue(value)
         End Set
     End Property
 
-    Public Sub AddStockpile(value As Integer)
-        mStockpile.Increase(value)
+    Public Sub AddHammers(value As Integer)
+        mHammers.Increase(value)
     End Sub
 
-    Public Sub RemoveStockpile(value As Integer)
-        mStockpile.Decrease(value)
+    Public Sub RemoveHammers(value As Integer)
+        mHammers.Decrease(value)
     End Sub
 
     Public Property Climate As Integer
@@ -383,8 +383,8 @@ Partial Public Class EconomyState
         mLevel = New ProtectedLong("王国見聞録Ⅲ", 0, "")
         mLevel.Maximum = 25
         mFame = New ProtectedLong("王国見聞録Ⅲ", 0, "")
-        mReputation = New ProtectedLong("王国見聞録Ⅲ", 0, "")
-        mStockpile = New ProtectedLong("王国見聞録Ⅲ", 0, "")
+        mLumber = New ProtectedLong("王国見聞録Ⅲ", 0, "")
+        mHammers = New ProtectedLong("王国見聞録Ⅲ", 0, "")
         mClimate = New ProtectedLong("王国見聞録Ⅲ", 0, "")
         mGold = New ProtectedLong("王国見聞録Ⅲ", 0, "")
         mGold.Maximum = 9999999999
@@ -483,8 +483,8 @@ Partial Public Class EconomyState
         mEnergy.SetValue(0)
         mLevel.SetValue(1)
         mFame.SetValue(0)
-        mReputation.SetValue(0)
-        mStockpile.SetValue(0)
+        mLumber.SetValue(0)
+        mHammers.SetValue(0)
         mClimate.SetValue(3)
         mGold.SetValue(0)
         mPlayTime.Reset()
@@ -577,8 +577,8 @@ Partial Public Class EconomyState
         lData(1) = mEnergy.GetValue
         lData(2) = mLevel.GetValue
         lData(3) = mFame.GetValue
-        lData(4) = mReputation.GetValue
-        lData(5) = mStockpile.GetValue
+        lData(4) = mLumber.GetValue
+        lData(5) = mHammers.GetValue
         lData(6) = mClimate.GetValue
         lData(7) = mGold.GetValue
         lData(8) = mPlayTime.ToText
@@ -697,8 +697,8 @@ Partial Public Class EconomyState
         If UBound(lData) >= 1 Then mEnergy.SetValue(CInt(lData(1)))
         If UBound(lData) >= 2 Then mLevel.SetValue(CInt(lData(2)))
         If UBound(lData) >= 3 Then mFame.SetValue(CInt(lData(3)))
-        If UBound(lData) >= 4 Then mReputation.SetValue(CInt(lData(4)))
-        If UBound(lData) >= 5 Then mStockpile.SetValue(CInt(lData(5)))
+        If UBound(lData) >= 4 Then mLumber.SetValue(CInt(lData(4)))
+        If UBound(lData) >= 5 Then mHammers.SetValue(CInt(lData(5)))
         If UBound(lData) >= 6 Then mClimate.SetValue(CInt(lData(6)))
         If UBound(lData) >= 7 Then mGold.SetValue(CInt(lData(7)))
         If UBound(lData) >= 8 Then mPlayTime.Parse(lData(8))
@@ -1427,8 +1427,8 @@ Partial Public Class EconomyState
         lData(3) = CurrentIsland
         lData(4) = Painter.Finance.SumLevels
         lData(5) = Level
-        lData(6) = Stockpile
-        lData(7) = Reputation
+        lData(6) = Hammers
+        lData(7) = Lumber
 
         lData(8) = mPlayTime.AddSeconds(DateDiff(Microsoft.VisualBasic.DateInterval.Second, mSessionStart, Now))
         lData(9) = Now.ToString("yyyy/MM/dd HH:mm:ss")

@@ -754,7 +754,7 @@ Partial Public Class FleetManager
         Dim record As RecordEntry
         record = Painter.IslandCatalog.FindMap(panel_no)
         With record
-            If .HitPoints <= Painter.CompanyState.Reputation _
+            If .HitPoints <= Painter.CompanyState.Lumber _
                         AndAlso .MagicPoints <= Painter.CompanyState.Gold _
                         AndAlso Painter.CompanyState.Level - CalculateFleetPoints() >= GetRequiredPoints(record.Rank) _
                         AndAlso GetVesselCount() < 5 Then
@@ -808,10 +808,10 @@ Partial Public Class FleetManager
 
         record = Painter.IslandCatalog.FindMap(type)
         With record
-            If .MagicPoints <= Painter.CompanyState.Gold AndAlso .HitPoints <= Painter.CompanyState.Reputation Then
+            If .MagicPoints <= Painter.CompanyState.Gold AndAlso .HitPoints <= Painter.CompanyState.Lumber Then
                 AddVessel(type, chos_x)
                 Painter.CompanyState.RemoveGold(.MagicPoints)
-                Painter.CompanyState.RemoveReputation(.HitPoints)
+                Painter.CompanyState.RemoveLumber(.HitPoints)
             End If
         End With
     End Sub
@@ -879,7 +879,7 @@ Partial Public Class FleetManager
                             .SetAltText(12, "ff0000")
                         End If
                         .SetText(11, record.HitPoints)
-                        If record.HitPoints > Painter.CompanyState.Reputation Then
+                        If record.HitPoints > Painter.CompanyState.Lumber Then
                             .SetAltText(11, "ff0000")
                         End If
                         .SetText(13, record.Luck)

@@ -1138,7 +1138,7 @@ TMP_NEXT:
                         Painter.AddTextItem(ileLog, tText & Painter.Labels.TicketGradeLabel((tPerson.Value2 - 1) \ 2) & "を" & tResult.Height & "枚入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     Case Is = 1
                         tResult.Height = (tPerson.Value2 + 1) ^ 2 \ 2 * 20
-                        Painter.CompanyState.AddReputation(tResult.Height)
+                        Painter.CompanyState.AddLumber(tResult.Height)
                         Painter.AddTextItem(ileLog, tText & "木材を" & tResult.Height & "入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
                     Case Is = 5
                         .IsLocked = True
@@ -1167,7 +1167,7 @@ TMP_NEXT:
                         End If
                 End Select
                 '--ハンマー--
-                Painter.CompanyState.AddStockpile(tPerson.Value2)
+                Painter.CompanyState.AddHammers(tPerson.Value2)
                 Painter.AddTextItem(ileLog, "ハンマーを" & tPerson.Value2 & "つ入手しました", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)
             Else
                 Painter.AddTextItem(ileLog, "探索値が" & .Capacity & "％になりました(+" & ileSeed & ")", -10000, "", "", 0, 0, 300, 20, StringAlignment.Near)

@@ -37,7 +37,7 @@ Public Class MouseClickPanel
             '航海の結果 木材と乗客の運賃
             If stat IsNot Nothing Then
                 penalty = stat.SecondStat
-                .AddReputation(stat.FirstStat)
+                .AddLumber(stat.FirstStat)
                 AddResultLine(cCOM, cVAL, "航海で得た木材", CStr(stat.FirstStat))
                 Dim passengers As Integer = stat.FourthStat + stat.FifthStat + stat.SixthStat
                 If passengers > 0 Then

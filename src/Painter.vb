@@ -121,10 +121,10 @@ Module Painter
 
             Dim levelLine As TextLine = New TextLine(CompanyState.Level, 605, 2, 35, 16)
             .Add(levelLine)
-            Dim stockLine As TextLine = New TextLine(CompanyState.Stockpile, 660, 2, 35, 16)
-            .Add(stockLine)
-            Dim reputationLine As TextLine = New TextLine(CompanyState.Reputation, 720, 2, 60, 16)
-            .Add(reputationLine)
+            Dim hammersLine As TextLine = New TextLine(CompanyState.Hammers, 660, 2, 35, 16)
+            .Add(hammersLine)
+            Dim lumberLine As TextLine = New TextLine(CompanyState.Lumber, 720, 2, 60, 16)
+            .Add(lumberLine)
 
             Dim membersLine As TextLine = New TextLine(Finance.CountActiveMembers, 800, 2, 40, 16)
             .Add(membersLine)

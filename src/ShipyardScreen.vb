@@ -525,7 +525,7 @@ Partial Public Class ShipyardScreen
                     Next
 
                     Painter.CompanyState.RemoveGold(k, True)
-                    Painter.CompanyState.RemoveStockpile(j)
+                    Painter.CompanyState.RemoveHammers(j)
                     Dim s1 As String = "設置費" & k & "Jとハンマー" & j & "個を払いました"
 
 

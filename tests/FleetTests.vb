@@ -10,7 +10,7 @@ Public Class FleetTests
         Assert.Equal(10, fleet.GetLowestVesselLevel())
 
         Painter.CompanyState.Gold = 100000
-        Painter.CompanyState.Reputation = 1000
+        Painter.CompanyState.Lumber = 1000
         fleet.DeployVessel(2, fleet.PickUnassignedHarborId())
         Assert.Equal(2, fleet.GetVesselCount())
         Assert.Equal(10, fleet.GetLowestVesselLevel())

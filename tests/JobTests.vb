@@ -101,7 +101,7 @@ Public Class JobTests
     Public Sub AShipCheckedInTheShipyardListIsBought()
         TestGame.NewGame()
         Painter.CompanyState.Gold = 100000
-        Painter.CompanyState.Reputation = 1000
+        Painter.CompanyState.Lumber = 1000
         Dim grade As Integer = 0
         Dim count As Integer = 0
         Painter.CompanyState.ComputeLevelBonus(grade, count)

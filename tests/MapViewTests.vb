@@ -24,7 +24,7 @@ Public Class MapViewTests
     Public Sub AShipCardDroppedOnAnotherSwapsTheirPlacesInTheFleet()
         TestGame.NewGame()
         Painter.CompanyState.Gold = 100000
-        Painter.CompanyState.Reputation = 1000
+        Painter.CompanyState.Lumber = 1000
         Painter.FleetState.DeployVessel(2, Painter.FleetState.PickUnassignedHarborId())
         Dim first As Integer = Painter.FleetState.GetVesselIdAtOrder(1)
         Dim second As Integer = Painter.FleetState.GetVesselIdAtOrder(2)
