@@ -262,18 +262,18 @@ Public Class VoyageMapView
 
     End Sub
 
-    Private Sub pbMap_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles pbMap.MouseEnter
+    Private Sub pbMap_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles pbMap.MouseEnter
         pbMap.Focus()
     End Sub
     ''' <summary>
     ''' Clearing on leave makes a later MouseUp do nothing until a region is hovered again, and lets
     ''' the same region redraw on re-entry.
     ''' </summary>
-    Private Sub pbMap_Set(ByVal sender As Object, ByVal e As System.EventArgs) Handles pbMap.MouseLeave
+    Private Sub pbMap_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles pbMap.MouseLeave
         slctedi = 0
     End Sub
 
-    Private Sub pbMap_MoseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pbMap.MouseMove
+    Private Sub pbMap_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs) Handles pbMap.MouseMove
         Dim bsh As System.Drawing.Color
         ' mapi is the hidden hit-test chart. It must stay the same 500x300 size as pbMap, or
         ' GetPixel throws for points outside it.

@@ -62,7 +62,7 @@ Public Class JobTests
         chart.Redraw()
         ' Island 14 on the shipped chart, where its colour marks it on the hit-test image
         Dim spot As New Point(80, 50)
-        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(spot.X, spot.Y, MouseButtons.None))
+        TestGame.Invoke(chart, "pbMap_MouseMove", chart, Mouse(spot.X, spot.Y, MouseButtons.None))
         TestGame.Invoke(chart, "pbMap_Click", chart, Mouse(spot.X, spot.Y))
         Assert.Equal(1, completed)
         Assert.Equal(14, Painter.CompanyState.CurrentIsland)
@@ -76,8 +76,8 @@ Public Class JobTests
         Dim chosen As Integer = 0
         AddHandler chart.IslandSelected, Sub(island) chosen = island
         chart.Redraw()
-        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(80, 50, MouseButtons.None))
-        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(-5, 600, MouseButtons.Left))
+        TestGame.Invoke(chart, "pbMap_MouseMove", chart, Mouse(80, 50, MouseButtons.None))
+        TestGame.Invoke(chart, "pbMap_MouseMove", chart, Mouse(-5, 600, MouseButtons.Left))
         TestGame.Invoke(chart, "pbMap_Click", chart, Mouse(-5, 600))
         Assert.Equal(0, chosen)
     End Sub
@@ -90,8 +90,8 @@ Public Class JobTests
         Dim chosen As Integer = 0
         AddHandler chart.IslandSelected, Sub(island) chosen = island
         chart.Redraw()
-        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(80, 50, MouseButtons.None))
-        TestGame.Invoke(chart, "pbMap_MoseMove", chart, Mouse(10, 10, MouseButtons.None))
+        TestGame.Invoke(chart, "pbMap_MouseMove", chart, Mouse(80, 50, MouseButtons.None))
+        TestGame.Invoke(chart, "pbMap_MouseMove", chart, Mouse(10, 10, MouseButtons.None))
         TestGame.Invoke(chart, "pbMap_Click", chart, Mouse(10, 10))
         Assert.Equal(0, chosen)
     End Sub
