@@ -154,6 +154,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
     ''' 原料を選択する
     ''' </summary>
     Private Sub SelectMaterial(sender As Object, e As MouseEventArgs)
+        If selectedItem = 0 Then Exit Sub
         Dim index As Integer = CInt(CType(sender, PictureBox).Tag)
         Dim trade As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
         Dim ar As ArrayList = Painter.WorldState.GetIngredientSourceRows(trade.Value8, index, trade(index), trade.Value2, Painter.CompanyState.CurrentIsland, 0)
@@ -186,6 +187,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
     ''' 生産品を選択する
     ''' </summary>
     Private Sub SelectTrade(ByVal sender As Object, ByVal e As MouseEventArgs) Handles lbTrade.MouseClick
+        If selectedItem = 0 Then Exit Sub
         Dim fa As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
         Dim money As Integer = Painter.WorldState.GetFeeEstimate(Painter.CompanyState.CurrentIsland, fa.Value2)
         If Painter.CompanyState.Gold >= money Then
@@ -225,6 +227,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
             selectedItem = CInt(Me.cList.GetCellTextByHeader(item, "ID"))
         Else
             selectedItem = 0
+            Call SetFacilityInfo(selectedItem)
         End If
     End Sub
 
@@ -232,6 +235,7 @@ Public Class PortProduction : Inherits ChoiceOverlay
     ''' アイテムを送る
     ''' </summary>
     Private Sub SendTrade(sender As Object, e As MouseEventArgs) Handles lbSend.MouseClick
+        If selectedItem = 0 Then Exit Sub
         Dim trade As ExtendedCounters = Painter.WorldState.FindSlot(selectedItem)
         Dim ar As ArrayList = Painter.WorldState.GetTransportRows(trade.Value8, selectedItem, trade.Value2, Painter.CompanyState.CurrentIsland)
         If 0 < ar.Count Then
