@@ -588,6 +588,7 @@ Partial Public Class BountyBoard
                     Dim itm As ExtendedCounters
                     itm = FindSlot(item(na))
                     itm.Value15 = 0
+                    item(na) = 0
                     .SetIndexedFlag(na, True)
                 End If
             Next
@@ -599,6 +600,7 @@ Partial Public Class BountyBoard
                     If i2(na) = .Value1 Then
                         i2(na) = 0
                         i2.SetIndexedFlag(na, True)
+                        .Value15 = 0
                         .Flag3 = True
                         Exit For
                     End If
