@@ -562,6 +562,7 @@ Partial Public Class ShipyardScreen
 
                             If PromptSelection("どの船室にしますか?", sList, "船室選択", i, Nothing, "") Then
                                 SetTargetParty(selectedCabinId, i)
+                                isHullScrollShown = True
                             End If
                         End If
                     Else
