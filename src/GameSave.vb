@@ -372,8 +372,10 @@ TMP_NEXT:
         Select Case tEstate.Value4
             Case Is = GameLabels.RequestReward.Bounty
                 Painter.CompanyState.AddGold(tEstate.Value6, True)
-            Case Is = GameLabels.RequestReward.Resource, GameLabels.RequestReward.Ticket
+            Case Is = GameLabels.RequestReward.Resource
                 Painter.CompanyState.AddWorkshopLevel(tEstate.Value5, tEstate.Value6)
+            Case Is = GameLabels.RequestReward.Ticket
+                Painter.CompanyState.AddUpgradeLevel(tEstate.Value5, tEstate.Value6)
             Case Is = GameLabels.RequestReward.Medicine
                 Painter.Finance.AddCraftedStock(tEstate.Value5, tEstate.Value6)
         End Select
