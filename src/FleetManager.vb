@@ -1531,6 +1531,7 @@ Partial Public Class FleetManager
                     .Speed = record.Gold
                     .Stamina = record.Speed
                     .Agility = record.Magic
+                    .Charisma = 0
 
                     For Each slot As QuadStats In slotList
                         With slot
