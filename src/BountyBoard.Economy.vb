@@ -709,6 +709,8 @@ morou:
         For Each ps As ProfileCounters In ResourceEntries
             With ps
                 Dim elk As UnitRecord2 = Painter.IslandCatalog.FindWeapon(.Value1)
+                itevelp = 0
+                ranks = 0
 
                 For Each ralu As FourIntListRecord In raruls
                     If ralu.Value2 = .Value1 AndAlso _
