@@ -245,10 +245,10 @@ Public Class TitleScreen
     End Function
     Private Sub lblStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblStart.Click
         'クリックされた
-        RaiseEvent Started()
-        ' The Started handlers run before this line, so a ShowMenu call made inside them is undone
-        ' here; call ShowMenu after the handler returns.
+        ' The menu is disabled before the Started handlers run, so a click that they let through
+        ' while they pump messages is ignored, and a ShowMenu call made inside them stays.
         Disp.Enabled = False
+        RaiseEvent Started()
     End Sub
     'スタートにマウスオンカーソル
     Private Sub cstart_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblStart.MouseEnter
@@ -260,9 +260,9 @@ Public Class TitleScreen
     End Sub
     'Continueがクリック
     Private Sub lblContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblContinue.Click
-        ' As with Start, the handlers run before Disp is disabled.
-        RaiseEvent ContinueRequested()
+        ' As with Start, Disp is disabled before the handlers run.
         Disp.Enabled = False
+        RaiseEvent ContinueRequested()
     End Sub
 
     Private Sub lblContinue_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblContinue.MouseEnter
