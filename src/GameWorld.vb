@@ -2238,8 +2238,8 @@ Public Class GameWorld
                             Exit For
                         End If
                         Dim pro As ShopRecord = Painter.IslandCatalog.FindCutscene(.Strength)
-                        If pro.Stock < 10 AndAlso GetStock(pro.Discount) > 0 AndAlso _
-                            GetStock(pro.MinLevel) > 0 AndAlso GetStock(pro.MaxLevel) > 0 Then
+                        If pro.Stock < 10 AndAlso (pro.Discount = 0 OrElse GetStock(pro.Discount) > 0) AndAlso _
+                            (pro.MinLevel = 0 OrElse GetStock(pro.MinLevel) > 0) AndAlso (pro.MaxLevel = 0 OrElse GetStock(pro.MaxLevel) > 0) Then
                             Dim add As New Row(7)
                             add.SetText(0, 0)
                             add.SetText(1, GetRecipeName(.Strength))
@@ -2574,13 +2574,13 @@ Public Class GameWorld
                 If IsRecipeKnown(.ShopId) = False Then
                     If .Discount = id OrElse .MinLevel = id OrElse .MaxLevel = id Then
                         Dim check As Boolean = True
-                        If GetResearchProgress(.Discount) < 100 Then
+                        If .Discount > 0 AndAlso GetResearchProgress(.Discount) < 100 Then
                             check = False
                         End If
-                        If GetResearchProgress(.MinLevel) < 100 Then
+                        If .MinLevel > 0 AndAlso GetResearchProgress(.MinLevel) < 100 Then
                             check = False
                         End If
-                        If GetResearchProgress(.MaxLevel) < 100 Then
+                        If .MaxLevel > 0 AndAlso GetResearchProgress(.MaxLevel) < 100 Then
                             check = False
                         End If
                         If check = True Then
