@@ -101,7 +101,7 @@ Public Class HarborPanel
         Dim hz As AttributeStats = mEntries(num + 1)
 
         Select Case mKind
-            Case Is <> GameLabels.ActionKind.Request
+            Case GameLabels.ActionKind.Request
                 Using g1 As Graphics = Graphics.FromImage(DisplayBox.Image)
                     Painter.DrawMiniMap(g1, mPanels(0).Left, 430, Painter.CompanyState.CurrentIsland, hz.Attribute05, "埠頭", 0)
                 End Using
@@ -114,7 +114,7 @@ Public Class HarborPanel
         Dim hz As AttributeStats = mEntries(num + 1)
 
         Select Case mKind
-            Case Is <> GameLabels.ActionKind.Request
+            Case GameLabels.ActionKind.Request
                 Using g1 As Graphics = Graphics.FromImage(DisplayBox.Image)
                     Painter.DrawMiniMap(g1, mPanels(0).Left, 430, 0, 0, "埠頭", 0)
                 End Using
