@@ -126,7 +126,7 @@ Module CommonUtils
         generator = New System.Random(actualSeed)
         Dim i As Integer
         For i = 0 To count - 1
-            values(i) = generator.Next(minValue, maxValue)
+            values(i) = generator.Next(minValue, maxValue + 1)
         Next
         result = values
         Return result
