@@ -223,12 +223,14 @@ Public Class GraphicalSlider
         InitializeComponent()
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
-
+        Display.Image = New Bitmap(Me.Size.Width, Me.Size.Height)
+        Gr.Track.Image = New Bitmap(Me.Size.Width, Me.Size.Height)
+        init()
     End Sub
 
     ''' <summary>
-    ''' Only this constructor creates the display and track bitmaps and applies the init defaults.
-    ''' Those bitmaps keep this size, and every drawing method writes into them.
+    ''' Both constructors create the display and track bitmaps and apply the init defaults.
+    ''' Those bitmaps keep the size at construction, and every drawing method writes into them.
     ''' </summary>
     Public Sub New(ByVal Location As Point, ByVal Size As Size)
         ' この呼び出しは、Windows フォーム デザイナで必要です。
