@@ -2,6 +2,28 @@ Imports Game
 
 ' EconomyState: gold, the calendar and the debt.
 Public Class EconomyTests
+    ' Island 13's resource has quality records for spring and the islands after it have none: they
+    ' get the plain spring quality under any seed, nothing carried over from 13.
+    <Fact>
+    Public Sub AResourceWithNoSeasonRecordTakesNothingFromTheOneBeforeIt()
+        TestGame.NewGame()
+        Assert.Equal(CInt(GameLabels.Season.Spring), Painter.CompanyState.GetSeasonIndex())
+        For seed As Integer = 1 To 10
+            Painter.WorldState.DetermineQuality(seed)
+            For island As Integer = 14 To 20
+                Assert.Equal(5, Painter.WorldState.GetCounters(island).Value5)
+                Assert.Equal(1, Painter.WorldState.GetCounters(island).Value2)
+            Next
+        Next
+    End Sub
+
+    ' The antique shop's loot draws come from CreateRandomArray, whose bounds both count, as in
+    ' the other random helpers.
+    <Fact>
+    Public Sub ARandomArrayReachesItsUpperBound()
+        Assert.Contains(2, CommonUtils.CreateRandomArray(50, 1, 2, 7))
+    End Sub
+
     <Fact>
     Public Sub SpendingMoreGoldThanHeldLeavesZero()
         TestGame.NewGame()

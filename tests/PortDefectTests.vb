@@ -40,6 +40,58 @@ Public Class PortDefectTests
         Assert.Equal(gold - world.GetFeeEstimate(14, 13), Painter.CompanyState.Gold)
     End Sub
 
+    ' The same farm's row checked, then clicked again to clear it: its labels go, and a click on
+    ' 生産交易品 orders nothing.
+    <Fact>
+    Public Sub AFarmUncheckedInRemoteProductionTakesNoOrder()
+        TestGame.NewGame()
+        Dim world As BountyBoard = Painter.WorldState
+        Dim key As Integer = world.GetSlotKey(13, 8)
+        world.Activate(key)
+        world.SetSlotBuilding(key, 2, 1)
+        Assert.True(world.TryCompleteLevelUp(key, 10))
+        world.CollectUnlockedItems(New Collection)
+        Painter.CompanyState.CurrentIsland = 14
+        Dim port As New PortProduction(Display())
+        Painter.MainForm.Show()
+        port.ReloadPort()
+        Dim list As GraphicalGrid = CType(TestGame.Field(port, "_cList"), GraphicalGrid)
+        Dim trade As HoverPictureBox = CType(TestGame.Field(port, "_lbTrade"), HoverPictureBox)
+        CheckFirstRow(list)
+        Assert.True(trade.Visible)
+        CheckFirstRow(list)
+        Assert.False(list.IsRowChecked(0))
+        Assert.False(trade.Visible)
+        Dim gold As Integer = Painter.CompanyState.Gold
+        Using PickFirstRow(port, GetType(ChoiceOverlay))
+            TestGame.Invoke(port, "SelectTrade", trade, Mouse(0, 0))
+        End Using
+        Assert.Equal(gold, Painter.CompanyState.Gold)
+        Assert.Equal(0, world.FindSlot(key).Value8)
+    End Sub
+
+    ' A farm that sends its goods to another as a material: a new product for either one ends the
+    ' shipment on both sides.
+    <Fact>
+    Public Sub ANewProductEndsAShipmentOnBothSides()
+        TestGame.NewGame()
+        Dim world As BountyBoard = Painter.WorldState
+        Dim source As ExtendedCounters = world.FindSlot(world.GetSlotKey(13, 8))
+        Dim target As ExtendedCounters = world.FindSlot(world.GetSlotKey(13, 7))
+        Assert.True(source.Value1 > 0 AndAlso target.Value1 > 0)
+        world.AssignSlot(target.Value1, 0, source.Value1)
+        Assert.Equal(source.Value1, target(0))
+        Assert.Equal(target.Value1, source.Value15)
+        world.ChangeShipmentProduct(target.Value1, 1)
+        Assert.Equal(0, target(0))
+        Assert.Equal(0, source.Value15)
+
+        world.AssignSlot(target.Value1, 0, source.Value1)
+        world.ChangeShipmentProduct(source.Value1, 1)
+        Assert.Equal(0, source.Value15)
+        Assert.Equal(0, target(0))
+    End Sub
+
     ' The shipyard's sale: the first ship's card clicked, then 売却する; it pays half its price.
     <Fact>
     Public Sub AShipSoldAtTheShipyardPaysHalfItsPrice()
@@ -57,6 +109,39 @@ Public Class PortDefectTests
         Assert.Equal(0, Painter.FleetState.GetVesselCount())
         Assert.True(price \ 2 > 0)
         Assert.Equal(gold + price \ 2, Painter.CompanyState.Gold)
+    End Sub
+
+    ' The shipyard's cabin change: a room chosen for a lower-deck cabin, then the ship's card
+    ' clicked again and the question answered 「いいえ」: the chosen room is kept.
+    <Fact>
+    Public Sub AChosenCabinRoomIsKeptWhenTheShipSwitchIsRefused()
+        TestGame.NewGame()
+        Dim yard As New ShipyardScreen(Display())
+        yard.BeginMode(GameLabels.ActionKind.Change)
+        Dim cards() As PictureBox = CType(TestGame.Field(yard, "shipButtons"), PictureBox())
+        TestGame.Invoke(yard, "ShipButton_MouseClick", cards(0), Mouse(0, 0))
+        Dim cabins As Collection = CType(TestGame.Field(yard, "cabinEntries"), Collection)
+        Dim cabin As CabinEntry = CType(cabins(cabins.Count), CabinEntry)   ' a lower-deck cabin
+        Assert.False(cabin.IsUpperRow)
+        TestGame.Invoke(yard, "Disp2_MouseMove", Nothing, Mouse(cabin.X + 10, cabin.Y + 10, MouseButtons.None))
+        Using PickFirstRow(yard, GetType(ChoiceOverlay))
+            TestGame.Invoke(yard, "Disp2_MouseClick", Nothing, Mouse(cabin.X + 10, cabin.Y + 10))
+        End Using
+        Assert.True(cabin.NewWork > 0)
+        Dim field As Reflection.FieldInfo = GetType(ChoiceOverlay).GetField("_cMSG", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim asked As Integer = 0
+        Using no As New Timer With {.Interval = 100}
+            AddHandler no.Tick, Sub()
+                                    Dim dialog As Object = field.GetValue(yard)
+                                    If dialog Is Nothing Then Return
+                                    asked += 1
+                                    TestGame.Invoke(dialog, "lblCancel_Click", Nothing, EventArgs.Empty)
+                                End Sub
+            no.Start()
+            TestGame.Invoke(yard, "ShipButton_MouseClick", cards(0), Mouse(0, 0))
+        End Using
+        Assert.Equal(1, asked)
+        Assert.Same(cabins, TestGame.Field(yard, "cabinEntries"))
     End Sub
 
     ' The harbor: an offer whose fee is more than the money held is refused and costs nothing.

@@ -5,6 +5,31 @@ Imports Game
 ' The story player, the tavern, the government office and the in-game settings, the maze and the
 ' arena, on the port's display as MapView creates them.
 Public Class ScreenTests
+    ' The title's 始めから and 続きから: the menu takes no click while their handlers run.
+    <Fact>
+    Public Sub TheTitleMenuIsClosedWhileStartOrContinueRuns()
+        TestGame.LoadData()
+        Dim title As New TitleScreen
+        Assert.True(title.LoadTitleScreen(New Form, False, True))
+        title.ShowMenu()
+        Dim disp As PictureBox = CType(TestGame.Field(title, "_Disp"), PictureBox)
+        Dim open As New List(Of Boolean)
+        AddHandler title.Started, Sub() open.Add(disp.Enabled)
+        AddHandler title.ContinueRequested, Sub() open.Add(disp.Enabled)
+        TestGame.Invoke(title, "lblStart_Click", Nothing, EventArgs.Empty)
+        title.ShowMenu()
+        TestGame.Invoke(title, "lblContinue_Click", Nothing, EventArgs.Empty)
+        Assert.Equal({False, False}, open)
+    End Sub
+
+    ' A slider made with the plain constructor, as a form's designer makes it, draws an image.
+    <Fact>
+    Public Sub ASliderFromThePlainConstructorDrawsAnImage()
+        Dim slider As New GraphicalSlider
+        slider.LoadImage(CommonUtils.CreateBitmap(150, 20))
+        Assert.True(slider.IsActive)
+    End Sub
+
     <Fact>
     Public Sub TheOpeningSceneAdvancesLineByLineToItsEnd()
         TestGame.NewGame()
