@@ -11,10 +11,8 @@ Public Class PortDefectTests
         TestGame.Invoke(list, "CustomGrid_Click", list, EventArgs.Empty)
     End Sub
 
-    ' Remote production: a farm built on island 13 with no product yet, seen from island 14. The
-    ' pointer on its row shows it, and a product is then ordered for it.
-    <Fact>
-    Public Sub AFarmWithNoProductShowsInRemoteProductionAndTakesAnOrder()
+    ' A new game with a farm built on island 13 with no product yet, seen from island 14; its key.
+    Private Shared Function BuildRemoteFarm() As Integer
         TestGame.NewGame()
         Dim world As BountyBoard = Painter.WorldState
         Dim key As Integer = world.GetSlotKey(13, 8)
@@ -23,6 +21,15 @@ Public Class PortDefectTests
         Assert.True(world.TryCompleteLevelUp(key, 10))
         world.CollectUnlockedItems(New Collection)   ' the goods known, as a sale's rank reward finds them
         Painter.CompanyState.CurrentIsland = 14
+        Return key
+    End Function
+
+    ' Remote production: a farm built on island 13 with no product yet, seen from island 14. The
+    ' pointer on its row shows it, and a product is then ordered for it.
+    <Fact>
+    Public Sub AFarmWithNoProductShowsInRemoteProductionAndTakesAnOrder()
+        Dim key As Integer = BuildRemoteFarm()
+        Dim world As BountyBoard = Painter.WorldState
         Dim port As New PortProduction(Display())
         port.ReloadPort()
         Dim list As GraphicalGrid = CType(TestGame.Field(port, "_cList"), GraphicalGrid)
@@ -44,14 +51,8 @@ Public Class PortDefectTests
     ' 生産交易品 orders nothing.
     <Fact>
     Public Sub AFarmUncheckedInRemoteProductionTakesNoOrder()
-        TestGame.NewGame()
+        Dim key As Integer = BuildRemoteFarm()
         Dim world As BountyBoard = Painter.WorldState
-        Dim key As Integer = world.GetSlotKey(13, 8)
-        world.Activate(key)
-        world.SetSlotBuilding(key, 2, 1)
-        Assert.True(world.TryCompleteLevelUp(key, 10))
-        world.CollectUnlockedItems(New Collection)
-        Painter.CompanyState.CurrentIsland = 14
         Dim port As New PortProduction(Display())
         Painter.MainForm.Show()
         port.ReloadPort()
